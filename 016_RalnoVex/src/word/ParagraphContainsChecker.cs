@@ -1,0 +1,103 @@
+using System;
+using System.Linq;
+using System.IO;
+using DocumentFormat.OpenXml.Packaging;
+using WP = DocumentFormat.OpenXml.Wordprocessing;
+using DocumentFormat.OpenXml;
+
+namespace RalnoVex.word
+{
+    class ParagraphContainsChecker
+    {
+        WordprocessingDocument Stu_doc;
+        public StreamWriter log;
+        private string Compare = "";
+        private string ObjType = "";
+        private string ObjData = "";
+        private string PropertyName = "";
+        private string objIndex = "";
+        private string lineNum = ""; //題號
+
+        public string encodeStr = "";
+        public string errMsg = "";
+        public string err = "";
+        string[] errs = { "合併欄位錯誤", "找不到物件屬性" };
+        string topic = "第WP705題:";
+        public ParagraphContainsChecker(WordprocessingDocument s)
+        {
+            Stu_doc = s;
+        }
+
+        public bool Score()
+        {
+            string[] reader = encodeStr.Split('|');
+            lineNum = reader[0].Trim() + ".";
+            Compare = reader[3].Trim();
+            objIndex = reader[4].Trim();
+
+            ObjType = reader[5].Trim();
+
+            ObjData = reader[6].Trim();
+            PropertyName = reader[7].Trim();
+
+            bool ischecked = false;
+            err = "";
+            if (ObjType.ToLower() == "paragraph_index")
+            {
+                ischecked = chkparagraph();
+            }
+
+            return ischecked;
+        }
+
+        private bool chkparagraph()
+        {
+            bool ischecked = false;
+            try
+            {
+                if (PropertyName.Trim().ToLower() == "innertext")
+                {
+                    string checkdata = ((Stu_doc.MainDocumentPart.Document.Body.Elements<WP.Paragraph>().ToList())[Convert.ToInt32(objIndex)]).InnerText;
+
+                    checkdata = checkdata.Replace("\"", "");
+
+                    ischecked = compare(checkdata.Trim(), ObjData.Trim());
+
+                }
+            }
+            catch
+            {
+                errMsg = lineNum + topic + ObjType + "." + PropertyName + "錯誤，因為空值";
+                err = errs[1];
+                log.WriteLine(errMsg);
+                return false;
+            }
+            if (!ischecked)
+            {
+                err = errs[0];
+            }
+            return ischecked;
+        }
+
+        private bool compare(string s, string a)
+        {
+            bool re = false;
+            if (Compare == "2")
+            {
+                string[] answerwords = a.Split('^');   //Split（）： 提供一個字元陣列做為分隔符號，用來使字串分割成字串陣列，若要將字元分為並存於陣列中，只需將該陣列傳遞給此方法即可。
+                re = true;
+                foreach (string answer in answerwords)
+                {
+                    if (!s.Contains(answer))
+                    {
+                        errMsg = lineNum + topic + ObjType + "." + PropertyName + "錯誤，因為" + s + "不等於" + a;
+                        log.WriteLine(errMsg);
+                        return false;
+                    }
+                }
+            }
+
+            return re;
+        }
+    }
+}
