@@ -49,7 +49,7 @@ namespace CSFPython3
                                 "Jet OLEDB:Database Password="+ sPassword;
             int iRet = 0;
             string strSQL = "";
-            var objDB = DBFunction.GetDBObject(DBFunction.DBType.AccessDB_JET4);
+            var objDB = DBFunction.GetDBObject(DBFunction.DBType.ACCESS);
             objDB.sConnectionString = _strDBConn;
             try
             {

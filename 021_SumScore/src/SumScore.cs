@@ -284,7 +284,7 @@ namespace SumScore
                     //打開背後每一個考生(如果有就打開，沒有就init塞進去)
                     clsScore thisStudent = thisExamPaper.GetStudentSocre(CheckFile.PID);
                     //以下兩行程式碼其實不會錯誤，有問題資料會被clsCSVData 設定就拋出
-                    int q = Convert.ToInt32(CheckFile.FileNo.Substring(3, 2));
+                    int q = Convert.ToInt32(CheckFile.FileNo.Substring(CheckFile.FileNo.Length - 2, 2));
                     
                     //這段會重算玩所有的分數(因為舊的四捨六入算法會導致40~60分)
                     thisStudent.SetScore(q.ToString(), CheckFile.TotalPercentage, thisExamPaper.mFullScore); //不合理的0, 大於1 , 掃到同一個考生多次(第一次先掃，學生就跟考卷連結)

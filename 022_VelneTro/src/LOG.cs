@@ -75,7 +75,7 @@ namespace VelneTro
 
             if (lngFileSize1 > (1 * 1024 * 1024))
             {
-              sLastLogFilePath = sLogDirectoryPath + sLogTitle + (Convert.ToInt16(sLastLogFilePath.Replace(sLogDirectoryPath + sLogTitle, "").Replace(".log", "")) + 1).ToString("0000") + ".log";
+              sLastLogFilePath = sLogDirectoryPath + sLogTitle + (Convert.ToInt16(Path.GetFileName(sLastLogFilePath).Replace(sLogTitle, "").Replace(".log", "")) + 1).ToString("0000") + ".log";
             }
           }
           catch

@@ -1,0 +1,40 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+
+namespace Enterprise.Tests
+{
+    /// <summary>Runs one of the suite's programs under Mono from a fresh copy of the test's output folder.</summary>
+    internal static class ProgramRunner
+    {
+        public static string CopyOutput(params string[] files)
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "run_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            foreach (string file in files)
+                File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, file), Path.Combine(dir, file));
+            return dir;
+        }
+
+        public static int Run(string dir, string exe, params string[] args)
+        {
+            var info = new ProcessStartInfo("mono", "\"" + Path.Combine(dir, exe) + "\"")
+            {
+                UseShellExecute = false,
+                WorkingDirectory = dir,
+            };
+            foreach (string arg in args)
+                info.Arguments += " \"" + arg + "\"";
+            info.EnvironmentVariables["MONO_IOMAP"] = "all";
+            using (Process process = Process.Start(info))
+            {
+                if (!process.WaitForExit(120000))
+                {
+                    process.Kill();
+                    throw new TimeoutException(exe + " did not finish");
+                }
+                return process.ExitCode;
+            }
+        }
+    }
+}
