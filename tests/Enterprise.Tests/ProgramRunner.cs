@@ -18,21 +18,32 @@ namespace Enterprise.Tests
 
         public static int Run(string dir, string exe, params string[] args)
         {
+            string output;
+            return Run(out output, dir, exe, args);
+        }
+
+        /// <summary>Runs the program and hands back what it printed (UTF-8).</summary>
+        public static int Run(out string output, string dir, string exe, params string[] args)
+        {
             var info = new ProcessStartInfo("mono", "\"" + Path.Combine(dir, exe) + "\"")
             {
                 UseShellExecute = false,
                 WorkingDirectory = dir,
+                RedirectStandardOutput = true,
+                StandardOutputEncoding = System.Text.Encoding.UTF8,
             };
             foreach (string arg in args)
                 info.Arguments += " \"" + arg + "\"";
             info.EnvironmentVariables["MONO_IOMAP"] = "all";
             using (Process process = Process.Start(info))
             {
+                var read = process.StandardOutput.ReadToEndAsync();
                 if (!process.WaitForExit(120000))
                 {
                     process.Kill();
                     throw new TimeoutException(exe + " did not finish");
                 }
+                output = read.Result;
                 return process.ExitCode;
             }
         }

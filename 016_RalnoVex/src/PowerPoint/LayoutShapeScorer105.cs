@@ -4,6 +4,8 @@ using System.Windows.Forms;
 using DocumentFormat.OpenXml.Drawing;
 using DocumentFormat.OpenXml.Packaging;
 using DocumentFormat.OpenXml.Presentation;
+using Picture = DocumentFormat.OpenXml.Presentation.Picture;
+using Shape = DocumentFormat.OpenXml.Presentation.Shape;
 using System.IO;
 using DocumentFormat.OpenXml;
 

@@ -153,7 +153,7 @@ namespace RalnoVex.PowerPoint
 
                 img_id = bs.Level1ParagraphProperties.GetFirstChild<PictureBullet>().Blip.Embed.Value.ToString();
 
-                string imgStr = RalnoVex.pptfunc.getbase64FromStream1(sp, img_id);
+                string imgStr = RalnoVex.PowerPoint.pptfunc.getbase64FromStream1(sp, img_id);
 
                 if (jpg == "")
                 {

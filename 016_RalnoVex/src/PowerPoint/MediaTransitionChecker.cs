@@ -2,6 +2,7 @@ using System;
 using System.Linq;
 using DocumentFormat.OpenXml.Packaging;
 using DocumentFormat.OpenXml.Presentation;
+using Picture = DocumentFormat.OpenXml.Presentation.Picture;
 using DocumentFormat.OpenXml.Drawing;
 using DocumentFormat.OpenXml;
 using System.IO;

@@ -5,6 +5,7 @@ using System.IO;
 using DocumentFormat.OpenXml;
 using DocumentFormat.OpenXml.Drawing;
 using DocumentFormat.OpenXml.Presentation;
+using Picture = DocumentFormat.OpenXml.Presentation.Picture;
 
 /// <summary>
 /// 第301題檢查
@@ -52,7 +53,7 @@ namespace RalnoVex.PowerPoint
                 ObjIndex = target[8].Trim();
             }
 
-            var slidePart = RalnoVex.pptfunc.getSlidePart3(Stu_doc.PresentationPart, Convert.ToInt32(SlideIdx));
+            var slidePart = RalnoVex.PowerPoint.pptfunc.getSlidePart3(Stu_doc.PresentationPart, Convert.ToInt32(SlideIdx));
 
             if (slidePart == null)
             {

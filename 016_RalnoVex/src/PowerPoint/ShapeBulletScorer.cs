@@ -5,6 +5,7 @@ using System.Linq;
 using System.IO;
 using DocumentFormat.OpenXml.Presentation;
 using DocumentFormat.OpenXml.Drawing;
+using Shape = DocumentFormat.OpenXml.Presentation.Shape;
 
 /// <summary>
 /// 第205題檢查
@@ -53,7 +54,7 @@ namespace RalnoVex.PowerPoint
             {
                 ObjName = target[8].Trim();
             }
-            var slidePart = RalnoVex.pptfunc.getSlidePart3(Stu_doc.PresentationPart, Convert.ToInt32(SlideIdx));  //取得使用者的投影片
+            var slidePart = RalnoVex.PowerPoint.pptfunc.getSlidePart3(Stu_doc.PresentationPart, Convert.ToInt32(SlideIdx));  //取得使用者的投影片
             if (slidePart == null)
             {
                 log.WriteLine(lineNum + topic + ObjData + "." + PropertyName + "錯誤,因為找不到投影片");
@@ -105,7 +106,7 @@ namespace RalnoVex.PowerPoint
         {
             try
             {
-                Shape sh = RalnoVex.pptfunc.getShapeByName1(sp, ObjName);//指定shape的名稱
+                Shape sh = RalnoVex.PowerPoint.pptfunc.getShapeByName1(sp, ObjName);//指定shape的名稱
                 if (sh == null)
                 {
                     log.WriteLine(lineNum + topic + ObjData + "." + PropertyName + "錯誤,因為找不到圖片");

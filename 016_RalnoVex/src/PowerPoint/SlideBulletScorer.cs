@@ -6,6 +6,7 @@ using System.Text;
 using System.IO;
 using DocumentFormat.OpenXml.Presentation;
 using DocumentFormat.OpenXml.Drawing;
+using Shape = DocumentFormat.OpenXml.Presentation.Shape;
 
 /// <summary>
 /// 第204題檢查
@@ -49,7 +50,7 @@ namespace RalnoVex.PowerPoint
             PropertyName = target[6].Trim();
             ObjData = target[7].Trim();
 
-            var slidePart = RalnoVex.pptfunc.getSlidePart3(Stu_doc.PresentationPart, Convert.ToInt32(SlideIdx));
+            var slidePart = RalnoVex.PowerPoint.pptfunc.getSlidePart3(Stu_doc.PresentationPart, Convert.ToInt32(SlideIdx));
 
             if (ObjType.Trim().ToLower().StartsWith("body_pbullet"))
             {
@@ -67,7 +68,7 @@ namespace RalnoVex.PowerPoint
         {
             try
             {
-                List<Paragraph> paragraphs = RalnoVex.pptfunc.getShapeByName1(sp, "內容版面配置區").TextBody.Elements<Paragraph>().ToList();
+                List<Paragraph> paragraphs = RalnoVex.PowerPoint.pptfunc.getShapeByName1(sp, "內容版面配置區").TextBody.Elements<Paragraph>().ToList();
                 Paragraph par = null;
                 string target = "";
                 switch (ObjType.Trim().ToLower())
@@ -125,7 +126,7 @@ namespace RalnoVex.PowerPoint
             {
                 bool isCorrect = false;
 
-                Shape sh = RalnoVex.pptfunc.getShapeByName1(sp, "內容版面配置區");
+                Shape sh = RalnoVex.PowerPoint.pptfunc.getShapeByName1(sp, "內容版面配置區");
                 string img_id = "";
 
                 List<Paragraph> paragraphs = sh.TextBody.Elements<Paragraph>().ToList();

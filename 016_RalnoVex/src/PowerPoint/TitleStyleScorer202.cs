@@ -5,6 +5,7 @@ using System.Windows.Forms;
 using DocumentFormat.OpenXml.Drawing;
 using DocumentFormat.OpenXml.Packaging;
 using DocumentFormat.OpenXml.Presentation;
+using Shape = DocumentFormat.OpenXml.Presentation.Shape;
 using System.IO;
 using DocumentFormat.OpenXml;
 

@@ -4,6 +4,8 @@ using DocumentFormat.OpenXml.Packaging;
 using DocumentFormat.OpenXml.Spreadsheet;
 using System.IO;
 using DocumentFormat.OpenXml.Drawing.Spreadsheet;
+using ToMarker = DocumentFormat.OpenXml.Drawing.Spreadsheet.ToMarker;
+using FromMarker = DocumentFormat.OpenXml.Drawing.Spreadsheet.FromMarker;
 using DocumentFormat.OpenXml.Drawing.Charts;
 
 namespace RalnoVex.excel

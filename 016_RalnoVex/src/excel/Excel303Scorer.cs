@@ -11,6 +11,8 @@ using DocumentFormat.OpenXml.Packaging;
 using DocumentFormat.OpenXml.Spreadsheet;
 using DocumentFormat.OpenXml.Drawing.Charts;
 using DocumentFormat.OpenXml.Drawing.Spreadsheet;
+using ToMarker = DocumentFormat.OpenXml.Drawing.Spreadsheet.ToMarker;
+using FromMarker = DocumentFormat.OpenXml.Drawing.Spreadsheet.FromMarker;
 using Picture = DocumentFormat.OpenXml.Drawing.Spreadsheet.Picture;
 
 namespace RalnoVex.excel

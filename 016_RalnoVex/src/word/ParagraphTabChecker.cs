@@ -11,7 +11,6 @@ using DC = DocumentFormat.OpenXml.Drawing.Charts;
 using DDW = DocumentFormat.OpenXml.Drawing.Wordprocessing;
 using DGM = DocumentFormat.OpenXml.Office2010.Drawing.Diagram;
 using DOCX = DocumentFormat.OpenXml.Wordprocessing;
-using DPT = DocumentFormat.OpenXml.Office2013.Drawing.ChartProperties;
 using System.Windows.Forms;
 
 namespace RalnoVex.word

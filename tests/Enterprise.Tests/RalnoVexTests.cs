@@ -1,0 +1,147 @@
+using System;
+using System.Data;
+using System.IO;
+using System.Linq;
+using DocumentFormat.OpenXml.Packaging;
+using RalnoVex;
+using Xunit;
+using D = DocumentFormat.OpenXml.Drawing;
+using P = DocumentFormat.OpenXml.Presentation;
+using S = DocumentFormat.OpenXml.Spreadsheet;
+using W = DocumentFormat.OpenXml.Wordprocessing;
+
+namespace Enterprise.Tests
+{
+    public class RalnoVexTests
+    {
+        private static readonly string[] Service = { "RalnoVexProcessService.exe", "RalnoVex.dll", "rsa.dll", "DocumentFormat.OpenXml.dll" };
+
+        /// <summary>An answer key made through the encoder (mode 1) from plain records.</summary>
+        private static string Key(string dir, params string[] records)
+        {
+            string anw = Path.Combine(dir, "key.anw"), ans = Path.Combine(dir, "key.ans");
+            File.WriteAllLines(anw, new[] { "answer" }.Concat(records));
+            Assert.Equal(1, new BELVIFEN_rsa.anw(1, anw, ans, "office").exec_code);
+            return ans;
+        }
+
+        /// <summary>A workbook whose Sheet1 holds the texts in A1, B1, … as shared strings.</summary>
+        private static string Xlsx(string dir, params string[] texts)
+        {
+            string file = Path.Combine(dir, "EX.xlsx");
+            using (var doc = SpreadsheetDocument.Create(file, DocumentFormat.OpenXml.SpreadsheetDocumentType.Workbook))
+            {
+                WorkbookPart book = doc.AddWorkbookPart();
+                var row = new S.Row { RowIndex = 1 };
+                var strings = new S.SharedStringTable();
+                for (int i = 0; i < texts.Length; i++)
+                {
+                    strings.Append(new S.SharedStringItem(new S.Text(texts[i])));
+                    row.Append(new S.Cell { CellReference = (char)('A' + i) + "1", DataType = S.CellValues.SharedString, CellValue = new S.CellValue(i.ToString()) });
+                }
+                book.AddNewPart<SharedStringTablePart>().SharedStringTable = strings;
+                WorksheetPart sheet = book.AddNewPart<WorksheetPart>();
+                sheet.Worksheet = new S.Worksheet(new S.SheetData(row));
+                book.Workbook = new S.Workbook(new S.Sheets(new S.Sheet { Name = "Sheet1", SheetId = 1, Id = book.GetIdOfPart(sheet) }));
+            }
+            return file;
+        }
+
+        private static ExcelScore ScoreExcel(string id, params string[] records)
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "ralnovex_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            var steps = new DataTable();
+            steps.Columns.Add("id", typeof(int));
+            steps.Columns.Add("項目");
+            steps.Columns.Add("結果");
+            var excel = new ExcelScore { ScoreNum = id, SpreadsheetFile = Xlsx(dir, "Total 2019", "12.5"), AnsFile = Key(dir, records), AppPath = dir, msg_dt = steps };
+            excel.ExecScore();
+            return excel;
+        }
+
+        [Fact]
+        public void Start_ScoresWord_ARightRecordGetsItsPointsAWrongOneItsMessage()
+        {
+            string dir = ProgramRunner.CopyOutput(Service);
+            string docx = Path.Combine(dir, "WP.docx");
+            using (var doc = WordprocessingDocument.Create(docx, DocumentFormat.OpenXml.WordprocessingDocumentType.Document))
+                doc.AddMainDocumentPart().Document = new W.Document(new W.Body(new W.SectionProperties(
+                    new W.PageSize { Width = 16838, Height = 11906, Orient = W.PageOrientationValues.Landscape }, new W.PageMargin { Top = 1440 })));
+            string ans = Key(dir, "1|WP101|5|1|0|pagesetup|landscape|orientation", "2|WP101|3|1|0|pagesetup|720|topmargin");
+
+            Assert.Equal(0, ProgramRunner.Run(out string output, dir, "RalnoVexProcessService.exe", "Word", "101", docx, ans));
+
+            Assert.Contains("第WP101題:設定正確，得5分\r\n第WP101題:邊界設定錯誤\r\nscore 5 / 8", output);
+            Assert.Contains("topmargin錯誤，因為1440不等於720", File.ReadAllText(Path.Combine(dir, "wolog.log")));
+        }
+
+        [Fact]
+        public void Start_ScoresExcel_AndReportsAMissingCandidateFile()
+        {
+            string dir = ProgramRunner.CopyOutput(Service);
+            string ans = Key(dir, "1|EX103|5|1|0|Sheet1|A1|cell|textvalue|Total 2019");
+
+            Assert.Equal(0, ProgramRunner.Run(out string output, dir, "RalnoVexProcessService.exe", "Excel", "103", Xlsx(dir, "Total 2019"), ans));
+            Assert.Contains("第EX103題:設定正確，得5分\r\nscore 5 / 5", output);
+
+            Assert.Equal(1, ProgramRunner.Run(out output, dir, "RalnoVexProcessService.exe", "Excel", "103", Path.Combine(dir, "none.xlsx"), ans));
+            Assert.Contains("none.xlsx is not found", output);
+        }
+
+        [Fact]
+        public void Start_ScoresPowerPoint_ARightRecordGetsItsPointsAWrongOneItsMessage()
+        {
+            string dir = ProgramRunner.CopyOutput(Service);
+            string pptx = Path.Combine(dir, "PP.pptx");
+            using (var doc = PresentationDocument.Create(pptx, DocumentFormat.OpenXml.PresentationDocumentType.Presentation))
+            {
+                PresentationPart pres = doc.AddPresentationPart();
+                SlidePart slide = pres.AddNewPart<SlidePart>();
+                slide.Slide = new P.Slide(new P.CommonSlideData(new P.ShapeTree(new P.Shape(
+                    new P.TextBody(new D.BodyProperties(), new D.Paragraph(new D.Run(new D.Text("Hello"))))))));
+                pres.Presentation = new P.Presentation(new P.SlideIdList(new P.SlideId { Id = 256, RelationshipId = pres.GetIdOfPart(slide) }));
+            }
+            string ans = Key(dir, "1|PP103|5|1|0|slide_text|innertext|Hello", "2|PP103|2|1|0|slide_text|innertext|Bye");
+
+            Assert.Equal(0, ProgramRunner.Run(out string output, dir, "RalnoVexProcessService.exe", "PowerPoint", "103", pptx, ans));
+
+            Assert.Contains("第PP103題:設定正確，得5分\r\n第PP103題:投影片設定錯誤\r\nscore 5 / 7", output);
+        }
+
+        [Fact]
+        public void Scoring_CompareModes_1Equal_2ContainsAll_3WithinBuffer_4NotAll()
+        {
+            ExcelScore excel = ScoreExcel("103",
+                "1|EX103|1|1|0|Sheet1|A1|cell|textvalue|Total 2019", "2|EX103|1|1|0|Sheet1|A1|cell|textvalue|Total",
+                "3|EX103|1|2|0|Sheet1|A1|cell|textvalue|Total^2019", "4|EX103|1|2|0|Sheet1|A1|cell|textvalue|Total^2020",
+                "5|EX103|1|3|0|Sheet1|B1|cell|textvalue|12|1", "6|EX103|1|3|0|Sheet1|B1|cell|textvalue|10|1",
+                "7|EX103|1|4|0|Sheet1|A1|cell|textvalue|Sum^2019", "8|EX103|1|4|0|Sheet1|A1|cell|textvalue|Total^2019");
+
+            Assert.Equal(new[] { "設定正確，得1分", "儲存格內容錯誤", "設定正確，得2分", "儲存格內容錯誤", "設定正確，得3分", "儲存格內容錯誤", "設定正確，得4分", "儲存格內容錯誤", "" },
+                excel.OutputStr.Split(new[] { "\r\n" }, StringSplitOptions.None).Select(l => l.Replace("第EX103題:", "")));
+            Assert.Equal(8, excel.EScore);
+        }
+
+        [Fact]
+        public void Scoring_WeightZeroRecordsArePrerequisitesOfTheNextScoredOne()
+        {
+            ExcelScore excel = ScoreExcel("103",
+                "1|EX103|0|1|0|Sheet1|A1|cell|textvalue|Wrong", "2|EX103|5|1|0|Sheet1|A1|cell|textvalue|Total 2019",
+                "3|EX103|0|1|0|Sheet1|A1|cell|textvalue|Total 2019", "4|EX103|3|1|0|Sheet1|A1|cell|textvalue|Total 2019");
+
+            Assert.Equal(3, excel.Score);
+            Assert.Equal(8, excel.EScore);
+            Assert.Equal("第EX103題:儲存格內容錯誤\r\n第EX103題:設定正確，得3分\r\n", excel.OutputStr);
+        }
+
+        [Fact]
+        public void Scoring_AnUnknownQuestionIdScoresNothing()
+        {
+            ExcelScore excel = ScoreExcel("999", "1|EX999|5|1|0|Sheet1|A1|cell|textvalue|Total 2019");
+
+            Assert.Equal(0, excel.Score);
+            Assert.Equal(5, excel.EScore);
+        }
+    }
+}
