@@ -12,8 +12,36 @@ namespace Enterprise.Tests
             string dir = Path.Combine(Path.GetTempPath(), "run_" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(dir);
             foreach (string file in files)
+            {
+                Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(dir, file)));
                 File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, file), Path.Combine(dir, file));
+            }
             return dir;
+        }
+
+        /// <summary>Starts a server program (a stand-in) from the test's output folder; the caller kills it.</summary>
+        public static Process Start(string exe, params string[] args)
+        {
+            var info = new ProcessStartInfo("mono", "\"" + Path.Combine(AppDomain.CurrentDomain.BaseDirectory, exe) + "\"")
+            {
+                UseShellExecute = false,
+                RedirectStandardOutput = true,
+            };
+            foreach (string arg in args)
+                info.Arguments += " \"" + arg + "\"";
+            info.EnvironmentVariables["MONO_IOMAP"] = "all";
+            Process process = Process.Start(info);
+            process.StandardOutput.ReadLine(); // it says where it listens once it does
+            return process;
+        }
+
+        public static int FreePort()
+        {
+            var listener = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+            listener.Start();
+            int port = ((System.Net.IPEndPoint)listener.LocalEndpoint).Port;
+            listener.Stop();
+            return port;
         }
 
         public static int Run(string dir, string exe, params string[] args)
