@@ -234,8 +234,8 @@ namespace MideVik
         private static bool IsInsideFolder(string baseFolder, string path)
         {
             string sBase = Path.GetFullPath(baseFolder);
-            if (sBase.EndsWith(@"\") == false)
-                sBase = sBase + @"\";
+            if (sBase.EndsWith(Path.DirectorySeparatorChar.ToString()) == false)
+                sBase = sBase + Path.DirectorySeparatorChar;
             return Path.GetFullPath(path).StartsWith(sBase, StringComparison.OrdinalIgnoreCase);
         }
     }

@@ -35,7 +35,7 @@ namespace SydeRio.Services
         private static void CheckPathInFolder(string baseDir, string path)
         {
             string fullBase = System.IO.Path.GetFullPath(baseDir);
-            if (!fullBase.EndsWith(@"\")) fullBase += @"\";
+            if (!fullBase.EndsWith(System.IO.Path.DirectorySeparatorChar.ToString())) fullBase += System.IO.Path.DirectorySeparatorChar;
             string fullPath = System.IO.Path.GetFullPath(path);
             if (!fullPath.StartsWith(fullBase, StringComparison.OrdinalIgnoreCase))
             {
@@ -246,7 +246,7 @@ namespace SydeRio.Services
             string strReturn = ObraBex.Common.GetExamSetting("ExamMang", "DataFolder", @"C:\ExamMang.belvifen\DATA\");
             if (!strReturn.EndsWith(@"\")) strReturn += @"\";
 
-            return strReturn + "UPDATE\\" + "CSFEXAM.ini";
+            return strReturn + "UPDATE\\" + "BELVIFENExam.ini";
         }
 
         public static String GetSCRDATFile(string DIRADD)

@@ -131,7 +131,7 @@ namespace SydeRio.Services
         {
             string sLogFolder = Path.GetFullPath(sFilePath + @"UpdateLog\");
             string sLogFile = Path.GetFullPath(sLogFolder + DateTime.Now.ToString("yyyyMMdd") + "_" + sClientName);
-            if (!string.Equals(Path.GetDirectoryName(sLogFile), sLogFolder.TrimEnd('\\'), StringComparison.OrdinalIgnoreCase))
+            if (!string.Equals(Path.GetDirectoryName(sLogFile), sLogFolder.TrimEnd(Path.DirectorySeparatorChar), StringComparison.OrdinalIgnoreCase))
             {
                 throw new ArgumentException("Invalid client name.");
             }
