@@ -1,13 +1,7 @@
 namespace ObraBex.Model
 {
-    public class APANS
+    /// <summary>An answer of the marked-card (APANS) table: the same columns as SELANS.</summary>
+    public class APANS : SELANS
     {
-        public string EXAMPLCNO { get; set; }
-        public string EXAMNO { get; set; }
-        public string ID { get; set; }
-        public int EXAMID { get; set; }
-        public string TNO { get; set; }
-        public string ANSWER { get; set; }
-        public int SPENDTIME { get; set; }
     }
 }
