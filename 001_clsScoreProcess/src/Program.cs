@@ -20,7 +20,7 @@ namespace clsScoreProcess
                 var WorkList = myF.Sys_GetWorkList();
                 Console.WriteLine("Sys_GetWorkList().count = " + WorkList.Count.ToString());
 
-                myF.Sys_DoWork(WorkList[0]);
+                WorkList.ForEach(myF.Sys_DoWork);
 
 
             }

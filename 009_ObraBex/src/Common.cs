@@ -20,7 +20,7 @@ namespace ObraBex
         /// </summary>
         private static string DefaultSettingFile
         {
-            get { return AppDomain.CurrentDomain.BaseDirectory + "BELVIFENExam.ini"; }
+            get { return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BELVIFENExam.ini"); }
         }
 
         /// <summary>

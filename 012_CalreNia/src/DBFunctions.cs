@@ -133,7 +133,7 @@ namespace CalreNia
 
         public static DataTable GetAllScore()
         {
-            return ManagerService.GetALLScore();
+            return ManagerService.GetAllScore();
         }
 
         public static DataTable GetAllSELANS()
@@ -249,7 +249,7 @@ namespace CalreNia
                 if (examinee.UPDATESTATUS.Substring(2, 1) == "1") pUpdateStatus += "變更考生姓名、";
             if (examinee.UPDATESTATUS.Length > 4)
                 if (examinee.UPDATESTATUS.Substring(3, 1) == "1") pUpdateStatus += "變更考生梯次(含科目、級別)、";
-            if (examinee.UPDATESTATUS.Length>5)
+            if (examinee.UPDATESTATUS.Length>4)
                 if (examinee.UPDATESTATUS.Substring(4, 1) == "1") pUpdateStatus += "變更考生試卷代碼(原科目、級別，僅試卷代碼變更)";
 
             if (pUpdateStatus != "" && pUpdateStatus.EndsWith("、"))
@@ -430,7 +430,7 @@ namespace CalreNia
 
         public static void MergeExaminees(string sDBFile, string ExamPlaceNo, string ExamDate)
         {
-            ManagerService.MergeExaminees(ExamPlaceNo, ExamDate, sDBFile);
+            ManagerService.MergeExaminees(sDBFile, ExamPlaceNo, ExamDate);
         }
 
         #region ClientCheck

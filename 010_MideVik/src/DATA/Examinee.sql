@@ -16,3 +16,15 @@ CREATE TABLE Examinee (
 );
 CREATE TABLE ConfigData (ConfigKey TEXT, ConfigValue TEXT);
 CREATE TABLE log_ClientCheck (PCName TEXT, IPAddress TEXT, OSVersion TEXT, OfficeVersion TEXT, UseStatus BIT DEFAULT 0);
+-- The examinees' answers and scores, aggregated from the answer databases (ANS.sql) and merged from other hosts' Examinee.mdb.
+CREATE TABLE APANS (EXAMPLCNO TEXT, EXAMNO TEXT, ID TEXT, EXAMID INTEGER, TNO TEXT, ANSWER TEXT, SPENDTIME INTEGER);
+CREATE TABLE SELANS (EXAMPLCNO TEXT, EXAMNO TEXT, ID TEXT, EXAMID INTEGER, TNO TEXT, ANSWER TEXT, SPENDTIME INTEGER);
+CREATE TABLE OAANS (ExamplaceNo TEXT, ExamNo TEXT, ID TEXT, ExamID TEXT, Score TEXT, Status TEXT);
+CREATE TABLE SCORE (cardid TEXT, examno TEXT, examplaceno TEXT, serialno INTEGER, typeno TEXT, tno TEXT,
+  answer TEXT, ans TEXT, score DOUBLE, updatedt TEXT, updateid TEXT, errflag TEXT);
+-- Examinee changes made at the exam centre (ManagerService.UpdateExaminee; N_ columns hold the new values).
+CREATE TABLE ModifyLog (ID TEXT, Name TEXT, SubName TEXT, ExamNo TEXT, BgnTime TEXT, EndTime TEXT, CourseTime TEXT,
+  SkillTime TEXT, ExamPlaceNo TEXT, ClassRoomName TEXT, ExamPaperNo TEXT, SkillAutoScore BIT DEFAULT 0 NOT NULL, ISABSET TEXT,
+  N_ID TEXT, N_Name TEXT, N_SubName TEXT, N_ExamNo TEXT, N_BgnTime TEXT, N_EndTime TEXT, N_CourseTime TEXT, N_SkillTime TEXT,
+  N_ClassRoomName TEXT, N_ExamPaperNo TEXT, N_SkillAutoScore BIT DEFAULT 0 NOT NULL, N_ISABSET TEXT, ModifyTime DATETIME, UpdateStatus TEXT);
+CREATE TABLE log_OfflineScore (EXAMPLCNO TEXT, EXAMNO TEXT, ID TEXT, ScoreResult INTEGER, ScoreTime DATETIME, Message TEXT);
