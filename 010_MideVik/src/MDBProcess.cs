@@ -880,7 +880,7 @@ namespace MideVik
             return GetDataTable(mdbConn, SQLString);
         }
 
-        private static DataTable GetDataTable(OleDbConnection mdbConn, string strSQL, params object[] values)
+        internal static DataTable GetDataTable(OleDbConnection mdbConn, string strSQL, params object[] values)
         {
             OleDbCommand oCmd = new OleDbCommand();
             OleDbDataAdapter oDA = new OleDbDataAdapter();

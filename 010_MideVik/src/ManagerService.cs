@@ -260,7 +260,7 @@ namespace MideVik
         {
             using (OleDbConnection conn = CommonFunction.GetDbConnection())
             {
-                DataRow dr = GetDataTable(conn, "select MODEL, COURSENUM, SKILLNUM, COURSETIME, SKILLTIME, DIRADD from Examinee where [ID]=? and EXAMNO=?", ID, EXAMNO)
+                DataRow dr = MDBProcess.GetDataTable(conn, "select MODEL, COURSENUM, SKILLNUM, COURSETIME, SKILLTIME, DIRADD from Examinee where [ID]=? and EXAMNO=?", ID, EXAMNO)
                     .Rows.Cast<DataRow>().FirstOrDefault();
                 if (dr == null)
                     throw new Exception("Examinee " + EXAMNO + " cannot be found.");
@@ -304,7 +304,7 @@ namespace MideVik
         {
             DataTable dt;
             using (OleDbConnection conn = CommonFunction.GetDbConnection())
-                dt = GetDataTable(conn, "select serialno, answer, ans, score from SCORE where cardid=? and examno=? and typeno=? order by serialno", ID, EXAMNO, TypeNo);
+                dt = MDBProcess.GetDataTable(conn, "select serialno, answer, ans, score from SCORE where cardid=? and examno=? and typeno=? order by serialno", ID, EXAMNO, TypeNo);
             string[,] ret = new string[dt.Rows.Count, 4];
             for (int j = 0; j < dt.Rows.Count; j++)
                 for (int k = 0; k < 4; k++)
@@ -355,7 +355,7 @@ namespace MideVik
         {
             using (OleDbConnection src = OpenExamineeDb(sDBFile))
             {
-                DataTable dt = GetDataTable(src, "select count(*) from Examinee where EXAMPLCNO<>? or EXAMDATE<>?", ExamPlaceNo, ExamDate);
+                DataTable dt = MDBProcess.GetDataTable(src, "select count(*) from Examinee where EXAMPLCNO<>? or EXAMDATE<>?", ExamPlaceNo, ExamDate);
                 if (Convert.ToInt32(dt.Rows[0][0]) > 0)
                     throw new Exception(sDBFile + " is not of exam place " + ExamPlaceNo + " on " + ExamDate + ".");
             }
@@ -417,19 +417,6 @@ namespace MideVik
                 foreach (object value in values)
                     oCmd.Parameters.AddWithValue("?", value ?? "");
                 return oCmd.ExecuteNonQuery();
-            }
-        }
-
-        private static DataTable GetDataTable(OleDbConnection conn, string sSQL, params object[] values)
-        {
-            using (OleDbCommand oCmd = new OleDbCommand(sSQL, conn))
-            using (OleDbDataAdapter oDA = new OleDbDataAdapter(oCmd))
-            {
-                foreach (object value in values)
-                    oCmd.Parameters.AddWithValue("?", value ?? "");
-                DataTable dt = new DataTable();
-                oDA.Fill(dt);
-                return dt;
             }
         }
     }
