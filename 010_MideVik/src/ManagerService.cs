@@ -60,14 +60,12 @@ namespace MideVik
 
         public static void SetLoginAvailable(bool bLoginAvailable)
         {
-            using (OleDbConnection conn = CommonFunction.GetDbConnection())
-                MDBProcess.SetLoginAvailable(conn, bLoginAvailable);
+            Open(conn => MDBProcess.SetLoginAvailable(conn, bLoginAvailable));
         }
 
         public static void CheckDBField()
         {
-            using (OleDbConnection conn = CommonFunction.GetDbConnection())
-                MDBProcess.CheckDBField(conn);
+            Open(MDBProcess.CheckDBField);
         }
 
         /// <summary>
@@ -221,14 +219,12 @@ namespace MideVik
 
         public static void ConvertTestData()
         {
-            using (OleDbConnection conn = CommonFunction.GetDbConnection())
-                MDBProcess.ConvertTestData(conn);
+            Open(MDBProcess.ConvertTestData);
         }
 
         public static void ConvertReleasedData()
         {
-            using (OleDbConnection conn = CommonFunction.GetDbConnection())
-                MDBProcess.ConvertReleasedData(conn);
+            Open(MDBProcess.ConvertReleasedData);
         }
 
         /// <summary>
@@ -314,38 +310,32 @@ namespace MideVik
 
         public static DataTable GetAllScore()
         {
-            using (OleDbConnection conn = CommonFunction.GetDbConnection())
-                return MDBProcess.GetAllScore(conn);
+            return Open(MDBProcess.GetAllScore);
         }
 
         public static DataTable GetAllSELANS()
         {
-            using (OleDbConnection conn = CommonFunction.GetDbConnection())
-                return MDBProcess.GetAllSELANS(conn);
+            return Open(MDBProcess.GetAllSELANS);
         }
 
         public static DataTable GetAllOAANS()
         {
-            using (OleDbConnection conn = CommonFunction.GetDbConnection())
-                return MDBProcess.GetAllOAANS(conn);
+            return Open(MDBProcess.GetAllOAANS);
         }
 
         public static DataTable GetAllAPANS()
         {
-            using (OleDbConnection conn = CommonFunction.GetDbConnection())
-                return MDBProcess.GetAllAPANS(conn);
+            return Open(MDBProcess.GetAllAPANS);
         }
 
         public static DataTable GetAllModifyLog()
         {
-            using (OleDbConnection conn = CommonFunction.GetDbConnection())
-                return MDBProcess.GetAllModifyLog(conn);
+            return Open(MDBProcess.GetAllModifyLog);
         }
 
         public static DataTable GetLogOfflineScore()
         {
-            using (OleDbConnection conn = CommonFunction.GetDbConnection())
-                return MDBProcess.GetLogOfflineScore(conn);
+            return Open(MDBProcess.GetLogOfflineScore);
         }
 
         /// <summary>
@@ -402,6 +392,21 @@ namespace MideVik
         private static IEnumerable<Examinee> List(object oFilter)
         {
             return oFilter as IEnumerable<Examinee> ?? new[] { (Examinee)oFilter };
+        }
+
+        /// <summary>
+        /// 開啟 Examinee.mdb 交由 MDBProcess 處理
+        /// </summary>
+        private static T Open<T>(Func<OleDbConnection, T> process)
+        {
+            using (OleDbConnection conn = CommonFunction.GetDbConnection())
+                return process(conn);
+        }
+
+        private static void Open(Action<OleDbConnection> process)
+        {
+            using (OleDbConnection conn = CommonFunction.GetDbConnection())
+                process(conn);
         }
 
         private static int Execute(string sSQL, params object[] values)
