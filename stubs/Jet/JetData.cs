@@ -93,7 +93,7 @@ namespace Jet
 
         protected override DbTransaction BeginDbTransaction(IsolationLevel isolationLevel)
         {
-            return new JetTransaction(this, _sqlite.BeginTransaction());
+            throw new NotSupportedException("Transactions are not used with Access databases here.");
         }
 
         protected override DbCommand CreateDbCommand()
@@ -192,23 +192,6 @@ namespace Jet
         public JetException(string message, Exception inner) : base(message, inner) { }
     }
 
-    public class JetTransaction : DbTransaction
-    {
-        private readonly JetConnection _connection;
-        internal readonly SqliteTransaction Sqlite;
-
-        internal JetTransaction(JetConnection connection, SqliteTransaction transaction)
-        {
-            _connection = connection;
-            Sqlite = transaction;
-        }
-
-        protected override DbConnection DbConnection { get { return _connection; } }
-        public override IsolationLevel IsolationLevel { get { return Sqlite.IsolationLevel; } }
-        public override void Commit() { Sqlite.Commit(); }
-        public override void Rollback() { Sqlite.Rollback(); }
-    }
-
     public class JetParameter : DbParameter
     {
         private object _value;
@@ -266,8 +249,6 @@ namespace Jet
             Add(parameter);
             return parameter;
         }
-
-        public new TParameter this[int index] { get { return (TParameter)base[index]; } }
     }
 
     public class JetCommand : DbCommand
@@ -344,7 +325,6 @@ namespace Jet
                 throw new InvalidOperationException("ExecuteNonQuery requires an open and available Connection.");
             int count;
             var cmd = new SqliteCommand(JetSql.Translate(CommandText, out count), connection.Sqlite);
-            if (DbTransaction is JetTransaction) cmd.Transaction = ((JetTransaction)DbTransaction).Sqlite;
             if (count > Parameters.Count)
                 throw new JetException("No value given for one or more required parameters.");
             for (int i = 0; i < count; i++)

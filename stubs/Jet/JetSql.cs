@@ -1,5 +1,5 @@
 // Stand-in for the Access database engine: the Jet SQL the project sends, translated to SQLite, and the
-// Jet functions it calls (Val, IsNull, Left, Right, Now) registered with SQLite. IIf and Trim are SQLite's own.
+// Jet functions it calls (Val, IsNull, Left, Now) registered with SQLite. IIf and Trim are SQLite's own.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -26,7 +26,7 @@ namespace Jet
             for (int i = 0; i < sql.Length; i++)
             {
                 char c = sql[i];
-                if (c == '\'' || c == '"' || c == '[' || c == '#')
+                if (c == '\'' || c == '[' || c == '#')
                 {
                     char close = c == '[' ? ']' : c;
                     int end = i + 1;
@@ -58,10 +58,6 @@ namespace Jet
                     text.Append("@p").Append(names[name]);
                     i = end - 1;
                 }
-                else if (c == '&')
-                {
-                    text.Append(" || ");
-                }
                 else
                 {
                     text.Append(c);
@@ -71,8 +67,7 @@ namespace Jet
             string s = text.ToString();
             s = Regex.Replace(s, @"\s+WITH\s+COMPRESSION\b", "", Options);
             s = Regex.Replace(s, @"\bCOUNTER\b", "INTEGER PRIMARY KEY AUTOINCREMENT", Options);
-            s = Regex.Replace(s, @"\bDISTINCTROW\b", "DISTINCT", Options);
-            s = Regex.Replace(s, @"\b(IsNull|Left|Right)\s*\(", "jet_$1(", Options);
+            s = Regex.Replace(s, @"\b(IsNull|Left)\s*\(", "jet_$1(", Options);
             s = Regex.Replace(s, @"^\s*SELECT\s+(?<columns>.*?)\s+INTO\s+(?<table>[^\s(]+)\s+(?<rest>FROM\b.*)$",
                 "CREATE TABLE ${table} AS SELECT ${columns} ${rest}", Options);
             s = MoveTopToLimit(s);
@@ -110,7 +105,6 @@ namespace Jet
             SqliteFunction.RegisterFunction(typeof(ValFunction));
             SqliteFunction.RegisterFunction(typeof(IsNullFunction));
             SqliteFunction.RegisterFunction(typeof(LeftFunction));
-            SqliteFunction.RegisterFunction(typeof(RightFunction));
             SqliteFunction.RegisterFunction(typeof(NowFunction));
         }
 
@@ -157,18 +151,6 @@ namespace Jet
                 if (IsNull(args[0])) return null;
                 string s = Convert.ToString(args[0], CultureInfo.InvariantCulture);
                 return s.Substring(0, Math.Min(s.Length, Convert.ToInt32(args[1])));
-            }
-        }
-
-        [SqliteFunction(Name = "jet_right", Arguments = 2, FuncType = FunctionType.Scalar)]
-        private class RightFunction : SqliteFunction
-        {
-            public override object Invoke(object[] args)
-            {
-                if (IsNull(args[0])) return null;
-                string s = Convert.ToString(args[0], CultureInfo.InvariantCulture);
-                int n = Math.Min(s.Length, Convert.ToInt32(args[1]));
-                return s.Substring(s.Length - n);
             }
         }
 

@@ -19,7 +19,7 @@ CREATE TABLE log_ClientCheck (PCName TEXT, IPAddress TEXT, OSVersion TEXT, Offic
 -- The examinees' answers and scores, aggregated from the answer databases (ANS.sql) and merged from other hosts' Examinee.mdb.
 CREATE TABLE APANS (EXAMPLCNO TEXT, EXAMNO TEXT, ID TEXT, EXAMID INTEGER, TNO TEXT, ANSWER TEXT, SPENDTIME INTEGER);
 CREATE TABLE SELANS (EXAMPLCNO TEXT, EXAMNO TEXT, ID TEXT, EXAMID INTEGER, TNO TEXT, ANSWER TEXT, SPENDTIME INTEGER);
-CREATE TABLE OAANS (ExamplaceNo TEXT, ExamNo TEXT, ID TEXT, ExamID TEXT, Score TEXT, Status TEXT);
+CREATE TABLE OAANS (ExamplaceNo TEXT, ExamNo TEXT, ID TEXT, ExamID INTEGER, Score DOUBLE, Status TEXT);
 CREATE TABLE SCORE (cardid TEXT, examno TEXT, examplaceno TEXT, serialno INTEGER, typeno TEXT, tno TEXT,
   answer TEXT, ans TEXT, score DOUBLE, updatedt TEXT, updateid TEXT, errflag TEXT);
 -- Examinee changes made at the exam centre (ManagerService.UpdateExaminee; N_ columns hold the new values).
