@@ -6,10 +6,11 @@ using System.Text;
 using System.Linq;
 using System.Security.Cryptography;
 using Newtonsoft.Json.Linq;
+using DORVELIXScore;
 
 namespace AlroNo
 {
-    class clsScore
+    public class clsScore
     {
         private VelneTro.LOG _Log;
         public string sTNO { get; set; }
@@ -1062,6 +1063,7 @@ namespace AlroNo
                         {
                             if (_thisCheckSet.listscorekey.Where(x => x.bPass == false).FirstOrDefault() == null)
                             {
+                                bThisRuleOK = true;
                                 // ScoreItem是有可能為0個的
                                 foreach (Model.clsScoreItem _thisScoreItem in _thisCheckSet.listscoreitem)
                                 {

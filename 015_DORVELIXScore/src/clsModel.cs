@@ -4,7 +4,7 @@ using SevenZip;
 
 namespace DORVELIXScore
 {
-    class clsModel
+    public class clsModel
     {
         public static void DeleteFolder(string sFolderPath)
         {
@@ -42,6 +42,11 @@ namespace DORVELIXScore
 
             oProcess.WaitForExit();
             oProcess.Close();
+        }
+        public static string ExtractFile(string sFile, string sTarget, string s7zDllPath)
+        {
+            SevenZipExtractor.SetLibraryPath(s7zDllPath);
+            return ExtractFile(sFile, sTarget);
         }
         public static string ExtractFile(string sFile, string sTarget)
         {

@@ -12,6 +12,11 @@ namespace SevenZip
 
         public bool PreserveDirectoryStructure { get; set; } = true;
 
+        /// <summary>Names the 7-zip library (7z.dll) the real extractor loads; zip archives need none here.</summary>
+        public static void SetLibraryPath(string libraryPath)
+        {
+        }
+
         public SevenZipExtractor(string archiveFullName)
         {
             _archive = ZipFile.OpenRead(archiveFullName);
