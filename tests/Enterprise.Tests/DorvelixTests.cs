@@ -7,7 +7,9 @@ using Xunit;
 
 namespace Enterprise.Tests
 {
-    /// <summary>DORVELIX scoring LibreOffice answers through ILOScore in N and Y mode (L1).</summary>
+    /// <summary>DORVELIX scoring LibreOffice answers through ILOScore in N and Y mode (L1). Y mode writes into the
+    /// Temp/ans.mdb that QuavaLio's tests copy as the program's empty database: not at the same time, and taken out again.</summary>
+    [Collection("Temp/ans.mdb")]
     public class DorvelixTests
     {
         private const string Table = "{urn:oasis:names:tc:opendocument:xmlns:table:1.0}";
@@ -79,6 +81,7 @@ namespace Enterprise.Tests
         public void TypeY_ScalesAnOdsScoreToTheExamsPointsIntoT3OAScoreAndOAANS()
         {
             string id = Guid.NewGuid().ToString("N").Substring(0, 10);
+            DataTable oaans;
             ILOScore lo = Setup(new clsTypeY { sID = id, sAPName = "Calc", sFileNo = "2", sExamPlaceNo = "P1", sExamNo = "E1", mScoreFromExam = 20 },
                 ".ods", f => Odf(f, "application/vnd.oasis.opendocument.spreadsheet",
                     "<office:spreadsheet><table:table table:name=\"Sheet1\"><table:table-row>" +
@@ -91,11 +94,21 @@ namespace Enterprise.Tests
                 "[ScoreSectionName]", "score=4", "[CheckSetName]", "filename=content.xml", "[scorekey]",
                 "[body/spreadsheet/table]", Table + "name=Totals", "[CheckSetEnd]", "[ScoreSectionEnd]");
 
-            Run(lo);
+            string log = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "T3OAScore.log");
+            File.Delete(log);
+            try
+            {
+                Run(lo);
+            }
+            finally
+            {
+                oaans = Query("Temp/ans.mdb", "select * from OAANS where ID = '" + id + "'");
+                Query("Temp/ans.mdb", "delete from OAANS where ID = '" + id + "'");
+            }
 
             Assert.Contains("第2題:ScoreSectionName 得0分\n本題原始配分:10，實得總分為6，經配分調整後實得總分為12",
-                File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "T3OAScore.log")).Replace("\r", ""));
-            DataRow row = Query("Temp/ans.mdb", "select * from OAANS where ID = '" + id + "'").Rows[0];
+                File.ReadAllText(log).Replace("\r", ""));
+            DataRow row = oaans.Rows[0];
             Assert.Equal(new object[] { "P1", "E1", 2L, 12.0, "Y" }, new[] { row["ExamplaceNo"], row["ExamNo"], row["ExamID"], row["Score"], row["Status"] });
         }
 

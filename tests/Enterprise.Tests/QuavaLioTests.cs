@@ -11,6 +11,7 @@ using Xunit;
 namespace Enterprise.Tests
 {
     /// <summary>QuavaLio loading the CSFPython3 plug-in, which asks the scoring web service (P5).</summary>
+    [Collection("Temp/ans.mdb")]
     public class QuavaLioTests
     {
         private static readonly string[] Program = { "QuavaLio.exe", "CSFPython3.dll", "VelneTro.dll", "Jet.dll", "Temp/ans.mdb" };
