@@ -36,14 +36,11 @@ namespace DORVELIXScore
             return sTarget;
         }
 
-        /// <summary>Scores one extracted answer against one key; a missing answer scores none of the key's sections.</summary>
+        /// <summary>Scores one extracted answer against one key; the sections add up over the calls of a run.</summary>
         public void ExScore(string sExtractFolder, string sANWFile, string sSTDDir, string sANSDir)
         {
             var objScore = new AlroNo.clsScore(bLOG ? new VelneTro.LOG() : null);
-            if (Directory.Exists(sExtractFolder))
-                _listScoreSection.AddRange(objScore.ExScore(sExtractFolder, sANWFile));
-            else
-                _listScoreSection.AddRange(objScore.InitScoreSections(sANWFile));
+            _listScoreSection.AddRange(objScore.ExScore(sExtractFolder, sANWFile));
         }
 
         /// <summary>A section counts when its rules hold and each check set is met (or passed by a rule).</summary>
