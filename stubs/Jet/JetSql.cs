@@ -75,7 +75,7 @@ namespace Jet
         }
 
         /// <summary>SELECT [DISTINCT] TOP n … becomes SELECT [DISTINCT] … LIMIT n, at the end of that SELECT's parentheses.</summary>
-        private static string MoveTopToLimit(string s)
+        public static string MoveTopToLimit(string s)
         {
             Match top;
             while ((top = Regex.Match(s, @"\bSELECT\s+(DISTINCT\s+)?TOP\s+(\d+)\s+", Options)).Success)
@@ -94,7 +94,7 @@ namespace Jet
     }
 
     /// <summary>The Jet functions the project's SQL calls, for SQLite.</summary>
-    internal static class JetFunctions
+    public static class JetFunctions
     {
         private static bool _registered;
 
