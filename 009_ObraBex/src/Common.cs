@@ -171,13 +171,19 @@ namespace ObraBex
         }
 
         /// <summary>
-        /// 下載檔案
+        /// 下載檔案；下載不到時不留檔案 (呼叫端以檔案是否存在判斷)
         /// </summary>
         public static void DownloadFile(string sUrl, string sLocalFile)
         {
             using (var client = new WebClient())
             {
-                client.DownloadFile(sUrl, sLocalFile);
+                try
+                {
+                    client.DownloadFile(sUrl, sLocalFile);
+                }
+                catch (WebException)
+                {
+                }
             }
         }
 
