@@ -100,7 +100,7 @@ namespace VelneTro
         }
         else
         {
-          smtp.UseDefaultCredentials = true;
+          smtp.Credentials = CredentialCache.DefaultNetworkCredentials; // what UseDefaultCredentials = true sets; Mono does not implement that setter
         };
 
         message.From = new MailAddress(_MailFromAddr, _MailFrom, Encoding.Default);
