@@ -171,19 +171,13 @@ namespace ObraBex
         }
 
         /// <summary>
-        /// 下載檔案；下載不到時不留檔案 (呼叫端以檔案是否存在判斷)
+        /// 下載檔案
         /// </summary>
         public static void DownloadFile(string sUrl, string sLocalFile)
         {
             using (var client = new WebClient())
             {
-                try
-                {
-                    client.DownloadFile(sUrl, sLocalFile);
-                }
-                catch (WebException)
-                {
-                }
+                client.DownloadFile(sUrl, sLocalFile);
             }
         }
 

@@ -1,7 +1,7 @@
 using System;
 using System.Data;
 using System.IO;
-using System.Threading.Tasks;
+using System.Threading;
 using CalreNia;
 using NPOI.XSSF.UserModel;
 using ObraBex.Model;
@@ -90,9 +90,10 @@ namespace Enterprise.Tests
             db.sConnectionString = _conn;
             db.SetConnection();
             int rows;
-            Task later = Task.Run(async () => { await Task.Delay(300); Sql("create table Later (X int)"); });
+            var later = new Thread(() => { Thread.Sleep(300); Sql("create table Later (X int)"); });
+            later.Start();
             db.ExecSQL("insert into Later values (1)", out rows); // fails, waits a second, tries again
-            later.Wait();
+            later.Join();
             Assert.Equal(1, rows);
             Assert.StartsWith("x ExecSQL：[ insert into Later values (1)  ] ", db.sLastError);
 

@@ -26,7 +26,7 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void ClientCheckLog_IsFetchedFromTheExamPC_AndAnUnreachableLogIsNoConnection()
+        public void ClientCheckLog_IsFetchedFromTheExamPC_AndAnUnreachableLogReachesTheCaller()
         {
             string pc = NewFolder(), scr = NewFolder() + "/";
             File.WriteAllText(Path.Combine(pc, DateTime.Now.ToString("yyyyMMdd") + "_PC01_Environ.log"), "Windows 10\r\nOffice 2016\r\n");
@@ -48,7 +48,7 @@ namespace Enterprise.Tests
             try
             {
                 Assert.True(CheckFunctions.GetClientConnection(scr, "PC01", "127.0.0.1", port.ToString()));
-                Assert.False(CheckFunctions.GetClientConnection(scr, "PC02", "127.0.0.1", port.ToString()));
+                Assert.Contains("404", Assert.ThrowsAny<WebException>(() => CheckFunctions.GetClientConnection(scr, "PC02", "127.0.0.1", port.ToString())).Message);
                 string log = CheckFunctions.GetClientCheckLog(scr, "PC01", "127.0.0.1", port.ToString());
                 Assert.Equal("Windows 10\r\nOffice 2016\r\n", File.ReadAllText(log));
                 Assert.Equal(new[] { "PC01_127.0.0.1.log" }, Array.ConvertAll(Directory.GetFiles(scr + "ConnecTest"), Path.GetFileName));
