@@ -97,5 +97,20 @@ namespace Enterprise.Tests
             DBFunctions.ProcessExamPaperCSV(csv, false);
             Assert.Equal("1,Word\r\n2,Excel\r\n", File.ReadAllText(csv));
         }
+
+        [Fact]
+        public void ClientCheckLog_IsWrittenAgainForTheSamePC_ListedAndCleared()
+        {
+            string log = Path.Combine(Path.GetDirectoryName(_db), "PC01_127.0.0.1.log");
+            File.WriteAllText(log, "Windows 7\r\n");
+            CheckFunctions.WritelogClientCheck(log, "PC01", "127.0.0.1");
+            File.WriteAllText(log, "Windows 10\r\nOffice 2016\r\nOffice 2019\r\n");
+            CheckFunctions.WritelogClientCheck(log, "PC01", "127.0.0.1");
+            ClientCheck pc = DBFunctions.GetClientCheck().Single();
+            Assert.Equal(new[] { "PC01", "Windows 10", "Office 2016" + Environment.NewLine + "Office 2019" }, new[] { pc.PCName, pc.OSVersion, pc.OfficeVersion });
+
+            CheckFunctions.ClearlogClientCheck("PC01", "127.0.0.1");
+            Assert.Empty(DBFunctions.GetClientCheck());
+        }
     }
 }
