@@ -14,7 +14,7 @@ namespace Enterprise.Tests
     [Collection("Temp/ans.mdb")]
     public class QuavaLioTests
     {
-        private static readonly string[] Program = { "QuavaLio.exe", "CSFPython3.dll", "VelneTro.dll", "Jet.dll", "Temp/ans.mdb" };
+        private static readonly string[] Program = { "QuavaLio.exe", "CSFPython3.dll", "VelneTro.dll", "Jet.dll", "SqlServer.dll", "Temp/ans.mdb" };
 
         private static string Args(string webPath, string personalId = "A123456789")
         {
