@@ -1,4 +1,4 @@
-using CSF.MultiLanguage;
+using BELVIFEN.MultiLanguage;
 using System;
 using System.IO;
 

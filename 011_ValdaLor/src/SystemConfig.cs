@@ -35,7 +35,7 @@ namespace ValdaLor
         public SystemConfig()
         {
             sLogPath = AppDomain.CurrentDomain.BaseDirectory + @"\ValdaLor_Log\";
-            string sCipherText = File.ReadAllText(AppDomain.CurrentDomain.BaseDirectory + "CSFexam.ini", Encoding.ASCII);
+            string sCipherText = File.ReadAllText(AppDomain.CurrentDomain.BaseDirectory + "BELVIFENExam.ini", Encoding.ASCII);
             string sTempFile = Path.GetTempFileName();
             File.WriteAllText(sTempFile, ObraBex.Common.StringDecrypt(sCipherText), Encoding.ASCII);
             sUILanguage = ObraBex.Common.GetExamSetting("Initialize", "UILanguage", "zh-tw", sTempFile);

@@ -149,7 +149,7 @@ namespace ValdaLor
         private void LoadSetting()
         {
             // Read BELVIFENExam.ini
-            var txtConfigFile = File.ReadAllText(AppDomain.CurrentDomain.BaseDirectory + "CSFexam.ini", Encoding.ASCII); //(無BOM)
+            var txtConfigFile = File.ReadAllText(AppDomain.CurrentDomain.BaseDirectory + "BELVIFENExam.ini", Encoding.ASCII); //(無BOM)
 
             // 2016/09/01 - Configration file encryptor
             var sTempFile = Path.GetTempFileName();
@@ -410,17 +410,17 @@ namespace ValdaLor
         {
             modSystem.myLog.WriteLog("Save BELVIFENExam.ini");
 
-            // 取得CSFExam.ini位置
-            var sConfigurationFilePath = AppDomain.CurrentDomain.BaseDirectory + "CSFexam.ini";
+            // 取得BELVIFENExam.ini位置
+            var sConfigurationFilePath = AppDomain.CurrentDomain.BaseDirectory + "BELVIFENExam.ini";
 
-            // 讀取CSFExam.ini內容
+            // 讀取BELVIFENExam.ini內容
             var txtConfigFile = File.ReadAllText(sConfigurationFilePath, Encoding.ASCII); // (無BOM)
 
             // 2016/09/01 - Configration file encryptor
             var sTempFile = Path.GetTempFileName();
             File.WriteAllText(sTempFile, Common.StringDecrypt(txtConfigFile), Encoding.ASCII); // (無BOM)
 
-            // 存入CSFExam.ini相關設定
+            // 存入BELVIFENExam.ini相關設定
             Common.SetExamSetting("Initialize", "UILanguage", myConfig.UILanguage, sTempFile);
             Common.SetExamSetting("ExamMang", "DataFolder", myConfig.DataPath, sTempFile);
             Common.SetExamSetting("ExamMang", "SCRCenterFolder", myConfig.SCRCenterPath, sTempFile);
@@ -480,7 +480,7 @@ namespace ValdaLor
                 }
             }
 
-            // 寫入CSFExam.ini
+            // 寫入BELVIFENExam.ini
             // 2016/09/01 - Configration file encryptor
             txtConfigFile = File.ReadAllText(sTempFile, Encoding.ASCII); // (無BOM)
             File.WriteAllText(sConfigurationFilePath, Common.StringEncrypt(txtConfigFile), Encoding.ASCII); // (無BOM)
@@ -897,7 +897,7 @@ namespace ValdaLor
                 // 取的暫存的Config
                 var myConfig = SaveTempSetting();
 
-                // 5/19/2016, 儲存CSFExam.ini設定
+                // 5/19/2016, 儲存BELVIFENExam.ini設定
                 await Task.Run(new Action(() =>
                 {
                     SaveSetting(myConfig);
