@@ -15,19 +15,25 @@ namespace ValdaLor
         {
             Application.EnableVisualStyles();
             Application.SetCompatibleTextRenderingDefault(false);
-
-            modSystem.myLog = new VelneTro.LOG();
-            modSystem.myConfig = new SystemConfig();
-            modSystem.myResource = new SystemResource(modSystem.myConfig.sUILanguage);
-            modSystem.myLog.WriteLog("ValdaLor " + modSystem.myConfig.sVersionNo + " start");
-
-            modSystem.examWorkers = DBFunctions.GetExamWorkers().ToList();
+            Init();
             using (frmLogin login = new frmLogin())
             {
                 if (login.ShowDialog() != DialogResult.OK)
                     return;
             }
             Application.Run(new frmMain());
+        }
+
+        /// <summary>
+        /// 記錄檔、設定檔(BELVIFENExam.ini)、語系資源及考試員清單
+        /// </summary>
+        static void Init()
+        {
+            modSystem.myLog = new VelneTro.LOG();
+            modSystem.myConfig = new SystemConfig();
+            modSystem.myResource = new SystemResource(modSystem.myConfig.sUILanguage);
+            modSystem.myLog.WriteLog("ValdaLor " + modSystem.myConfig.sVersionNo + " start");
+            modSystem.examWorkers = DBFunctions.GetExamWorkers().ToList();
         }
     }
 }

@@ -318,7 +318,7 @@ namespace ValdaLor
                     {
                         sUpdateStatus += "1";
                     }
-                    if (cmbExamNo.Text == (string)cmbExamNo.Tag || cmbSubject.Text == (string)cmbSubject.Tag)
+                    if (cmbExamNo.Text == (string)cmbExamNo.Tag && cmbSubject.Text == (string)cmbSubject.Tag)
                     {
                         sUpdateStatus += "0";
                     }

@@ -14,6 +14,7 @@ namespace Enterprise.Tests
     /// MideVik.ManagerService through CalreNia.DBFunctions, as ValdaLor's screens call it: each test gets its own Examinee.mdb,
     /// named by the settings ini beside the tests.
     /// </summary>
+    [Collection("Settings ini")]
     public class ManagerServiceTests
     {
         private readonly string _db;
