@@ -60,7 +60,12 @@ namespace Enterprise.Tests
             ValdaLor.GetType("ValdaLor.modSystem").GetField("UserInfo").SetValue(null, null);
         }
 
-        public void Dispose() { _closer.Dispose(); }
+        public void Dispose()
+        {
+            _closer.Dispose();
+            foreach (Form form in Application.OpenForms.Cast<Form>().ToList())
+                form.Dispose();
+        }
 
         private static string Enc(string s) { return ExamServiceHost.Enc(s); }
 
