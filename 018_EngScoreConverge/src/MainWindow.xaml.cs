@@ -270,7 +270,7 @@ namespace Eng_Score_Converge
                         if ((dr["Score3"] == DBNull.Value || dr["Score3"].ToString().Equals("缺") || dr["Errratio3"] == DBNull.Value))
                         {
                             if (dr["Score1"] != DBNull.Value || dr["Score2"] != DBNull.Value) 
-                                throw new Exception("第" + cnt + "筆：測驗一或測驗二有成績，覆核成績卻沒有成績或為「缺」，請檢查您的excel檔！");
+                                throw new Exception("第" + (cnt + 1) + "筆：測驗一或測驗二有成績，覆核成績卻沒有成績或為「缺」，請檢查您的excel檔！");
                             else
                             {
                                 absent++;
@@ -284,8 +284,8 @@ namespace Eng_Score_Converge
                             dr["IsAbset"] = false;
                         }
                         else 
-                        {
                             dr["IsAbset"] = true;
+                        {
                             pName = dr["Apno"].ToString();
                             switch (pName)
                             {
@@ -293,22 +293,22 @@ namespace Eng_Score_Converge
                                     dr["Examname"] = "ENG";
                                     dr["Apno"] = "004";
                                     subjNo = "004";
-                                    CheckScoreIsPass(dr, "ENG", Convert.ToDouble(dr["Score3"]), Convert.ToDouble(dr["Errratio3"])); break;
+                                    if (absent == 0) CheckScoreIsPass(dr, "ENG", Convert.ToDouble(dr["Score3"]), Convert.ToDouble(dr["Errratio3"])); break;
                                 case "CHN":
                                     dr["Examname"] = "CHN";
                                     dr["Apno"] = "002";
                                     subjNo = "002";
-                                    CheckScoreIsPass(dr, "CHN", Convert.ToDouble(dr["Score3"]), Convert.ToDouble(dr["Errratio3"])); break;
+                                    if (absent == 0) CheckScoreIsPass(dr, "CHN", Convert.ToDouble(dr["Score3"]), Convert.ToDouble(dr["Errratio3"])); break;
                                 case "JPN":
                                     dr["Examname"] = "JPN";
                                     dr["Apno"] = "082";
                                     subjNo = "082";
-                                    CheckScoreIsPass(dr, "JPN", Convert.ToDouble(dr["Score3"]), Convert.ToDouble(dr["Errratio3"])); break;
+                                    if (absent == 0) CheckScoreIsPass(dr, "JPN", Convert.ToDouble(dr["Score3"]), Convert.ToDouble(dr["Errratio3"])); break;
                                 case "NUM":
                                     dr["Examname"] = "NUM";
                                     dr["Apno"] = "005";
                                     subjNo = "005";
-                                    CheckScoreIsPass(dr, "NUM", Convert.ToDouble(dr["Score3"]), Convert.ToDouble(dr["Errratio3"])); break;
+                                    if (absent == 0) CheckScoreIsPass(dr, "NUM", Convert.ToDouble(dr["Score3"]), Convert.ToDouble(dr["Errratio3"])); break;
                                 default: throw new Exception("您選擇的梯次非輸入類考試成績，請確認！");
                             }
                         }
@@ -316,7 +316,7 @@ namespace Eng_Score_Converge
                         dr["DtExamdate"] = examDate;
                         if (dr["Personid"] == DBNull.Value)
                         {
-                            throw new Exception("第" + cnt + "筆資料沒有「身分證統一編號」，請檢查您的excel檔！");
+                            throw new Exception("第" + (cnt + 1) + "筆資料沒有「身分證統一編號」，請檢查您的excel檔！");
                         }
                         dr["Updateip"] = localip;
                         dr["Insertuser"] = userid;
