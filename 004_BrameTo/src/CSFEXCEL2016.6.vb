@@ -370,7 +370,7 @@ Partial Public Class CSFEXCEL2016
                                     End Select
 
                                 Case "chart_text_shape"
-                                    Dim xlsChartObj, xlsShape_n As Integer, tmpShapeObj
+                                    Dim xlsChartObj As Object, xlsShape_n As Integer, tmpShapeObj
                                     xlsChartObj = _ex.Workbooks.Item(xlsFile).Sheets.Item(sheetName).ChartObjects.Item(Convert.ToInt32(cellAdd))
                                     ' The first chart shape whose text equals _StrScore(9) is
                                     ' used, checking shapes in collection order.
