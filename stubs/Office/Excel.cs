@@ -48,14 +48,14 @@ namespace Microsoft.Office.Interop.Excel
             object Editable = null, object Notify = null, object Converter = null, object AddToMru = null, object Local = null, object CorruptLoad = null)
         {
             var wb = new Workbook(_app, Filename);
-            Add(wb);
+            base.Add(wb);
             return wb;
         }
 
         public Workbook Add(object Template = null)
         {
             var wb = new Workbook(_app, null);
-            Add(wb);
+            base.Add(wb);
             return wb;
         }
 

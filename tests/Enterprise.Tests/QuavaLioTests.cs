@@ -13,7 +13,7 @@ namespace Enterprise.Tests
     /// <summary>QuavaLio loading the CSFPython3 plug-in, which asks the scoring web service (P5).</summary>
     public class QuavaLioTests
     {
-        private static readonly string[] Program = { "QuavaLio.exe", "CSFPython3.dll", "VelneTro.dll", "Jet.dll", "Temp/ans.mdb" };
+        private static readonly string[] Program = { "QuavaLio.exe", "CSFPython3.dll", "VelneTro.dll", "Jet.dll", "SqlServer.dll", "Temp/ans.mdb" };
 
         private static string Args(string webPath, string personalId = "A123456789")
         {
