@@ -181,7 +181,7 @@ Module Module1
     ''' <summary>
     ''' Progress window, recreated by DeCodeANSFile on every pass and disposed inside GetScore.
     ''' </summary>
-    Private pg As eProcess 'Microsoft.Office.Interop.Word.Application
+    Private pg As progress 'Microsoft.Office.Interop.Word.Application
     Dim strNum As String
     ''' <summary>
     ''' Command() returns the arguments after the program name as one string.
@@ -465,7 +465,7 @@ Module Module1
     ''' <remarks></remarks>
     Private Sub DeCodeANSFile(ByRef tmpARGs As ExamLibINFO)
         ' A new progress window for each pass; GetScore disposes it.
-        pg = New eProcess  '建立一个进度条对象
+        pg = New progress  '建立一个进度条对象
         If tmpARGs.IsMO = True Then
             Select Case tmpARGs.ExamType
                 Case "N"

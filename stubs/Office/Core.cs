@@ -87,6 +87,7 @@ namespace Microsoft.Office.Core
         }
 
         public void Add(T item) { Items.Add(item); }
+        internal void Append(T item) { Items.Add(item); }
         public void Remove(T item) { Items.Remove(item); }
         public IEnumerator GetEnumerator() { return Items.GetEnumerator(); }
     }

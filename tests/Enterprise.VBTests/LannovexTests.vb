@@ -1,0 +1,129 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports DocumentFormat.OpenXml
+Imports DocumentFormat.OpenXml.Packaging
+Imports A = DocumentFormat.OpenXml.Drawing
+Imports P = DocumentFormat.OpenXml.Presentation
+Imports W = DocumentFormat.OpenXml.Wordprocessing
+Imports X = DocumentFormat.OpenXml.Spreadsheet
+Imports Xunit
+
+''' <summary>LANNOVEX.exe (003) scoring Office 2016 answers through BrameTo (004) from its command line.</summary>
+Public Class LannovexTests
+    ''' <summary>A copy of the program's folder, with an answer folder (key, answer copy) and a student folder.</summary>
+    Private Class Job
+        Public ReadOnly Dir, AnsDir, StuDir As String
+
+        Public Sub New(ByVal ansFolder As String, ByVal stuFolder As String)
+            Dir = Path.Combine(Path.GetTempPath(), "lnx_" & Guid.NewGuid().ToString("N"))
+            For Each f As String In {"LANNOVEX.exe", "BrameTo.dll", "rsa.dll", "progress.dll", "Jet.dll", "Microsoft.Office.Interop.dll",
+                                     "DocumentFormat.OpenXml.dll", "txt_err.xml", "txt_data.xml", "item_exel.xml", "TQCscore.mdb", "Temp/ans.mdb"}
+                Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(Dir, f)))
+                File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, f), Path.Combine(Dir, f))
+            Next
+            AnsDir = Path.Combine(Dir, "ans", ansFolder)
+            StuDir = Path.Combine(Dir, "stu", stuFolder)
+            Directory.CreateDirectory(AnsDir)
+            Directory.CreateDirectory(StuDir)
+        End Sub
+
+        ''' <summary>The key encoded through rsa, and the answer file (in AnsDir) encoded through Module1.EnCoderFiles.</summary>
+        Public Sub Key(ByVal name As String, ByVal answerFile As String, ByVal ParamArray records() As String)
+            Dim anw As String = Path.Combine(Dir, name & ".anw")
+            File.WriteAllLines(anw, New String() {answerFile}.Concat(records))
+            Assert.Equal(1, New LANNOVEX_rsa.anw(1, anw, Path.Combine(AnsDir, name & ".ans"), "").exec_code)
+            ' The encoder ends with a message box; a timer on this thread closes it.
+            Using t As New Timer With {.Interval = 100}
+                AddHandler t.Tick, Sub()
+                                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                           f.Close()
+                                       Next
+                                   End Sub
+                t.Start()
+                LANNOVEX.Module1.EnCoderFiles("", Path.GetExtension(answerFile).Substring(1), AnsDir & "/", answerFile, AnsDir & "/", False)
+            End Using
+            File.Delete(Path.Combine(AnsDir, answerFile))
+        End Sub
+
+        ''' <summary>Runs LANNOVEX.exe with "mode|ID|name|subject|class|lib no|key folder|student folder|f8|f9|exam no" (\ paths).</summary>
+        Public Sub Run(ByVal mode As String, ByVal subject As String, ByVal f5 As String, ByVal f8 As String, ByVal f9 As String, Optional ByVal f10 As String = "")
+            Dim win As Func(Of String, String) = Function(p) p.Replace("/", "\")
+            Dim cmd As String = String.Join("|", mode, "A123456789", "Tester", subject, "C01", f5, win(AnsDir), win(StuDir) & "\", f8, f9, f10)
+            Dim info As New ProcessStartInfo("mono", """" & Path.Combine(Dir, "LANNOVEX.exe") & """ """ & cmd & """") With {.UseShellExecute = False, .WorkingDirectory = Dir}
+            info.EnvironmentVariables("MONO_IOMAP") = "all"
+            Using p As Process = Process.Start(info)
+                If Not p.WaitForExit(120000) Then
+                    p.Kill()
+                    Throw New TimeoutException("LANNOVEX.exe did not finish")
+                End If
+            End Using
+        End Sub
+
+        Public Function Rows(ByVal db As String, ByVal sql As String) As DataTable
+            Using cn As New Jet.JetConnection("Data Source=" & Path.Combine(Dir, db))
+                cn.Open()
+                Dim cmd = cn.CreateCommand()
+                cmd.CommandText = sql
+                Dim t As New DataTable
+                t.Load(cmd.ExecuteReader())
+                Return t
+            End Using
+        End Function
+    End Class
+
+    Private Shared Sub MakeXlsx(ByVal file As String, ByVal a1 As String, ByVal b2Formula As String)
+        Using doc = SpreadsheetDocument.Create(file, SpreadsheetDocumentType.Workbook)
+            Dim wb = doc.AddWorkbookPart()
+            wb.Workbook = New X.Workbook()
+            Dim ws = wb.AddNewPart(Of WorksheetPart)()
+            ws.Worksheet = New X.Worksheet(New X.SheetData(
+                New X.Row(New X.Cell With {.CellReference = "A1", .DataType = X.CellValues.InlineString, .InlineString = New X.InlineString(New X.Text(a1))}) With {.RowIndex = 1},
+                New X.Row(New X.Cell With {.CellReference = "B2", .CellFormula = New X.CellFormula(b2Formula), .CellValue = New X.CellValue("3")}) With {.RowIndex = 2}))
+            wb.Workbook.AppendChild(New X.Sheets(New X.Sheet With {.Name = "Sheet1", .SheetId = 1, .Id = wb.GetIdOfPart(ws)}))
+        End Using
+    End Sub
+
+    Private Shared Sub MakeDocx(ByVal file As String, ByVal bold As Boolean, ByVal halfPoints As String)
+        Using doc = WordprocessingDocument.Create(file, WordprocessingDocumentType.Document)
+            doc.AddMainDocumentPart().Document = New W.Document(New W.Body(New W.Paragraph(New W.Run(
+                New W.RunProperties(New W.Bold With {.Val = New OnOffValue(bold)}, New W.FontSize With {.Val = halfPoints}), New W.Text("Annual report")))))
+        End Using
+    End Sub
+
+    Private Shared Sub MakePptx(ByVal file As String, ByVal rotation As Integer, ByVal title As String)
+        Using doc = PresentationDocument.Create(file, PresentationDocumentType.Presentation)
+            Dim pres = doc.AddPresentationPart()
+            Dim slide = pres.AddNewPart(Of SlidePart)()
+            slide.Slide = New P.Slide(New P.CommonSlideData(New P.ShapeTree(
+                New P.NonVisualGroupShapeProperties(New P.NonVisualDrawingProperties With {.Id = 1, .Name = ""}, New P.NonVisualGroupShapeDrawingProperties(), New P.ApplicationNonVisualDrawingProperties()),
+                New P.GroupShapeProperties(),
+                New P.Shape(New P.NonVisualShapeProperties(New P.NonVisualDrawingProperties With {.Id = 2, .Name = "Title 1"}, New P.NonVisualShapeDrawingProperties(), New P.ApplicationNonVisualDrawingProperties()),
+                            New P.ShapeProperties(New A.Transform2D(New A.Offset With {.X = 0, .Y = 0}, New A.Extents With {.Cx = 914400, .Cy = 914400}) With {.Rotation = rotation * 60000}),
+                            New P.TextBody(New A.BodyProperties(), New A.Paragraph(New A.Run(New A.Text(title))))))))
+            pres.Presentation = New P.Presentation(New P.SlideIdList(New P.SlideId With {.Id = 256, .RelationshipId = pres.GetIdOfPart(slide)}))
+        End Using
+    End Sub
+
+    Private Shared Sub Sqlite(ByVal file As String, ByVal sql As String)
+        Using p As Process = Process.Start(New ProcessStartInfo("sqlite3", """" & file & """ """ & sql & """") With {.UseShellExecute = False})
+            p.WaitForExit()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Excel_N_RightAnswersEarnTheirPoints_WrongOnes0()
+        Dim job As New Job("EX101", "EX2016")
+        MakeXlsx(Path.Combine(job.AnsDir, "EXA01.xlsx"), "Total", "SUM(1,2)")
+        job.Key("EXA01", "EXA01.xlsx",
+                "1|1|3|1|1|Sheet1|A1|cell|Value",
+                "1|2|5|1|1|Sheet1|B2|cell|Formula")
+        MakeXlsx(Path.Combine(job.StuDir, "EXA01.xlsx"), "Total", "1+2")
+
+        job.Run("N", "EXCEL2016", "", "101", "ClassA")
+
+        Dim score As String = File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default)
+        Assert.Contains("本題原始配分:8，實得總分為3", score)
+        Dim row As DataRow = job.Rows("TQCscore.mdb", "SELECT * FROM STD_Score").Rows(0)
+        Assert.Equal({"EXCEL 2016", "101", "A123456789", "8", "3"}, {row("AP"), row("FileNum"), row("ID"), row("SourceScore"), row("FinalScore")}.Select(Function(v) Convert.ToString(v)))
+    End Sub
+End Class
