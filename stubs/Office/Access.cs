@@ -162,8 +162,14 @@ namespace Microsoft.Office.Interop.Access.Dao
             {
                 cmd.CommandText = sql;
                 foreach (var a in args) { var p = cmd.CreateParameter(); p.Value = a; cmd.Parameters.Add(p); }
+                // Filled by hand: DataTable.Load asks the reader for its schema, which SQLite cannot give for pragma functions.
                 var t = new DataTable();
-                using (var r = cmd.ExecuteReader()) t.Load(r);
+                using (var r = cmd.ExecuteReader())
+                {
+                    for (int i = 0; i < r.FieldCount; i++) t.Columns.Add(r.GetName(i), typeof(object));
+                    var values = new object[r.FieldCount];
+                    while (r.Read()) { r.GetValues(values); t.Rows.Add(values); }
+                }
                 return t;
             }
         }

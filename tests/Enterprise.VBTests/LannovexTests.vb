@@ -126,4 +126,54 @@ Public Class LannovexTests
         Dim row As DataRow = job.Rows("TQCscore.mdb", "SELECT * FROM STD_Score").Rows(0)
         Assert.Equal({"EXCEL 2016", "101", "A123456789", "8", "3"}, {row("AP"), row("FileNum"), row("ID"), row("SourceScore"), row("FinalScore")}.Select(Function(v) Convert.ToString(v)))
     End Sub
+
+    <Fact>
+    Public Sub Word_Y_ScalesThePointsToTheExamTotalRoundingHalfUp()
+        Dim job As New Job("WP101", "WP2016")
+        MakeDocx(Path.Combine(job.AnsDir, "WPA01.docx"), True, "28")
+        job.Key("WPA01", "WPA01.docx",
+                "1|1|1|1|WPA01.docx|字型|1|Bold",
+                "1|2|1|1|WPA01.docx|字型|1|Size")
+        MakeDocx(Path.Combine(job.StuDir, "WPA01.docx"), True, "24")
+
+        job.Run("Y", "WORD2016", "101", "75", "1234567", "110000001")
+
+        ' 1 of 2 points, scaled to 75: 37.5 rounds to 38.
+        Dim log As String = File.ReadAllText(Path.Combine(job.Dir, "T3OAScore.Log"), System.Text.Encoding.Default)
+        Assert.Contains("本題原始配分:2，實得總分為1，經配分調整後實得總分為38", log)
+        Dim row As DataRow = job.Rows("Temp/ans.mdb", "SELECT * FROM OAANS").Rows(0)
+        Assert.Equal({"1234567", "110000001", "A123456789", "101", "38", "Y"}, {row("ExamplaceNo"), row("ExamNo"), row("ID"), row("ExamID"), row("Score"), row("Status")}.Select(Function(v) Convert.ToString(v)))
+    End Sub
+
+    <Fact>
+    Public Sub PowerPoint_N_AZeroPointRecordIsAPrerequisiteOfTheNextScoredOne()
+        Dim job As New Job("PP101", "PP2016")
+        MakePptx(Path.Combine(job.AnsDir, "PPA01.pptx"), 45, "Sales")
+        job.Key("PPA01", "PPA01.pptx",
+                "1|1|0|1|1|文字方塊|Sales|Rotation",
+                "1|2|4|1|1|文字方塊|Sales|Name",
+                "1|3|2|1|1|文字方塊|Sales|Name")
+        MakePptx(Path.Combine(job.StuDir, "PPA01.pptx"), 0, "Sales")
+
+        job.Run("N", "POWERPOINT2016", "", "101", "ClassA")
+
+        ' Record 2 is right but follows the failed 0-point record 1; record 3 follows a scored record.
+        Dim score As String = File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default)
+        Assert.Contains("本題原始配分:6，實得總分為2", score)
+    End Sub
+
+    <Fact>
+    Public Sub Access_N_ComparesTheFieldsOfTheDatabases()
+        Dim job As New Job("AC101", "AC2016")
+        Sqlite(Path.Combine(job.AnsDir, "ACA01.accdb"), "CREATE TABLE Score (ID INTEGER PRIMARY KEY, Grade TEXT(10), Total DOUBLE);")
+        job.Key("ACA01", "ACA01.accdb",
+                "1|1|3|1|1|Score|field|Grade|Size",
+                "1|2|2|1|1|Score|field|Total|Type")
+        Sqlite(Path.Combine(job.StuDir, "ACA01.accdb"), "CREATE TABLE Score (ID INTEGER PRIMARY KEY, Grade TEXT(10), Total TEXT(20));")
+
+        job.Run("N", "ACCESS2016", "", "101", "ClassA")
+
+        Dim row As DataRow = job.Rows("TQCscore.mdb", "SELECT * FROM STD_Score").Rows(0)
+        Assert.Equal({"ACCESS 2016", "5", "3"}, {row("AP"), row("SourceScore"), row("FinalScore")}.Select(Function(v) Convert.ToString(v)))
+    End Sub
 End Class
