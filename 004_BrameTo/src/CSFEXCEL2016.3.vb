@@ -116,7 +116,7 @@ Partial Public Class CSFEXCEL2016
                     Return True
                 End If
 
-                For J = 0 To _ex.Workbooks(xlsx).Sheets(sheetName).shapes.count - 1
+                For J = 1 To _ex.Workbooks(xlsx).Sheets(sheetName).shapes.count
                     Dim bresult As Object = (_ex.Workbooks(xlsx).Sheets(sheetName).shapes(J).TopLeftCell = shtCmt3)
                     If (bresult) And _ex.Workbooks(xlsx).Sheets(sheetName).shapes(J).BottomRightCell = shtCmt3 Then
                         bRes = True

@@ -441,7 +441,7 @@ Partial Public Class CSFEXCEL2016
                         Dim tAnswer As Object
                         oAnswer = getObject(1, 0)
                         tAnswer = getObject(2, 0)
-                        flag = Compare2(oAnswer, tAnswer, compare_origion, IfCheck)
+                        flag = Compare15(oAnswer, tAnswer, compare_origion, IfCheck)
                     Else
                         For i As Integer = 1 To getCells(cellAddress)
                             Dim oAnswer As Object

@@ -71,14 +71,14 @@ Public Class LannovexTests
         End Function
     End Class
 
-    Private Shared Sub MakeXlsx(ByVal file As String, ByVal a1 As String, ByVal b2Formula As String)
+    Private Shared Sub MakeXlsx(ByVal file As String, ByVal a1 As String, ByVal b2Formula As String, Optional ByVal b2 As String = "3")
         Using doc = SpreadsheetDocument.Create(file, SpreadsheetDocumentType.Workbook)
             Dim wb = doc.AddWorkbookPart()
             wb.Workbook = New X.Workbook()
             Dim ws = wb.AddNewPart(Of WorksheetPart)()
             ws.Worksheet = New X.Worksheet(New X.SheetData(
                 New X.Row(New X.Cell With {.CellReference = "A1", .DataType = X.CellValues.InlineString, .InlineString = New X.InlineString(New X.Text(a1))}) With {.RowIndex = 1},
-                New X.Row(New X.Cell With {.CellReference = "B2", .CellFormula = New X.CellFormula(b2Formula), .CellValue = New X.CellValue("3")}) With {.RowIndex = 2}))
+                New X.Row(New X.Cell With {.CellReference = "B2", .CellFormula = New X.CellFormula(b2Formula), .CellValue = New X.CellValue(b2)}) With {.RowIndex = 2}))
             wb.Workbook.AppendChild(New X.Sheets(New X.Sheet With {.Name = "Sheet1", .SheetId = 1, .Id = wb.GetIdOfPart(ws)}))
         End Using
     End Sub
@@ -175,5 +175,51 @@ Public Class LannovexTests
 
         Dim row As DataRow = job.Rows("TQCscore.mdb", "SELECT * FROM STD_Score").Rows(0)
         Assert.Equal({"ACCESS 2016", "5", "3"}, {row("AP"), row("SourceScore"), row("FinalScore")}.Select(Function(v) Convert.ToString(v)))
+    End Sub
+
+    <Fact>
+    Public Sub Excel_CompareModes_2ContainsEveryPart_4WithinTheTolerance()
+        Dim job As New Job("EX102", "EX2016")
+        MakeXlsx(Path.Combine(job.AnsDir, "EXA02.xlsx"), "Total", "SUM(1,2)")
+        job.Key("EXA02", "EXA02.xlsx",
+                "1|1|2|2|1|Sheet1|A1|cell|Value|tot^AL",
+                "1|2|3|2|1|Sheet1|A1|cell|Value|Sum",
+                "1|3|4|4|1|Sheet1|B2|cell|Value|0.5",
+                "1|4|1|4|1|Sheet1|B2|cell|Value|0.1")
+        MakeXlsx(Path.Combine(job.StuDir, "EXA02.xlsx"), "Total", "1+2", "3.4")
+
+        job.Run("N", "EXCEL2016", "", "102", "ClassA")
+
+        Assert.Contains("本題原始配分:10，實得總分為6", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
+    End Sub
+
+    <Fact>
+    Public Sub MO_ScoresEveryKeyOfTheFolderAndSavesTheSumOnce()
+        Dim job As New Job("MO1", "MO2016")
+        MakeXlsx(Path.Combine(job.AnsDir, "EX101.xlsx"), "Total", "SUM(1,2)")
+        job.Key("EX101", "EX101.xlsx", "1|1|3|1|1|Sheet1|A1|cell|Value")
+        MakeXlsx(Path.Combine(job.AnsDir, "EX201.xlsx"), "Total", "SUM(1,2)")
+        job.Key("EX201", "EX201.xlsx", "1|1|5|1|1|Sheet1|A1|cell|Value")
+        MakeXlsx(Path.Combine(job.StuDir, "EX101.xlsx"), "Total", "1+2")
+        MakeXlsx(Path.Combine(job.StuDir, "EX201.xlsx"), "Sum", "1+2")
+
+        job.Run("N", "EXCEL2016", "", "101", "ClassA")
+
+        Dim score As String = File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default)
+        Assert.Contains("本題原始配分:8，實得總分為3", score)
+        Dim rows As DataTable = job.Rows("TQCscore.mdb", "SELECT * FROM STD_Score")
+        Assert.Equal(1, rows.Rows.Count)
+        Assert.Equal({"Microsoft Office 2016", "8", "3"}, {rows.Rows(0)("AP"), rows.Rows(0)("SourceScore"), rows.Rows(0)("FinalScore")}.Select(Function(v) Convert.ToString(v)))
+    End Sub
+
+    <Fact>
+    Public Sub AMissingKeyIsLoggedWithTheCommand()
+        Dim job As New Job("EX101", "EX2016")
+
+        job.Run("N", "EXCEL2016", "", "101", "ClassA")
+
+        Dim log As String = File.ReadAllText(Path.Combine(job.Dir, Date.Now.ToString("yyyyMMdd") & ".log"), System.Text.Encoding.Default)
+        Assert.Contains("參考資料:N|A123456789|Tester|EXCEL2016", log)
+        Assert.False(File.Exists(Path.Combine(job.StuDir, "Score.txt")))
     End Sub
 End Class
