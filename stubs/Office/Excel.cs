@@ -238,6 +238,9 @@ namespace Microsoft.Office.Interop.Excel
                         bool pic = anchor.Descendants<XDR.Picture>().Any();
                         bool grp = anchor.Descendants<XDR.GroupShape>().Any();
                         Shapes.Add(new Shape { Name = shapeName, Parent = this, Text = sp == null || sp.TextBody == null ? "" : sp.TextBody.InnerText,
+                            AlternativeText = nv == null || nv.Description == null ? "" : nv.Description.Value,
+                            TopLeftCell = from == null ? null : Range(Ref.Address(int.Parse(from.RowId.Text) + 1, int.Parse(from.ColumnId.Text) + 1, false)),
+                            BottomRightCell = to == null ? null : Range(Ref.Address(int.Parse(to.RowId.Text) + 1, int.Parse(to.ColumnId.Text) + 1, false)),
                             Type = (int)(grp ? MsoShapeType.msoGroup : pic ? MsoShapeType.msoPicture : MsoShapeType.msoAutoShape) });
                     }
                 }
@@ -579,6 +582,9 @@ namespace Microsoft.Office.Interop.Excel
     {
         public string Name { get; set; }
         public int Type { get; set; }
+        public string AlternativeText { get; set; } = "";
+        public Range TopLeftCell { get; set; }
+        public Range BottomRightCell { get; set; }
         internal string Text;
         public object TextFrame2 { get { return new TextFrame(Text); } }
         public object TextFrame { get { return new TextFrame(Text); } }

@@ -190,12 +190,33 @@ namespace Microsoft.Office.Interop.Word
         readonly IList<W.Paragraph> _paras;
         public Range(Document doc, IList<W.Paragraph> paras) { _doc = doc; _paras = paras; Parent = doc; }
 
-        public object Text { get { return string.Concat(_paras.Select(p => string.Concat(p.Descendants<W.Text>().Select(t => t.Text)) + "\r")); } set { } }
+        public object Text { get { return string.Concat(_paras.Select(p => string.Concat(p.Descendants<W.Text>().Select(t => t.Text)) + (_character ? "" : "\r"))); } set { } }
         public int Start { get { return 0; } }
         public int End { get { return Convert.ToString(Text).Length; } }
         public OfficeCollection<Paragraph> Paragraphs { get { return new OfficeCollection<Paragraph>(_paras.Select(p => new Paragraph(_doc, p))); } }
         public Paragraph ParagraphFormat { get { return new Paragraph(_doc, _paras.FirstOrDefault() ?? new W.Paragraph()); } }
         public object Bold { get { return Font.Bold; } }
+
+        /// <summary>Characters(n): the n-th character (from 1) with the font of the run that holds it.</summary>
+        public Range Characters(int Index)
+        {
+            foreach (var run in _paras.SelectMany(p => p.Descendants<W.Run>()))
+            {
+                string t = string.Concat(run.Descendants<W.Text>().Select(x => x.Text));
+                if (Index <= t.Length)
+                {
+                    var r = new W.Run(new W.Text(t.Substring(Index - 1, 1)));
+                    if (run.RunProperties != null) r.PrependChild(run.RunProperties.CloneNode(true));
+                    var p = new W.Paragraph(r);
+                    var pp = run.Ancestors<W.Paragraph>().First().ParagraphProperties;
+                    if (pp != null) p.PrependChild(pp.CloneNode(true));
+                    return new Range(_doc, new[] { p }) { _character = true };
+                }
+                Index -= t.Length;
+            }
+            throw new ArgumentOutOfRangeException("Index");
+        }
+        bool _character;
         public object Italic { get { return Font.Italic; } }
 
         /// <summary>The first run's font, over the paragraph style's and the document's defaults.</summary>
