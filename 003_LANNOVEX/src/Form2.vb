@@ -696,7 +696,7 @@ Public Class Form2
         pg.set_data("檢查核分檔是否存在", "完成", idx, False)
 
         Dim root As String = ""
-        root = "c:\belvifen\"
+        root = txtScoreFile.Text
 
         If access2013.Checked Then
             Try

@@ -218,6 +218,11 @@ Module Module1
     ''' ScoreControl and do not end the loop, so only parsing and file-name errors reach this Catch.
     ''' </summary>
     Sub Main()
+        ' Started with no arguments, the program opens its scoring and encoding window.
+        If strCommand = "" Then
+            Application.Run(New Form2)
+            Exit Sub
+        End If
         Cursor.Current = Cursors.WaitCursor
         Try
             '==============測試用程式================

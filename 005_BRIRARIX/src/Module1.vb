@@ -7,7 +7,7 @@ Imports System.Data.OleDb
 ''' subject it grades each part in turn and sums the part scores in stcExamLibScore.
 ''' </summary>
 Module Module1
-    Dim pg As eProcess
+    Dim pg As progress
     ''' <summary>
     ''' Captured once when the module initialises. Main logs it and then parses it.
     ''' </summary>
@@ -61,6 +61,11 @@ Module Module1
     End Structure
 
     Sub Main()
+        ' Started with no arguments, the program opens its scoring and encoding window.
+        If strCommand = "" Then
+            Application.Run(New Form2)
+            Exit Sub
+        End If
         Cursor.Current = Cursors.WaitCursor          '現在鼠標
         Try
             myWriteLog(Environment.NewLine & DateTime.Now.ToString & Environment.NewLine & strCommand)
@@ -204,7 +209,7 @@ Module Module1
     ''' Std_ANSFile1.
     ''' </summary>
     Private Sub DeCodeANSFile(ByRef tmpARGs As ExamLibINFO)
-        pg = New eProcess
+        pg = New progress
         If tmpARGs.IsMO Then
             Select Case tmpARGs.ExamType
                 Case "N" : pg.lab.Text = "目前正在評 Microsoft Office " & OfficeVerion & " 第 " & tmpARGs.ExamLibName

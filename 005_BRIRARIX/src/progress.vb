@@ -59,7 +59,7 @@ Public Class progress
     End Function
     Public Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles b1.Click
         ' root must end with a path separator.
-        Shell("notepad.exe """ & root & "score.txt""", AppWinStyle.NormalFocus)
+        System.Diagnostics.Process.Start("xdg-open", """" & root & "score.txt""")
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles b3.Click
@@ -67,7 +67,7 @@ Public Class progress
     End Sub
 
     Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles b2.Click
-        Shell("notepad.exe """ & Application.StartupPath & "\wolog.log""", AppWinStyle.NormalFocus)
+        System.Diagnostics.Process.Start("xdg-open", """" & IO.Path.Combine(Application.StartupPath, "wolog.log") & """")
     End Sub
 
     Private Sub Panel2_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Panel2.Paint
