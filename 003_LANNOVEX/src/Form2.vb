@@ -206,7 +206,7 @@ Public Class Form2
         fi = New System.IO.FileInfo(SrcFile.Text)
         Dim dname As String = ""
         If Not fi.DirectoryName.Substring(fi.DirectoryName.Length - 1) = "\" Then
-            dname = fi.DirectoryName & "\"
+            dname = fi.DirectoryName & System.IO.Path.DirectorySeparatorChar
 
         Else
             dname = fi.DirectoryName

@@ -186,7 +186,7 @@ Public Class Form2
         Dim FileLoc As String = ""
         Dim FileName As String
         If (ff.DirectoryName.Substring(ff.DirectoryName.Length - 1) <> "\") Then
-            FileLoc = ff.DirectoryName + "\"
+            FileLoc = ff.DirectoryName + Path.DirectorySeparatorChar
         Else
             FileLoc = ff.DirectoryName
         End If
