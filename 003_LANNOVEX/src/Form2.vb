@@ -206,7 +206,7 @@ Public Class Form2
         fi = New System.IO.FileInfo(SrcFile.Text)
         Dim dname As String = ""
         If Not fi.DirectoryName.Substring(fi.DirectoryName.Length - 1) = "\" Then
-            dname = fi.DirectoryName & "\"
+            dname = fi.DirectoryName & System.IO.Path.DirectorySeparatorChar
 
         Else
             dname = fi.DirectoryName
@@ -696,7 +696,7 @@ Public Class Form2
         pg.set_data("檢查核分檔是否存在", "完成", idx, False)
 
         Dim root As String = ""
-        root = "c:\belvifen\"
+        root = txtScoreFile.Text
 
         If access2013.Checked Then
             Try
