@@ -164,8 +164,7 @@ namespace VelteFen
             
             if (_pt == null)
             {  
-                _pt = System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(new
-                Guid("91493441-5A91-11CF-8700-00AA0060263B"))) as Microsoft.Office.Interop.PowerPoint.Application;
+                _pt = new Microsoft.Office.Interop.PowerPoint.Application();
                 _pt.Visible = Microsoft.Office.Core.MsoTriState.msoTrue;
             }
         }

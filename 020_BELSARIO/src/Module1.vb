@@ -2,7 +2,7 @@ Imports System.Data.OleDb
 
 Module Module1
     Dim strCommand As String = Command()
-    Dim pg As eProcess
+    Dim pg As progress
     Dim strNum As String
     Dim strScoreFile As String
     Dim strAnsFile As String
@@ -149,7 +149,7 @@ Module Module1
         Dim i As Integer
         Dim objanw As BELVIFEN_rsa.anw
 
-        pg = New eProcess
+        pg = New progress
 
         Select Case tmpARGs.ExamType
             Case "N"
