@@ -15,7 +15,7 @@ namespace Enterprise.Tests
             return dir;
         }
 
-        internal static void MakePptx(string path, int slides)
+        static void MakePptx(string path, int slides)
         {
             using (var doc = PresentationDocument.Create(path, DocumentFormat.OpenXml.PresentationDocumentType.Presentation))
             {
@@ -32,7 +32,7 @@ namespace Enterprise.Tests
         }
 
         // An answer copy as the encoders write it: byte 0 XOR the key, the key, then each further byte XOR the key.
-        internal static void EncodeCopy(string src, string dst)
+        static void EncodeCopy(string src, string dst)
         {
             byte[] data = File.ReadAllBytes(src);
             byte key = 77;
@@ -88,7 +88,7 @@ namespace Enterprise.Tests
             Assert.Contains("第PP01題:投影片數", ppt.outputStr);
             Assert.DoesNotContain("第PP03題", ppt.outputStr);
             Assert.Contains("第PP04題:投影片數", ppt.outputStr);
-            Assert.Equal(replace, !ppt.outputStr.Contains("第PP06題:PP301.pptx"));
+            Assert.Equal(!replace, ppt.outputStr.Contains("第PP06題:PP301.pptx"));   // the error message of a failed record
         }
 
         [Fact]
