@@ -1,0 +1,5 @@
+#!/bin/sh
+# Installs BELVIFENExamService as a service: "sc create BELVIFENExamService binPath= <this folder>/BELVIFENExamService.exe".
+# The service manager here is the stand-in stubs/ServiceProcess: a service is the file <name>.service in its folder.
+d="${SERVICE_MANAGER_DIR:-${XDG_DATA_HOME:-$HOME/.local/share}/ServiceManager}"
+mkdir -p "$d" && echo "$(cd "$(dirname "$0")" && pwd)/BELVIFENExamService.exe" > "$d/BELVIFENExamService.service"
