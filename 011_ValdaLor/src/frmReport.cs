@@ -662,7 +662,7 @@ namespace ValdaLor {
 
                 if (manualSkillData.Count() > 0) {
                     TmpExcelFile = Path.GetTempPath() + sExamPaper + ".xlsx";
-                    GDrive_ExamPaperUrl = "http://exampackage.example/ExampaperPackage/TQCplus/術科人工評分表/" + sExamPaper + "-評分表.xlsx";
+                    GDrive_ExamPaperUrl = Common.GetExamSetting("ExamMang", "ExamPaperUrl", "http://exampackage.example/ExampaperPackage/TQCplus/術科人工評分表/") + sExamPaper + "-評分表.xlsx";
                     modSystem.myLog.WriteLog("Report4() : Download " + GDrive_ExamPaperUrl + " to " + TmpExcelFile);
                     Common.DownloadFile(GDrive_ExamPaperUrl, TmpExcelFile);
 
