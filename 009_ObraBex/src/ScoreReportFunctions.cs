@@ -134,12 +134,11 @@ namespace ObraBex
         }
 
         /// <summary>
-        /// 字型：範本的字型名稱一律以本機第一個找到的字型檔輸出(先找含中文字的)
+        /// 字型：範本的字型名稱一律以本機第一個找到的字型檔輸出
         /// </summary>
         private class FileFontResolver : IFontResolver
         {
             private static readonly string[] FontFiles = {
-                "/usr/share/fonts/truetype/droid/DroidSansFallbackFull.ttf",
                 "/usr/share/fonts/truetype/dejavu/DejaVuSans.ttf",
                 Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Fonts), "arial.ttf") };
 
