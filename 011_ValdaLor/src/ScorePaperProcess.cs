@@ -205,7 +205,7 @@ namespace ValdaLor
             string sRet = "";
             try
             {
-                string ImgPath = AppDomain.CurrentDomain.BaseDirectory + "\\" + "qrcode" + sID + ".bmp";
+                string ImgPath = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "qrcode" + sID + ".bmp");
                 if (File.Exists(ImgPath))
                 {
                     File.Delete(ImgPath);
@@ -748,7 +748,7 @@ namespace ValdaLor
             {
                 if (File.Exists(sFilePath))
                 {
-                    System.Diagnostics.Process.Start("explorer.exe", "file:///" + sFilePath);
+                    System.Diagnostics.Process.Start(sFilePath.Replace('\\', Path.DirectorySeparatorChar));
                 }
             }
             catch (Exception err)
