@@ -748,7 +748,7 @@ namespace ValdaLor
             {
                 if (File.Exists(sFilePath))
                 {
-                    System.Diagnostics.Process.Start(sFilePath.Replace('\\', Path.DirectorySeparatorChar));
+                    System.Diagnostics.Process.Start(Path.DirectorySeparatorChar == '\\' ? "explorer.exe" : "xdg-open", "file:///" + sFilePath.Replace('\\', '/').TrimStart('/'));
                 }
             }
             catch (Exception err)

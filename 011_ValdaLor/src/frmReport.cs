@@ -240,10 +240,11 @@ namespace ValdaLor {
                 string sExcelFileName = AppDomain.CurrentDomain.BaseDirectory + ExamDate + " " + modSystem.examWorkers.First().EXAMPLCNAME + "(" + sReportFileName + ").xlsx";
 
                 if (lstReport.SelectedIndex == 3) {
-                    if (System.IO.Directory.Exists("C:\\Export\\") == false) {
-                        System.IO.Directory.CreateDirectory("C:\\Export\\");
+                    string sExportDir = Common.GetExamSetting("ExamMang", "ExportFolder", "C:\\Export\\");
+                    if (System.IO.Directory.Exists(sExportDir) == false) {
+                        System.IO.Directory.CreateDirectory(sExportDir);
                     }
-                    sExcelFileName = "C:\\Export\\" + ExamDate + " " + modSystem.examWorkers.First().EXAMPLCNAME + "(" + sReportFileName + ").xlsx";
+                    sExcelFileName = sExportDir + ExamDate + " " + modSystem.examWorkers.First().EXAMPLCNAME + "(" + sReportFileName + ").xlsx";
                 }
 
                 if (System.IO.File.Exists(sExcelFileName)) {

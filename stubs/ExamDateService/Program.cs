@@ -2,7 +2,7 @@
 //   ExamDateService <port> <exam-date file>
 // The file holds one exam a line: "ExamPlaceNo,ItemClassName,ExamNo,ExamDate" (ExamDate yyyyMMdd).
 //   POST .../LatestExamDate {ExamPlaceNo, ItemClassName, ExamNo, ExamDateFrom, ExamDateTo}
-//       -> the latest ExamDate of the lines that fit every given field (as a JSON string), or null
+//       -> the latest ExamDate of the lines that fit every given field (as a JSON string), or "" when none fits
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -45,7 +45,7 @@ namespace ExamDateService
         private static void Answer(HttpListenerContext context, string file)
         {
             var serializer = new JavaScriptSerializer();
-            string json = "null";
+            string json = "\"\"";
             int status = 200;
             if (context.Request.HttpMethod != "POST" || !context.Request.Url.AbsolutePath.EndsWith("/LatestExamDate", StringComparison.OrdinalIgnoreCase))
             {
@@ -67,7 +67,7 @@ namespace ExamDateService
                              && (given("ExamDateFrom") == "" || string.CompareOrdinal(f[3], given("ExamDateFrom")) >= 0)
                              && (given("ExamDateTo") == "" || string.CompareOrdinal(f[3], given("ExamDateTo")) <= 0))
                     .Select(f => f[3]).OrderBy(d => d, StringComparer.Ordinal).LastOrDefault();
-                json = serializer.Serialize(latest);
+                json = serializer.Serialize(latest ?? "");
             }
             byte[] body = Encoding.UTF8.GetBytes(json);
             context.Response.StatusCode = status;

@@ -18,7 +18,7 @@ namespace Enterprise.Tests
     /// each test's own), driven through their controls and the handlers their Designer code joins.
     /// </summary>
     [Collection("Settings ini")]
-    public class ValdaLorTests : IDisposable
+    public partial class ValdaLorTests : IDisposable
     {
         private readonly string _dir, _db;
         private readonly List<string> _seen = new List<string>();   // message box texts and the dialogs that opened
