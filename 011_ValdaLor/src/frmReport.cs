@@ -240,10 +240,11 @@ namespace ValdaLor {
                 string sExcelFileName = AppDomain.CurrentDomain.BaseDirectory + ExamDate + " " + modSystem.examWorkers.First().EXAMPLCNAME + "(" + sReportFileName + ").xlsx";
 
                 if (lstReport.SelectedIndex == 3) {
-                    if (System.IO.Directory.Exists("C:\\Export\\") == false) {
-                        System.IO.Directory.CreateDirectory("C:\\Export\\");
+                    string sExportDir = Common.GetExamSetting("ExamMang", "ExportFolder", "C:\\Export\\");
+                    if (System.IO.Directory.Exists(sExportDir) == false) {
+                        System.IO.Directory.CreateDirectory(sExportDir);
                     }
-                    sExcelFileName = "C:\\Export\\" + ExamDate + " " + modSystem.examWorkers.First().EXAMPLCNAME + "(" + sReportFileName + ").xlsx";
+                    sExcelFileName = sExportDir + ExamDate + " " + modSystem.examWorkers.First().EXAMPLCNAME + "(" + sReportFileName + ").xlsx";
                 }
 
                 if (System.IO.File.Exists(sExcelFileName)) {
@@ -662,7 +663,7 @@ namespace ValdaLor {
 
                 if (manualSkillData.Count() > 0) {
                     TmpExcelFile = Path.GetTempPath() + sExamPaper + ".xlsx";
-                    GDrive_ExamPaperUrl = "http://exampackage.example/ExampaperPackage/TQCplus/術科人工評分表/" + sExamPaper + "-評分表.xlsx";
+                    GDrive_ExamPaperUrl = Common.GetExamSetting("ExamMang", "ExamPaperUrl", "http://exampackage.example/ExampaperPackage/TQCplus/術科人工評分表/") + sExamPaper + "-評分表.xlsx";
                     modSystem.myLog.WriteLog("Report4() : Download " + GDrive_ExamPaperUrl + " to " + TmpExcelFile);
                     Common.DownloadFile(GDrive_ExamPaperUrl, TmpExcelFile);
 
