@@ -20,10 +20,13 @@ Namespace BELVIFEN_rsa
                 Dim rows As String()
                 If mode = 1 Then
                     Dim plain As String() = File.ReadAllLines(src)
-                    Dim key As Integer
+                    Dim key As Integer, tries As Integer, rnd As New Random()
+                    ' A key whose coding reads every row back: a Chinese character may code to a Big5
+                    ' code that names no character.
                     Do
-                        key = New Random().Next(1, 32768)
-                    Loop While ((key + 21) And 63) = 0
+                        key = rnd.Next(1, 32768)
+                        tries += 1
+                    Loop While ((key + 21) And 63) = 0 OrElse (tries < 1000 AndAlso Array.Exists(plain, Function(p) decodeChar(decodeChar(p, key), key) <> p))
                     rows = New String(plain.Length) {}
                     rows(0) = decodeChar(key & "," & (plain.Length - 1), 123)
                     For i As Integer = 0 To plain.Length - 1
@@ -115,13 +118,22 @@ Namespace BELVIFEN_rsa
 
         ''' <summary>
         ''' Maps each of 0-9, ?-Z and a-z to a 6-bit value, XORs it with the low 6 bits of (key + 21)
-        ''' Mod 32768 and maps it back; other characters stay. The same call encodes and decodes.
+        ''' Mod 32768 and maps it back; a Chinese character's two-byte Big5 code (code page 950) has
+        ''' the same bits XORed; other characters stay, and one Big5 lacks counts as "?". The same
+        ''' call encodes and decodes.
         ''' </summary>
         Private Shared Function decodeChar(ByVal SrcData As String, ByVal key As Integer) As String
             Dim mask As Integer = ((key Mod 32768) + 21) Mod 32768 And 63
+            Dim big5 As Encoding = Encoding.GetEncoding(950)
             Dim chars As Char() = SrcData.ToCharArray()
             For n As Integer = 0 To chars.Length - 1
-                Dim c As Integer = AscW(chars(n))
+                Dim b As Byte() = big5.GetBytes(chars, n, 1)
+                If b.Length = 2 Then
+                    b(1) = CByte(b(1) Xor mask)
+                    chars(n) = big5.GetChars(b)(0)
+                    Continue For
+                End If
+                Dim c As Integer = b(0)
                 Dim ch As Integer
                 Select Case c
                     Case 48 To 57 : ch = c - 48

@@ -8,7 +8,7 @@ Imports Microsoft.Office.Interop
 Partial Public Class AccessScore
     Dim _fileCount As Integer = 0
     Dim _Score As Integer = 0
-    Dim _eScore As Integer = 0, _eType As Integer = 0
+    Dim _eScore As Integer = 0
     ' '宣告一個 Log文字檔
     Dim is_modal As Boolean = False
 

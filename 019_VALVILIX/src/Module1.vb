@@ -86,7 +86,8 @@ Module Module1
 
     ''' <summary>
     ''' Maps each of 0-9, ?-Z and a-z to a 6-bit value, XORs it with the low 6 bits of (key + 21)
-    ''' Mod 32768, and maps it back. Spaces and other characters are left as they are. Example: key
+    ''' Mod 32768, and maps it back. A Chinese character's Big5 code has the same low 6 bits XORed.
+    ''' Spaces and other characters are left as they are. Example: key
     ''' 100 gives 121 And 63 = 57, so "5" (5) becomes 5 Xor 57 = 60, which is "w".
     ''' </summary>
     Function decodeChar(ByVal SrcData As String, ByVal key As Integer) As String
@@ -99,7 +100,10 @@ Module Module1
         Dim cons0 As Integer = 21
         iKey = key
         For icount = 1 To SrcData.Length
-            C = Asc(Mid(SrcData, icount, 1))
+            ' The character's code in the Big5 code page (950), as Asc gives it there: a Chinese
+            ' character is two bytes, read as a negative 16-bit number.
+            Dim big5() As Byte = Text.Encoding.GetEncoding(950).GetBytes(Mid(SrcData, icount, 1))
+            C = If(big5.Length = 2, big5(0) * 256 + big5(1) - 65536, big5(0))
             Select Case C
                 Case 48 To 57
                     CH = C - 48
@@ -130,7 +134,7 @@ Module Module1
                 End Select
                 ' Mid replaces the character in place, so the output has the same length as the
                 ' input.
-                Mid(decodeChar, icount, 1) = Chr(C)
+                Mid(decodeChar, icount, 1) = If(C < 0, Text.Encoding.GetEncoding(950).GetString({CByte((C >> 8) And 255), CByte(C And 255)}), Chr(C))
             End If
         Next
     End Function

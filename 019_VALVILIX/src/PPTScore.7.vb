@@ -12,11 +12,6 @@ Imports System.Math
 Imports System.IO
 
 Partial Public Class PPTScore
-    Dim _pt As Microsoft.Office.Interop.PowerPoint.Application
-    Dim _sPptxPath As String
-    Dim _dPptxFile As String
-    Dim _StrScore() As String
-    Dim sFilecopy() As String
 
     '------------------------------------------------------------------------------
     '   Function: getMasterTextObj - 取得母片的文字方塊
