@@ -254,8 +254,9 @@ Module Module2
         Dim tmpAnstr As String = ""
         Dim getFirstStr As String = ""
         '##################################################################
-        '若執行時未有參數傳入，則程式不執行
+        '若執行時未有參數傳入，則開啟單題評分視窗 mainForm
         If args.ToString = "" Then
+            Application.Run(New mainForm)
             End
         End If
         '讀取命令行資料
@@ -263,7 +264,7 @@ Module Module2
         '儲存為全域變數
         CurrentUserID = s(1)
         CurrentUserName = s(2)
-        IsSingleScore = s(0)
+        IsSingleScore = UCase(s(0))
         Try
             '解析檔案類別(W-Word,E-Excel,P-PowerPoint)及設定題號
             If InStr(UCase(s(3)), "WORD") Then
@@ -301,6 +302,8 @@ Module Module2
             Dim ansDocxFile As String = ""
             Dim ansFile As String = ""
             Dim sDocxFile As String = ""
+            ' A missing .ans stops getFiles; the check below reports it.
+            Try
             ' A one-digit item number is padded with "0". For example, item 3 in Y mode gives s(6)
             ' & "WPA03.ans".
             If Len(s(5)) = 1 Then
@@ -337,6 +340,8 @@ Module Module2
                     End If
                 End If
             End If
+            Catch ex As System.IO.FileNotFoundException
+            End Try
             目前作答題號 = checkNum
 
 

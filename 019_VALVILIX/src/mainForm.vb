@@ -119,7 +119,7 @@ Public Class mainForm
 
                 ' The first three characters of the executable path are its drive root, such as
                 ' "C:\", so score.txt is written at the root of that drive.
-                currentPath = Application.ExecutablePath.Substring(0, 3)
+                currentPath = If(Configuration.ConfigurationManager.AppSettings("ScoreFolder"), Application.ExecutablePath.Substring(0, 3))
 
 
                 If E2007.Checked = True Then
@@ -206,7 +206,7 @@ Public Class mainForm
                 If access.Checked = True Then
                     ' Access reports go to a fixed share folder instead of the executable's drive
                     ' root.
-                    currentPath = "c:\share\"
+                    currentPath = If(Configuration.ConfigurationManager.AppSettings("ShareFolder"), "c:\share\")
 
                     Dim xScore As New StreamWriter(currentPath & "score.txt")
 
@@ -330,8 +330,8 @@ Public Class mainForm
         ' PowerPoint is chosen on load, so one product branch in the grading handler is always set
         ' at start.
         P2007.Checked = True
-        txtAnsFile.Text = "C:\Share\Office2010\PowerPoint\MSP-1001"
-        txtScoreFile.Text = "C:\Share\"
+        txtAnsFile.Text = If(Configuration.ConfigurationManager.AppSettings("ShareFolder"), "C:\Share\") & "Office2010\PowerPoint\MSP-1001"
+        txtScoreFile.Text = If(Configuration.ConfigurationManager.AppSettings("ShareFolder"), "C:\Share\")
     End Sub
 
     Private Sub Button4_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -367,7 +367,7 @@ Public Class mainForm
     ''' </summary>
     Private Sub E2007_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles E2007.CheckedChanged
         If E2007.Checked = True Then
-            txtAnsFile.Text = "C:\Share\Office2010\Excel_2010\MSE-0701"
+            txtAnsFile.Text = If(Configuration.ConfigurationManager.AppSettings("ShareFolder"), "C:\Share\") & "Office2010\Excel_2010\MSE-0701"
         End If
     End Sub
 
