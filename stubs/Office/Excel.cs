@@ -48,14 +48,14 @@ namespace Microsoft.Office.Interop.Excel
             object Editable = null, object Notify = null, object Converter = null, object AddToMru = null, object Local = null, object CorruptLoad = null)
         {
             var wb = new Workbook(_app, Filename);
-            Add(wb);
+            Items.Add(wb);
             return wb;
         }
 
         public Workbook Add(object Template = null)
         {
             var wb = new Workbook(_app, null);
-            Add(wb);
+            Items.Add(wb);
             return wb;
         }
 
@@ -110,12 +110,12 @@ namespace Microsoft.Office.Interop.Excel
             foreach (S.Sheet s in wbPart.Workbook.Sheets.Elements<S.Sheet>())
             {
                 var part = wbPart.GetPartById(s.Id);
-                if (part is WorksheetPart) Sheets.Add(new Worksheet(this, s.Name, (WorksheetPart)part, shared, styles));
+                if (part is WorksheetPart) ((OfficeCollection<OfficeObject>)Sheets).Add(new Worksheet(this, s.Name, (WorksheetPart)part, shared, styles));
                 else if (part is ChartsheetPart)
                 {
                     var cs = (ChartsheetPart)part;
                     var cp = cs.DrawingsPart == null ? null : cs.DrawingsPart.ChartParts.FirstOrDefault();
-                    Charts.Add(new Chart(cp) { Name = s.Name });
+                    ((OfficeCollection<OfficeObject>)Charts).Add(new Chart(cp) { Name = s.Name });
                 }
             }
             if (wbPart.Workbook.DefinedNames != null)
