@@ -1,6 +1,15 @@
 Imports System.Windows.Forms
 
+' The scoring progress window under 019's name: the shared window progress (progress/), its title label
+' lab as Label1.
 Public Class eProgress
+    Inherits progress
+
+    Friend ReadOnly Property Label1 As Label
+        Get
+            Return lab
+        End Get
+    End Property
 
     Private Sub eProgress_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If IsSingleScore = "CCU1" Then
