@@ -16,7 +16,7 @@ namespace Microsoft.Office.Interop.Word
     public enum WdSaveOptions { wdDoNotSaveChanges = 0, wdPromptToSaveChanges = -2, wdSaveChanges = -1 }
 
     [ProgId("Word.Application")]
-    public class Application : OfficeObject
+    public class Application : OfficeObject, _Application
     {
         public Application() { Documents = new Documents(this); }
         public Documents Documents { get; private set; }
@@ -26,7 +26,8 @@ namespace Microsoft.Office.Interop.Word
         public void Quit(object SaveChanges = null, object OriginalFormat = null, object RouteDocument = null) { Documents.Close(); }
     }
 
-    public class _Application : Application { }
+    /// <summary>The interface the interop assembly names beside Application (callers cast to it to Quit).</summary>
+    public interface _Application { void Quit(object SaveChanges = null, object OriginalFormat = null, object RouteDocument = null); }
 
     public class Documents : OfficeCollection<Document>
     {
@@ -47,7 +48,7 @@ namespace Microsoft.Office.Interop.Word
         internal void Drop(Document d) { Remove(d); }
     }
 
-    public class Document : OfficeObject
+    public class Document : OfficeObject, _Document
     {
         readonly List<W.Paragraph> _paras = new List<W.Paragraph>();
         internal W.Styles Styles;
@@ -105,7 +106,8 @@ namespace Microsoft.Office.Interop.Word
         public void Close(object SaveChanges = null, object OriginalFormat = null, object RouteDocument = null) { ((Application)Application).Documents.Drop(this); }
     }
 
-    public class _Document : Document { public _Document(Application app, string file) : base(app, file) { } }
+    /// <summary>The interface the interop assembly names beside Document (callers cast to it to Close).</summary>
+    public interface _Document { void Close(object SaveChanges = null, object OriginalFormat = null, object RouteDocument = null); }
 
     public class Section : OfficeObject
     {
