@@ -163,7 +163,12 @@ namespace Microsoft.Office.Interop.Access.Dao
                 cmd.CommandText = sql;
                 foreach (var a in args) { var p = cmd.CreateParameter(); p.Value = a; cmd.Parameters.Add(p); }
                 var t = new DataTable();
-                using (var r = cmd.ExecuteReader()) t.Load(r);
+                // Filled by hand: DataTable.Load asks the reader for its schema, which fails on SQLite's pragma functions.
+                using (var r = cmd.ExecuteReader())
+                {
+                    for (int i = 0; i < r.FieldCount; i++) t.Columns.Add(r.GetName(i), typeof(object));
+                    while (r.Read()) { var row = new object[r.FieldCount]; r.GetValues(row); t.Rows.Add(row); }
+                }
                 return t;
             }
         }
