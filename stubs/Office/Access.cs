@@ -162,12 +162,13 @@ namespace Microsoft.Office.Interop.Access.Dao
             {
                 cmd.CommandText = sql;
                 foreach (var a in args) { var p = cmd.CreateParameter(); p.Value = a; cmd.Parameters.Add(p); }
+                // Filled by hand: DataTable.Load asks the reader for its schema, which SQLite cannot give for pragma functions.
                 var t = new DataTable();
-                // Filled by hand: DataTable.Load asks the reader for its schema, which fails on SQLite's pragma functions.
                 using (var r = cmd.ExecuteReader())
                 {
                     for (int i = 0; i < r.FieldCount; i++) t.Columns.Add(r.GetName(i), typeof(object));
-                    while (r.Read()) { var row = new object[r.FieldCount]; r.GetValues(row); t.Rows.Add(row); }
+                    var values = new object[r.FieldCount];
+                    while (r.Read()) { r.GetValues(values); t.Rows.Add(values); }
                 }
                 return t;
             }
