@@ -1,27 +1,41 @@
+Imports System.IO
 Imports Microsoft.Office.Interop
 
 Partial Public Class WordScore
     ''' <summary>
-    ''' The row's object in the decoded answer copy (n = 1, "WPA01.docx" opened as "WPA01.xxxx") or in
-    ''' the candidate's document (n = 2). objType names it from the document: "document" is the
-    ''' document itself, else a member path such as "PageSetup" or "Paragraphs.Range.Font", whose first
-    ''' member is indexed by objData when it is given (a number, or a name such as a shape's). Nothing
-    ''' when it is not there.
+    ''' The row's object, as 004's CSFWORD2016.getObject finds it, in the decoded answer copy (n = 1,
+    ''' "WPA01.docx" opened as "WPA01.xxxx", the first opened) or in the candidate's document (n = 2).
+    ''' objType picks the object; objData is its index or name. Nothing when it is not there.
     ''' </summary>
     Public Function getObject(ByVal n As Integer) As Object
         Try
-            Dim o As Object = _wd.Documents.Item(If(n = 1, _currentFile.Replace("docx", "xxxx"), _currentFile))
-            Dim members() As String = objType.Split("."c)
-            If members(0) <> "document" Then o = CallByName(o, members(0), CallType.Get)
-            If objData <> "" Then o = CallByName(o, "Item", CallType.Get, If(IsNumeric(objData), CInt(objData), objData))
-            For i As Integer = 1 To members.Length - 1
-                o = CallByName(o, members(i), CallType.Get)
-            Next
-            Return o
+            Dim doc As Object = _wd.Documents.Item(If(n = 1, Path.GetFileNameWithoutExtension(_currentFile) & ".xxxx", _currentFile))
+            Select Case objType
+                Case "文件", "document"
+                    Return doc
+                Case "內容", "content"
+                    Return doc.Content
+                Case "版面設定", "pagesetup"
+                    Return doc.PageSetup
+                Case "節", "section"
+                    Return doc.Sections(Convert.ToInt32(objData)).PageSetup
+                Case "摘要資訊", "property"
+                    Return doc.BuiltInDocumentProperties(objData)
+                Case "段落", "paragraph"
+                    Return doc.Paragraphs(Convert.ToInt32(objData))
+                Case "段落文字", "paragraph_text"
+                    Return doc.Paragraphs(Convert.ToInt32(objData)).Range
+                Case "字型", "font"
+                    Return doc.Paragraphs(Convert.ToInt32(objData)).Range.Font
+                Case "表格", "table"
+                    Return doc.Tables(Convert.ToInt32(objData))
+                Case "圖案", "shape"
+                    Return getHShape(doc, objData)
+            End Select
         Catch ex As Exception
             _Log.WriteLine(num + " error =>" + ex.Message)
-            Return Nothing
         End Try
+        Return Nothing
     End Function
 
     ''' <summary>The candidate's document has the row's object.</summary>

@@ -126,7 +126,7 @@ Public Class ValvilixRunTests
     Public Sub Word_CCU1_AZeroPointRecordThatFailsCostsTheNextRecordItsPoints()
         Document(Path.Combine(_dir, "WPA01.docx"), True, 1440)
         MakeKey("WPA01.ans", Path.Combine(_dir, "WPA01.docx"), "WPA01.doc_",
-                "版面方向錯誤|1|0|1|WPA01.docx|PageSetup||列印方向", "上邊界錯誤|2|5|2|WPA01.docx|PageSetup||TopMargin|1", "方向錯誤|3|3|1|WPA01.docx|PageSetup||列印方向")
+                "版面方向錯誤|1|0|1|WPA01.docx|版面設定||列印方向", "上邊界錯誤|2|5|2|WPA01.docx|版面設定||TopMargin|1", "方向錯誤|3|3|1|WPA01.docx|版面設定||列印方向")
         Document(Path.Combine(_dir, "cand", "WPA01.docx"), False, 1440)
 
         Run("CCU1|A123|Amy|Word|1|1|" & _dir & "/keys/|" & _dir & "/cand/|F1|T1")

@@ -7,7 +7,7 @@ Public Class ValvilixTests
     Public Sub ChineseLabel_ReadsBackTheSameThroughRsaAnd019()
         Dim dir As String = Path.Combine(Path.GetTempPath(), "valvilix_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
-        Dim plain As String() = {"WPA01.docx", "邊界設定錯誤|WPA01|5|1|WPA01.docx|PageSetup||列印方向"}
+        Dim plain As String() = {"WPA01.docx", "邊界設定錯誤|WPA01|5|1|WPA01.docx|版面設定||列印方向"}
         File.WriteAllLines(Path.Combine(dir, "WPA01.anw"), plain)
         Dim ans As String = Path.Combine(dir, "WPA01.ans")
         Assert.Equal(1, New BELVIFEN_rsa.anw(1, Path.Combine(dir, "WPA01.anw"), ans, "word").exec_code)
