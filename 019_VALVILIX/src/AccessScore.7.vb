@@ -56,11 +56,9 @@ Partial Public Class AccessScore
             Else
                 tolerance = Convert.ToDouble(_StrScore(10).ToLower)
             End If
-            If _StrScore(11) = "4" Then
-                ' Example: with field 10 = "x", a reference width of 1000 and a reference value of
-                ' 500, the tolerance is 920, so the candidate needs at least 1420.
-                ck_value = tolerance + Convert.ToDouble(ck_str)
-            End If
+            ' Example: with field 10 = "x", a reference width of 1000 and a reference value of
+            ' 500, the tolerance is 920, so the candidate needs at least 1420 (by height alike).
+            ck_value = tolerance + Convert.ToDouble(ck_str)
 
             If Convert.ToDouble(copy_str) >= ck_value Then
                 score_right = True
