@@ -12,6 +12,8 @@ Partial Public Class ExcelScore
     ''' a wrong member or index fails only at run time and is caught below.
     ''' </summary>
     Function getObject(ByVal sType As Integer, Optional ByVal cell As Integer = 0) As Object
+        ' 019's keys name a cell 儲存格 (execScore walks the cells of a range for it); the names below call it cell.
+        Dim objectStr As String = Me.objectStr.Replace("儲存格", "cell")
         Dim _returnObject As Object, xlsFile As String, tmpObject
         Dim cellAdd As String
         ' A cell of 0 means cellAdd is cellAddress as it stands. A positive cell becomes text,

@@ -112,7 +112,7 @@ Public Class ValvilixRunTests
     <Fact>
     Public Sub Excel_Y_SavesTheScoreScaledToTheAllottedPoints()
         Workbook(Path.Combine(_dir, "EXA01.xlsx"), "Total", 5)
-        MakeKey("EXA01.ans", Path.Combine(_dir, "EXA01.xlsx"), "EXA01.xls_", "標題錯誤|1|4|1|1|Sheet1|A1|cell|資料", "數值錯誤|2|6|1|1|Sheet1|A2|cell|資料")
+        MakeKey("EXA01.ans", Path.Combine(_dir, "EXA01.xlsx"), "EXA01.xls_", "標題錯誤|1|4|1|1|Sheet1|A1|儲存格|資料", "數值錯誤|2|6|1|1|Sheet1|A1:A2|儲存格|資料")
         Workbook(Path.Combine(_dir, "cand", "EXA01.xlsx"), "Total", 6)
 
         Run("Y|A123|Amy|Excel|P1|1|" & _dir & "/keys/|" & _dir & "/cand/|20|EP01|E001")
