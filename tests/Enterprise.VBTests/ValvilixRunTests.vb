@@ -41,10 +41,14 @@ Public Class ValvilixRunTests
         IO.File.WriteAllBytes(Path.Combine(_dir, "keys", copy), coded)
     End Sub
 
-    Private Sub Run(ByVal args As String)
+    ''' <summary>Runs VALVILIX.exe; with answerBoxes, a message box it shows is answered with Enter (xdotool).</summary>
+    Private Sub Run(ByVal args As String, Optional ByVal answerBoxes As Boolean = False)
         Dim info As New ProcessStartInfo("mono", """" & Path.Combine(_dir, "VALVILIX.exe") & """ """ & args & """") With {.UseShellExecute = False, .WorkingDirectory = _dir}
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         Using p As Process = Process.Start(info)
+            While answerBoxes AndAlso Not p.WaitForExit(1000)
+                Process.Start("xdotool", "key Return").WaitForExit()
+            End While
             If Not p.WaitForExit(120000) Then
                 p.Kill()
                 Throw New TimeoutException("VALVILIX.exe " & args)
@@ -120,6 +124,18 @@ Public Class ValvilixRunTests
         Assert.Contains("第1題:設定正確，得4分", Text("T3Oascore.log"))
         Assert.Contains("第2題:數值錯誤", Text("T3Oascore.log"))
         Assert.Equal("EP01|E001|A123|1|8|Y" & vbLf, Rows("Temp/ans.mdb", "select * from OAANS"))
+    End Sub
+
+    <Fact>
+    Public Sub Y_WhenTheScoreCannotBeSavedARowWithScore0AndStatusNIsTried()
+        Workbook(Path.Combine(_dir, "EXA01.xlsx"), "Total", 5)
+        MakeKey("EXA01.ans", Path.Combine(_dir, "EXA01.xlsx"), "EXA01.xls_", "標題錯誤|1|4|1|1|Sheet1|A1|儲存格|資料")
+        Workbook(Path.Combine(_dir, "cand", "EXA01.xlsx"), "Total", 5)
+        Rows("Temp/ans.mdb", "CREATE TRIGGER busy BEFORE INSERT ON OAANS WHEN NEW.Status = 'Y' BEGIN SELECT RAISE(ABORT, 'database is locked'); END")
+
+        Run("Y|A123|Amy|Excel|P1|1|" & _dir & "/keys/|" & _dir & "/cand/|20|EP01|E001", True)
+
+        Assert.Equal("EP01|E001|A123|1|0|N" & vbLf, Rows("Temp/ans.mdb", "select * from OAANS"))
     End Sub
 
     <Fact>
