@@ -8,12 +8,18 @@ namespace RalnoVexProcessService
     /// <summary>
     /// Scores one question: RalnoVexProcessService &lt;Word|Excel|PowerPoint&gt; &lt;question id&gt; &lt;candidate file&gt; &lt;answer key .ans&gt;.
     /// Prints the scoring steps (msg_dt), OutputStr and the score; the scorers log to wolog.log beside the program.
+    /// With no arguments it runs as the service that ValdaLor installs, starts and stops.
     /// </summary>
     static class Program
     {
         static int Main(string[] args)
         {
             Console.OutputEncoding = new System.Text.UTF8Encoding(false);
+            if (args.Length == 0)
+            {
+                // Started by the service manager (ValdaLor's services screen): it runs until the manager stops it.
+                System.Threading.Thread.Sleep(System.Threading.Timeout.Infinite);
+            }
             if (args.Length != 4)
             {
                 Console.WriteLine("RalnoVexProcessService <Word|Excel|PowerPoint> <question id> <candidate file> <answer key .ans>");

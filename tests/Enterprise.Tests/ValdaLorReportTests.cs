@@ -136,7 +136,10 @@ namespace Enterprise.Tests
                 File.Copy(file, Path.Combine(svc, Path.GetFileName(file)), true);
             foreach (string cmd in new[] { "install.cmd", "uninstall.cmd" })
                 File.Copy(Path.Combine(Repo, "013_SydeRio", "host", cmd), Path.Combine(svc, cmd));
-            File.Copy(bin + "RalnoVexProcessService.exe", Path.Combine(_dir, "score", "RalnoVexProcessService.exe"));
+            foreach (string file in Directory.GetFiles(bin, "*.dll").Concat(new[] { bin + "RalnoVexProcessService.exe" }))
+                File.Copy(file, Path.Combine(_dir, "score", Path.GetFileName(file)), true);
+            foreach (string cmd in new[] { "install.cmd", "uninstall.cmd" })
+                File.Copy(Path.Combine(Repo, "016_RalnoVex", "service", cmd), Path.Combine(_dir, "score", cmd));
             int port = ProgramRunner.FreePort();
             File.WriteAllText(Path.Combine(svc, "BELVIFENExamService.exe.config"), File.ReadAllText(bin + "BELVIFENExamService.exe.config").Replace("\"8080\"", "\"" + port + "\""));
             File.Copy(bin + "BELVIFENExam.ini", Path.Combine(svc, "BELVIFENExam.ini"));
@@ -166,7 +169,15 @@ namespace Enterprise.Tests
             WaitFor(() => list.Items[0].SubItems[1].Text == "BELVIFENExamService is out of service.");
             Find<Button>(form, "btnUninstall").PerformClick();
             WaitFor(() => list.Items[0].SubItems[1].Text == "BELVIFENExamService is not installed.");
-            Assert.Equal(new[] { "Install BELVIFENExamService?", "Examinees may not log in.", "Examinees may log in.", "Stop BELVIFENExamService ?", "Uninstall BELVIFENExamService ?" }, _seen);
+            list.Items[0].Selected = false;
+            list.Items[1].Selected = true;
+            foreach (var step in new[] { Tuple.Create("btnInstall", "is running."), Tuple.Create("btnStop", "is out of service."), Tuple.Create("btnUninstall", "is not installed.") })
+            {
+                Find<Button>(form, step.Item1).PerformClick();
+                WaitFor(() => list.Items[1].SubItems[1].Text == "RalnoVexProcessService " + step.Item2);
+            }
+            Assert.Equal(new[] { "Install BELVIFENExamService?", "Examinees may not log in.", "Examinees may log in.", "Stop BELVIFENExamService ?", "Uninstall BELVIFENExamService ?",
+                "Install RalnoVexProcessService?", "Stop RalnoVexProcessService ?", "Uninstall RalnoVexProcessService ?" }, _seen);
         }
 
         [Fact]
