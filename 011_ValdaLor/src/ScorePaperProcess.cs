@@ -748,7 +748,7 @@ namespace ValdaLor
             {
                 if (File.Exists(sFilePath))
                 {
-                    System.Diagnostics.Process.Start(Path.DirectorySeparatorChar == '\\' ? "explorer.exe" : "xdg-open", "file:///" + sFilePath.Replace('\\', '/').TrimStart('/'));
+                    System.Diagnostics.Process.Start(modSystem.DesktopOpen(sFilePath));
                 }
             }
             catch (Exception err)

@@ -747,7 +747,7 @@ namespace ValdaLor
                                                 modSystem.myResource.GetString("General", "MSG_Title"), MessageBoxButtons.OK, MessageBoxIcon.Information);
 
                 if (Directory.Exists(StateInfo.sExportRoot))
-                    Process.Start(StateInfo.sExportRoot);
+                    Process.Start(modSystem.DesktopOpen(StateInfo.sExportRoot));
             }
         }
 

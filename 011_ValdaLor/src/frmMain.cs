@@ -9,7 +9,7 @@ namespace ValdaLor
     /// <summary>
     /// 主畫面：考生清單，開啟各對話框及選取考生的成績單處理
     /// </summary>
-    public partial class frmMain : Form
+    public class frmMain : Form
     {
         private DataGridView dgvExaminee = new DataGridView { Name = "dgvExaminee", Dock = DockStyle.Fill, ReadOnly = true, MultiSelect = false,
             AllowUserToAddRows = false, SelectionMode = DataGridViewSelectionMode.FullRowSelect };
@@ -25,8 +25,8 @@ namespace ValdaLor
             AddButton("btnAddExaminee", (s, e) => OpenDialog(new frmExaminee(null)));
             AddButton("btnEditExaminee", (s, e) => { if (SelectedExaminee != null) OpenDialog(new frmExaminee(SelectedExaminee)); });
             AddButton("btnExportANS", (s, e) => OpenDialog(new frmExportANS()));
-            AddButton("btnReport", (s, e) => OpenReport());
-            AddButton("btnService", (s, e) => OpenService());
+            AddButton("btnReport", (s, e) => OpenDialog(new frmReport()));
+            AddButton("btnService", (s, e) => OpenDialog(new frmService(DBFunctions.IsLoginAvailable())));
             AddButton("btnGenerateScorePaper", (s, e) => ScorePaper("Generate"));
             AddButton("btnViewScorePaper", (s, e) => ScorePaper("View"));
             AddButton("btnPrintScorePaper", (s, e) => ScorePaper("Print"));
@@ -72,8 +72,28 @@ namespace ValdaLor
             return ObraBex.Common.GetExamSetting(modSystem.GetConfigSection(examinee.ITEMCLASSNAME), "ScoreByRounding", "NO") == "YES";
         }
 
-        partial void OpenReport();
-        partial void OpenService();
-        partial void ScorePaper(string sAction);
+        /// <summary>
+        /// 選取考生的成績單：產生、查看、列印
+        /// </summary>
+        private void ScorePaper(string sAction)
+        {
+            Examinee examinee = SelectedExaminee;
+            if (examinee == null)
+                return;
+            try
+            {
+                if (sAction == "Generate")
+                    ScorePaperProcess.Generate(modSystem.myConfig.sSCRDir, examinee, ScoreByRounding(examinee), false);
+                else if (sAction == "View")
+                    ScorePaperProcess.View(modSystem.myConfig.sSCRDir, examinee);
+                else
+                    ScorePaperProcess.Print(modSystem.myConfig.sSCRDir, examinee, ScoreByRounding(examinee), false);
+            }
+            catch (Exception ex)
+            {
+                modSystem.myLog.WriteLog("x frmMain.ScorePaper(" + sAction + "): " + ex.Message);
+                MessageBox.Show(ex.Message, modSystem.myResource.GetString("General", "MSG_Title"), MessageBoxButtons.OK, MessageBoxIcon.Warning);
+            }
+        }
     }
 }

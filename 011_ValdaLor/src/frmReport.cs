@@ -295,7 +295,7 @@ namespace ValdaLor {
                 toolStripStatusLabel1.Text = "";
                 if (sheets > 0) {
                     System.Diagnostics.Process excelFile = new System.Diagnostics.Process();
-                    excelFile.StartInfo.FileName = sExcelFileName;
+                    excelFile.StartInfo = modSystem.DesktopOpen(sExcelFileName);
                     excelFile.Start();
 
                     modSystem.myLog.WriteLog("btnExportExcel_Click()：" + sheets.ToString() + " sheets of " + sExcelFileName + ".");

@@ -32,6 +32,15 @@ namespace ValdaLor
             return aryItemClass.Where(x => x != "" && sName.StartsWith(x.ToUpper())).OrderByDescending(x => x.Length).FirstOrDefault() ?? sName;
         }
 
+        /// <summary>
+        /// 以桌面的預設程式開啟檔案或資料夾：Windows 交給 shell，其他系統交給 xdg-open (Mono 的 shell execute 開不了)
+        /// </summary>
+        public static System.Diagnostics.ProcessStartInfo DesktopOpen(string sPath)
+        {
+            return Path.DirectorySeparatorChar == '\\' ? new System.Diagnostics.ProcessStartInfo(sPath)
+                : new System.Diagnostics.ProcessStartInfo("xdg-open", "\"" + sPath.Replace('\\', '/') + "\"");
+        }
+
         public static void DeleteFolder(string sPath)
         {
             if (Directory.Exists(sPath))

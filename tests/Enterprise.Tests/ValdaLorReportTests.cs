@@ -204,7 +204,7 @@ namespace Enterprise.Tests
             string opened = Opener();
             Find<Button>(main, "btnViewScorePaper").PerformClick();
             WaitFor(() => File.Exists(opened));
-            Assert.Equal("file://" + _dir + "/SCR/ScorePaper/E3/B2_Score.PDF\n", File.ReadAllText(opened));
+            Assert.Equal(_dir + "/SCR/ScorePaper/E3/B2_Score.PDF\n", File.ReadAllText(opened));
             foreach (string part in new[] { "TQCScoreReport", "Name:Amy", "ID:A1", "Right/points:1/40", "Wrong/pointsoff:1/-10", "Questions/coursescore:2/30", "30/Failed" })
                 Assert.Contains(part, text["E1"]);
             Assert.Contains("80/Passed", text["E3"]);
