@@ -58,8 +58,8 @@ Public Class progress
         Return -1
     End Function
     Public Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles b1.Click
-        ' root must end with a path separator.
-        System.Diagnostics.Process.Start("xdg-open", """" & root & "score.txt""")
+        ' root ends with a path separator; Form2's folders end with \, which the opener must get as this machine's.
+        System.Diagnostics.Process.Start("xdg-open", """" & (root & "score.txt").Replace("\"c, IO.Path.DirectorySeparatorChar) & """")
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles b3.Click

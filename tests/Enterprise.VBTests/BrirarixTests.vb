@@ -143,7 +143,7 @@ Public Class BrirarixTests
         Find(Of TextBox)(f, "num").Text = "101"
         Find(Of TextBox)(f, "txtAnsFile").Text = Path.Combine(dirs(0), "EXA01.xls_")
         Find(Of TextBox)(f, "txtAnsFile1").Text = Path.Combine(dirs(0), "EXA01.ans")
-        Find(Of TextBox)(f, "txtScoreFile").Text = dirs(1) & "/"
+        Find(Of TextBox)(f, "txtScoreFile").Text = dirs(1) & "\"   ' as its folder picker ends it
         CloseBoxes(Sub() Find(Of Button)(f, "Button6").PerformClick())
 
         Assert.Contains("本題原始配分:8，實得總分為3", File.ReadAllText(Path.Combine(dirs(1), "score.txt")))
