@@ -31,13 +31,16 @@ namespace Enterprise.Tests
             ValdaLor.GetType("ValdaLor.modSystem").GetField("examinees").SetValue(null, CalreNia.DBFunctions.GetExaminees(1).ToList());
         }
 
-        /// <summary>The desktop's opener (xdg-open, which Mono's shell execute hands files and folders to): notes what it is given.</summary>
+        /// <summary>The desktop's opener (xdg-open) and the printer (CUPS' lp): note what they are given.</summary>
         private string Opener()
         {
             string bin = Path.Combine(_dir, "opener"), opened = Path.Combine(_dir, "opened.txt");
             Directory.CreateDirectory(bin);
-            File.WriteAllText(Path.Combine(bin, "xdg-open"), "#!/bin/sh\necho \"$1\" >> " + opened + "\n");
-            Process.Start("chmod", "+x " + Path.Combine(bin, "xdg-open")).WaitForExit();
+            foreach (string program in new[] { "xdg-open", "lp" })
+            {
+                File.WriteAllText(Path.Combine(bin, program), "#!/bin/sh\necho \"$1\" >> " + opened + "\n");
+                Process.Start("chmod", "+x " + Path.Combine(bin, program)).WaitForExit();
+            }
             if (!Environment.GetEnvironmentVariable("PATH").StartsWith(bin))
                 Environment.SetEnvironmentVariable("PATH", bin + ":" + Environment.GetEnvironmentVariable("PATH"));
             return opened;
@@ -205,6 +208,8 @@ namespace Enterprise.Tests
             Find<Button>(main, "btnViewScorePaper").PerformClick();
             WaitFor(() => File.Exists(opened));
             Assert.Equal(_dir + "/SCR/ScorePaper/E3/B2_Score.PDF\n", File.ReadAllText(opened));
+            Find<Button>(main, "btnPrintScorePaper").PerformClick();
+            Assert.Matches("_B2.pdf\n$", File.ReadAllText(opened));
             foreach (string part in new[] { "TQCScoreReport", "Name:Amy", "ID:A1", "Right/points:1/40", "Wrong/pointsoff:1/-10", "Questions/coursescore:2/30", "30/Failed" })
                 Assert.Contains(part, text["E1"]);
             Assert.Contains("80/Passed", text["E3"]);
