@@ -53,7 +53,8 @@ namespace Enterprise.Tests
                     string.Format(row, "E3", "Excel", 4, Enc("A1"), Enc("Amy"), "P02-1", "0900", "1000"),
                     string.Format(row, "E4", "Excel", 5, Enc("A1"), Enc("Amy"), "P02-1", "1000", "1100") }));
 
-            SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
+            WindowsFormsSynchronizationContext.AutoInstall = false;   // else the next Control made puts Mono's back
+            SynchronizationContext.SetSynchronizationContext(new ThisThreadContext());
             _closer.Tick += CloseModals;
             _closer.Start();
             ValdaLor.GetType("ValdaLor.Program").GetMethod("Init", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, null);
@@ -65,6 +66,15 @@ namespace Enterprise.Tests
             _closer.Dispose();
             foreach (Form form in Application.OpenForms.Cast<Form>().ToList())
                 form.Dispose();
+        }
+
+        /// <summary>Posts to the thread that made it, as WinForms' context does on a program's one UI thread. Mono's
+        /// WindowsFormsSynchronizationContext posts to the first thread that made one, and xunit may run the next test on another.</summary>
+        private sealed class ThisThreadContext : SynchronizationContext
+        {
+            private readonly Control _control = new Control();
+            public ThisThreadContext() { _control.CreateControl(); }
+            public override void Post(SendOrPostCallback d, object state) { _control.BeginInvoke(d, new[] { state }); }
         }
 
         private static string Enc(string s) { return ExamServiceHost.Enc(s); }
