@@ -95,7 +95,39 @@ namespace Microsoft.Office.Interop.Excel
         public void Save() { }
         public void SaveAs(object Filename = null, object FileFormat = null, object Password = null, object WriteResPassword = null,
             object ReadOnlyRecommended = null, object CreateBackup = null, object AccessMode = null, object ConflictResolution = null,
-            object AddToMru = null, object TextCodepage = null, object TextVisualLayout = null, object Local = null) { Saved = true; }
+            object AddToMru = null, object TextCodepage = null, object TextVisualLayout = null, object Local = null)
+        {
+            // The cell values of each worksheet, written as an OpenXml workbook whatever FileFormat asks.
+            string file = Convert.ToString(Filename).Replace('\\', '/');
+            using (var doc = SpreadsheetDocument.Create(file, DocumentFormat.OpenXml.SpreadsheetDocumentType.Workbook))
+            {
+                var wbPart = doc.AddWorkbookPart();
+                wbPart.Workbook = new S.Workbook(new S.Sheets());
+                uint id = 1;
+                foreach (Worksheet ws in Sheets.OfType<Worksheet>())
+                {
+                    var data = new S.SheetData();
+                    foreach (var row in ws.Data.Where(d => d.Value.Value != null && !(d.Value.Value is DBNull)).GroupBy(d => d.Key >> 16).OrderBy(g => g.Key))
+                        data.Append(new S.Row(row.OrderBy(d => d.Key).Select(d => NewCell(d.Key, d.Value.Value))) { RowIndex = (uint)row.Key });
+                    var part = wbPart.AddNewPart<WorksheetPart>();
+                    part.Worksheet = new S.Worksheet(data);
+                    wbPart.Workbook.Sheets.Append(new S.Sheet { Name = ws.Name, SheetId = id++, Id = wbPart.GetIdOfPart(part) });
+                }
+            }
+            FullName = file; Name = System.IO.Path.GetFileName(file); Path = System.IO.Path.GetDirectoryName(file); Saved = true;
+        }
+
+        static S.Cell NewCell(long key, object value)
+        {
+            var cell = new S.Cell { CellReference = Ref.Address((int)(key >> 16), (int)(key & 0xFFFF), false) };
+            if (value is string || value is bool || value is DateTime || !(value is IConvertible))
+            {
+                cell.DataType = S.CellValues.InlineString;
+                cell.InlineString = new S.InlineString(new S.Text(Convert.ToString(value)));
+            }
+            else cell.CellValue = new S.CellValue(Convert.ToDouble(value).ToString(CultureInfo.InvariantCulture));
+            return cell;
+        }
         public void Close(object SaveChanges = null, object Filename = null, object RouteWorkbook = null)
         {
             ((Application)Application).Workbooks.Remove(this);
