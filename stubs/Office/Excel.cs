@@ -92,7 +92,6 @@ namespace Microsoft.Office.Interop.Excel
         public bool Saved { get; set; }
 
         public void Activate() { }
-        public void Save() { }
         public void SaveAs(object Filename = null, object FileFormat = null, object Password = null, object WriteResPassword = null,
             object ReadOnlyRecommended = null, object CreateBackup = null, object AccessMode = null, object ConflictResolution = null,
             object AddToMru = null, object TextCodepage = null, object TextVisualLayout = null, object Local = null)

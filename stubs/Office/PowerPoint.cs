@@ -86,7 +86,6 @@ namespace Microsoft.Office.Interop.PowerPoint
         public object SlideShowSettings { get { return new OfficeObject(); } }
         public object Windows { get { return new OfficeCollection<object>(); } }
         public MsoTriState Saved { get; set; }
-        public void Save() { }
         public void Close() { ((Application)Application).Presentations.Remove(this); }
     }
 

@@ -102,7 +102,6 @@ namespace Microsoft.Office.Interop.Word
         public Range Content { get { return new Range(this, _paras); } }
         public Range Range(object Start = null, object End = null) { return Content; }
         public void Activate() { }
-        public void Save() { }
         public void Close(object SaveChanges = null, object OriginalFormat = null, object RouteDocument = null) { ((Application)Application).Documents.Drop(this); }
     }
 
