@@ -2,9 +2,8 @@
 // here: the database a connection string names (Initial Catalog, a file; ".mdf" when it has no extension) is a
 // SQLite file, opened through Mono.Data.Sqlite; the server it names is this machine. The classes carry the
 // SqlClient names and members the project calls; the shadow file SqlClient.cs puts them under those names in
-// each consuming project. A stored procedure the database does not hold is answered plainly: it writes the rows
-// of its table-valued parameter (or the row of its input parameters) to the table of its name, and its integer
-// output parameters (@Rows) count them.
+// each consuming project. Stored procedures are the database's own, in its table StoredProcedures (see
+// TQCexamonline.sql), run with the command's parameters.
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -226,10 +225,18 @@ namespace SqlServer
         public override void Cancel() { }
         public override void Prepare() { }
 
+        /// <summary>The rows affected; SELECT … INTO counts the rows of the table it made, as SQL Server does.</summary>
         public override int ExecuteNonQuery()
         {
             if (CommandType == CommandType.StoredProcedure) return RunProcedure();
-            using (SqliteCommand cmd = Translate()) return Run(() => cmd.ExecuteNonQuery());
+            using (SqliteCommand cmd = Translate())
+            {
+                int rows = Run(() => cmd.ExecuteNonQuery());
+                Match into = Regex.Match(cmd.CommandText, @"^CREATE (?:TEMP )?TABLE (\S+) AS SELECT ");
+                if (!into.Success) return rows;
+                using (var count = new SqliteCommand("SELECT count(*) FROM " + into.Groups[1].Value, cmd.Connection))
+                    return Convert.ToInt32(Run(() => count.ExecuteScalar()));
+            }
         }
 
         public override object ExecuteScalar()
@@ -239,7 +246,7 @@ namespace SqlServer
 
         protected override DbDataReader ExecuteDbDataReader(CommandBehavior behavior)
         {
-            SqliteCommand cmd = Translate();
+            SqliteCommand cmd = CommandType == CommandType.StoredProcedure ? Procedure() : Translate();
             return Run(() => cmd.ExecuteReader(behavior));
         }
 
@@ -265,37 +272,66 @@ namespace SqlServer
         /// <summary>The SQLite command for the T-SQL text, its parameters bound by name.</summary>
         private SqliteCommand Translate()
         {
-            var cmd = new SqliteCommand(TSql.Translate(CommandText), Open());
-            foreach (SqlParameter parameter in Parameters)
-                cmd.Parameters.Add(new SqliteParameter(parameter.Marker, JetFunctions.ToSqlite(parameter.Value)));
+            return Bind(new SqliteCommand(TSql.Translate(CommandText), Open()));
+        }
+
+        /// <summary>The parameters bound by name; a date-typed one as the database keeps dates.</summary>
+        private SqliteCommand Bind(SqliteCommand cmd)
+        {
+            var dates = new[] { SqlDbType.DateTime, SqlDbType.SmallDateTime, SqlDbType.Date, SqlDbType.DateTime2 };
+            foreach (SqlParameter parameter in Parameters.Cast<SqlParameter>().Where(p => p.SqlDbType != SqlDbType.Structured))
+                cmd.Parameters.Add(new SqliteParameter(parameter.Marker, dates.Contains(parameter.SqlDbType) && !(parameter.Value is DBNull) && parameter.Value != null
+                    ? TSql.ToDate(parameter.Value) : JetFunctions.ToSqlite(parameter.Value)));
             return cmd;
         }
 
         /// <summary>
-        /// A stored procedure, answered plainly: the rows of its table-valued parameter, or else one row of its input
-        /// parameters, are written to the table of its name (made from their columns if the database lacks it);
-        /// integer output parameters get the count.
+        /// The stored procedure's SQLite command: its definition from the database's StoredProcedures, its parameters bound,
+        /// the rows of a table-valued one in the temporary table of its name ([@dt]). A procedure the database does not hold
+        /// fails as on SQL Server.
+        /// </summary>
+        private SqliteCommand Procedure()
+        {
+            SqliteConnection sqlite = Open();
+            string name = Regex.Replace(CommandText.Trim(), @"^\[?dbo\]?\.", "", RegexOptions.IgnoreCase).Trim('[', ']');
+            object definition = null;
+            using (var find = new SqliteCommand("SELECT Definition FROM StoredProcedures WHERE Name = @name", sqlite))
+            {
+                find.Parameters.Add(new SqliteParameter("@name", name));
+                try { definition = find.ExecuteScalar(); } catch (SqliteException) { }
+            }
+            if (definition == null || definition is DBNull)
+                throw new SqlServerException("Could not find stored procedure '" + name + "'.");
+            foreach (SqlParameter table in Parameters.Cast<SqlParameter>().Where(p => p.SqlDbType == SqlDbType.Structured))
+            {
+                var rows = (DataTable)table.Value;
+                var columns = rows.Columns.Cast<DataColumn>().Select(c => c.ColumnName).ToList();
+                using (var create = new SqliteCommand("DROP TABLE IF EXISTS temp.[" + table.Marker + "]; CREATE TEMP TABLE [" + table.Marker + "] ([" + string.Join("], [", columns) + "])", sqlite))
+                    Run(() => create.ExecuteNonQuery());
+                SqlBulkCopy.WriteRows(sqlite, table.Marker, rows, columns, true);
+            }
+            return Bind(new SqliteCommand((string)definition, sqlite));
+        }
+
+        /// <summary>
+        /// Runs a stored procedure; its output parameters take the values of the columns of their names (@Rows) in the
+        /// first row of the last row set it gives. The rows its statements affected are counted.
         /// </summary>
         private int RunProcedure()
         {
-            SqliteConnection sqlite = Open();
-            string table = Regex.Replace(CommandText.Trim(), @"^\[?dbo\]?\.", "", RegexOptions.IgnoreCase).Trim('[', ']');
-            var inputs = Parameters.Cast<SqlParameter>().Where(p => p.Direction == ParameterDirection.Input).ToList();
-            var rows = inputs.Where(p => p.SqlDbType == SqlDbType.Structured).Select(p => p.Value as DataTable).FirstOrDefault();
-            if (rows == null)
+            var outputs = Parameters.Cast<SqlParameter>().Where(p => p.Direction != ParameterDirection.Input).ToList();
+            using (SqliteCommand cmd = Procedure())
+            using (SqliteDataReader reader = Run(() => cmd.ExecuteReader()))
             {
-                rows = new DataTable();
-                foreach (SqlParameter parameter in inputs)
-                    rows.Columns.Add(parameter.Marker.Substring(1), typeof(object));
-                rows.Rows.Add(inputs.Select(p => p.Value ?? DBNull.Value).ToArray());
+                do
+                    if (Run(() => reader.Read()))
+                        for (int i = 0; i < reader.FieldCount; i++)
+                            foreach (SqlParameter output in outputs.Where(p => p.Marker == reader.GetName(i)))
+                                output.Value = reader.GetValue(i);
+                while (Run(() => reader.NextResult()));
+                reader.Close();
+                return reader.RecordsAffected;
             }
-            var columns = rows.Columns.Cast<DataColumn>().Select(c => "[" + c.ColumnName + "]");
-            using (var create = new SqliteCommand("CREATE TABLE IF NOT EXISTS [" + table + "] (" + string.Join(", ", columns) + ")", sqlite))
-                Run(() => create.ExecuteNonQuery());
-            int count = SqlBulkCopy.WriteRows(sqlite, table, rows, rows.Columns.Cast<DataColumn>().Select(c => c.ColumnName).ToList(), true);
-            foreach (SqlParameter output in Parameters.Cast<SqlParameter>().Where(p => p.Direction != ParameterDirection.Input))
-                output.Value = output.SqlDbType == SqlDbType.Int || output.SqlDbType == SqlDbType.BigInt ? (object)count : DBNull.Value;
-            return count;
         }
     }
 

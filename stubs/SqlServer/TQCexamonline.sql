@@ -30,3 +30,30 @@ CREATE TABLE KeyinApplyTemp (Name NVARCHAR(50), Score1 FLOAT, ErrRatio1 FLOAT, S
   ExamPlaceNo NVARCHAR(7), IsAbset BIT, paydate DATETIME, IsApply BIT, hasScore3 BIT, insertUser NVARCHAR(20), insertDate DATETIME,
   UpdateIP NVARCHAR(40), APNo NVARCHAR(3));
 CREATE TABLE KeyinApply AS SELECT * FROM KeyinApplyTemp;
+ALTER TABLE KeyinApply ADD paystatus NVARCHAR(1) AS (CASE WHEN paydate IS NULL THEN '0' ELSE '1' END);
+-- The stored procedures the parts call, as the stand-in runs them: SQLite statements over the procedure's @parameters;
+-- a table-valued parameter is the table [@name]; an output parameter takes the column of its name ([@ExamNo]) in the
+-- last row set. A caller's own procedure (CalreNia's UploadScoreTable) is added here by whoever names it.
+CREATE TABLE StoredProcedures (Name NVARCHAR(128) PRIMARY KEY, Definition TEXT);
+INSERT INTO StoredProcedures VALUES
+-- 018 上傳: a typing session of the place, day and subject (ENG EN, CHN CH, JPN JP, NUM NB), numbered on from the last
+('spInsertExamMT_KeyInUpload', '
+WITH s(prefix) AS (SELECT @ExamPlaceNo || CASE @SubjectNo WHEN ''ENG'' THEN ''EN'' WHEN ''CHN'' THEN ''CH'' WHEN ''JPN'' THEN ''JP'' ELSE ''NB'' END)
+INSERT INTO ExamMT (ExamPlaceNo, ExamNo, ExamDate, APNo)
+  SELECT @ExamPlaceNo, prefix || substr(''00'' || (SELECT coalesce(max(CAST(substr(ExamNo, -3) AS INTEGER)), 0) + 1 FROM ExamMT WHERE ExamNo LIKE prefix || ''%''), -3), @ExamDate, @APNo FROM s;
+SELECT ExamNo AS [@ExamNo] FROM ExamMT WHERE rowid = last_insert_rowid();'),
+-- 018 上傳 to a new session: the uploaded rows' examinees and scores
+('spInsertPersonalDataByDT_KeyInUpload', '
+INSERT INTO Apply (ExamPlaceNo, ExamNo, PersonalID, APNo, Score1, ErrRatio1, Score2, ErrRatio2, Score3, ErrRatio3, ISABSET, Grade, Result,
+    Paydate, UpdateDT, UpdateUser, UpdateIP)
+  SELECT @ExamPlaceNo, @ExamNo, PersonID, APNo, Score1, ErrRatio1, Score2, ErrRatio2, Score3, ErrRatio3, IsAbset, Grade, result, paydate,
+    getdate(), @UserID, @UserIP FROM [@dt] WHERE PersonID IS NOT NULL;
+SELECT changes() AS [@Rows];'),
+-- 018 上傳 to an existing session: one who had not applied, with the scores, kept in KeyinApply
+('spInsertErrExamineeAndScore_KeyInUpload', '
+INSERT INTO KeyinApply (Name, PersonID, ExamPlaceNo, dt_ExamDate, APNo, Score1, ErrRatio1, Score2, ErrRatio2, IsApply, insertUser, insertDate)
+  VALUES (@NameChi, @PersonalID, @ExamPlaceNo, @ExamDate, @Apno, nullif(@Score1, ''''), nullif(@Err1, ''''), nullif(@Score2, ''''),
+    nullif(@Err2, ''''), 0, @UserID, getdate());'),
+-- 018 NoUpdateRoster: the user's keyed-in rows that are not in Apply, then cleared
+('sp_ExportKeyinApplyNotYetUpdate', 'SELECT * FROM KeyinApply WHERE insertUser = @userid;'),
+('sp_DeleteApplyTempByUserID', 'DELETE FROM KeyinApply WHERE insertUser = @userid;');

@@ -46,6 +46,10 @@ namespace Enterprise.Tests
             scores.Columns.Add("SCORE", typeof(double));
             scores.Rows.Add("A1", 2.5);
             scores.Rows.Add("B2", 3);
+            Exception missing = Assert.ThrowsAny<Exception>(() => DBFunctions.UploadScoreTable(db, scores, "dbo.spUploadScore"));
+            Assert.Equal("Could not find stored procedure 'spUploadScore'.", missing.Message);
+            Sql("create table ScoreUpload (CARDID, SCORE); insert into StoredProcedures values ('spUploadScore', " +
+                "'INSERT INTO ScoreUpload SELECT CARDID, SCORE FROM [@dt]; SELECT changes() AS [@Rows]')");
             Assert.Equal(2, DBFunctions.UploadScoreTable(db, scores, "dbo.spUploadScore"));
             DBFunctions.CloseSQLConnection(db);
 
@@ -53,7 +57,7 @@ namespace Enterprise.Tests
                 Sql("select UserID, UserName, token, ExamPlaceNo, ExamDate, ProcessDate > '2026' from UploadExamMdb_Log"));
             Assert.Equal("A1|50.0|30.5|80.5|1|admin|10.0.0.9\nB2||||||", Sql("select PersonalID, Score1, Score2, Score3, ISABSET, UpdateUser, UpdateIP from Apply"));
             Assert.Equal("A1|Amy|10100|新增考生資料、變更考生姓名", Sql("select ID, Name, UpdateStatus, MemoData from ErrExaminee"));
-            Assert.Equal("A1|2.5\nB2|3.0", Sql("select * from spUploadScore"));
+            Assert.Equal("A1|2.5\nB2|3.0", Sql("select * from ScoreUpload"));
             Assert.Equal(0, DBFunctions.IsScoreUploaded(_conn, "P1", "2026/01/05"));
             Sql("update ExamMT set ScorePubDate = '2026-01-20 00:00:00'");
             Assert.Equal(2, DBFunctions.IsScoreUploaded(_conn, "P1", "2026/01/05"));
@@ -96,6 +100,10 @@ namespace Enterprise.Tests
             later.Join();
             Assert.Equal(1, rows);
             Assert.StartsWith("x ExecSQL：[ insert into Later values (1)  ] ", db.sLastError);
+            string lastError = db.sLastError;
+            db.ExecSQL("select * into LaterCopy from Later", out rows); // counts the rows copied, so it is not run again
+            Assert.Equal(1, rows);
+            Assert.Equal(lastError, db.sLastError);
 
             db.ExecSQL("select top 1 X from Later", out rows, out DataRow row);
             Assert.Equal("1", row["X"].ToString());

@@ -51,6 +51,91 @@ namespace Enterprise.Tests
             return file;
         }
 
+        /// <summary>A copy of the central database the build makes, opened as 018 opens it.</summary>
+        private static SqlServer.SqlConnection Central(string rows)
+        {
+            string db = Path.Combine(ProgramRunner.CopyOutput("TQCexamonline.mdf"), "TQCexamonline.mdf");
+            ExamServiceHost.Sql(db, rows);
+            var con = new SqlServer.SqlConnection("Data Source=127.0.0.1;Initial Catalog=" + Path.ChangeExtension(db, null) + ";Integrated Security=True");
+            con.Open();
+            return con;
+        }
+
+        /// <summary>A stored procedure's command as 018 builds it: name, then parameter name, type and value by threes.</summary>
+        private static SqlServer.SqlCommand Procedure(SqlServer.SqlConnection con, string name, params object[] parameters)
+        {
+            var cmd = new SqlServer.SqlCommand { Connection = con, CommandType = CommandType.StoredProcedure, CommandText = name };
+            for (int i = 0; i < parameters.Length; i += 3)
+                cmd.Parameters.Add((string)parameters[i], (SqlDbType)parameters[i + 1]).Value = parameters[i + 2];
+            return cmd;
+        }
+
+        [Fact]
+        public void UploadToANewSession_MakesTheSessionNumberedOn_AndAddsTheUploadedExamineesToApply()
+        {
+            using (var con = Central("insert into ExamMT (ExamPlaceNo, ExamNo, ExamDate, APNo) values ('P003', 'P003NB001', '2024/11/12', '005'), ('P003', 'P003EN004', '2024/11/12', '004')"))
+            {
+                // AddExamMT
+                var session = Procedure(con, "spInsertExamMT_KeyInUpload", "@ExamPlaceNo", SqlDbType.NVarChar, "P003", "@ExamDate", SqlDbType.NVarChar, "2024/11/13",
+                    "@UseExamID", SqlDbType.Int, 2, "@APNo", SqlDbType.NVarChar, "005", "@SubjectNo", SqlDbType.NVarChar, "NUM");
+                session.Parameters.Add("@ExamNo", SqlDbType.NVarChar, 9);
+                session.Parameters["@ExamNo"].Direction = ParameterDirection.Output;
+                Assert.Equal(1, session.ExecuteNonQuery());
+                Assert.Equal("P003NB002", session.Parameters["@ExamNo"].Value.ToString());
+
+                // bkw_DoWork's #temp table, then AddPersonalData(con, tempTableName, …): its rows as @dt
+                var temp = new SqlServer.SqlCommand("SELECT * INTO #temp_1 FROM KeyinApplyTemp", con);
+                temp.ExecuteNonQuery();
+                temp.CommandText = "INSERT INTO #temp_1 (Name, Score3, ErrRatio3, result, Grade, ExamName, PersonID, IsAbset, insertUser, UpdateIP, APNo) VALUES " +
+                    "('黃數一', 310, 1, '專業級', '3', 'NUM', 'H123456784', 1, 'U001', '10.0.0.1', '005'), ('鄭數三', null, null, '缺考', null, 'NUM', 'J123456786', 0, 'U001', '10.0.0.1', '005')";
+                temp.ExecuteNonQuery();
+                temp.CommandText = "SELECT * FROM #temp_1";
+                var rows = new DataTable();
+                new SqlServer.SqlDataAdapter(temp).Fill(rows);
+                var add = Procedure(con, "spInsertPersonalDataByDT_KeyInUpload", "@dt", SqlDbType.Structured, rows, "@OSubjectNo", SqlDbType.NVarChar, "NUM",
+                    "@ExamPlaceNo", SqlDbType.NVarChar, "P003", "@ExamDate", SqlDbType.NVarChar, "2024/11/13", "@ExamNo", SqlDbType.NVarChar, "P003NB002",
+                    "@ExampaperNo", SqlDbType.NVarChar, "N001", "@UserID", SqlDbType.NVarChar, "U001", "@UserIP", SqlDbType.NVarChar, "10.0.0.1");
+                add.Parameters.Add("@Rows", SqlDbType.Int);
+                add.Parameters["@Rows"].Direction = ParameterDirection.Output;
+                add.ExecuteNonQuery();
+
+                Assert.Equal("2", add.Parameters["@Rows"].Value.ToString());
+                Assert.Equal("P003|P003NB002|2024/11/13|005", ExamServiceHost.Sql(con.Database + ".mdf", "select * from ExamMT where ExamNo = 'P003NB002'").TrimEnd('|'));
+                Assert.Equal("H123456784|005|310.0|3|專業級|1|U001\nJ123456786|005|||缺考|0|U001",
+                    ExamServiceHost.Sql(con.Database + ".mdf", "select PersonalID, APNo, Score3, Grade, Result, ISABSET, UpdateUser from Apply where ExamNo = 'P003NB002' order by PersonalID"));
+            }
+        }
+
+        [Fact]
+        public void ExamineesWhoHadNotApplied_AreKeptForTheUser_ListedUnpaid_ExportedAndCleared()
+        {
+            using (var con = Central("insert into KeyinApply (Name, PersonID, IsApply, paydate, insertUser) values ('林已付', 'K123456785', 1, '2024-11-01 00:00:00', 'U002')"))
+            {
+                // AddErrExamineeAndScore, for a row of the sheet whose examinee had not applied
+                Procedure(con, "spInsertErrExamineeAndScore_KeyInUpload", "@ExamPlaceNo", SqlDbType.NVarChar, "P001", "@ExamDate", SqlDbType.NVarChar, "2024/11/12",
+                    "@PersonalID", SqlDbType.NVarChar, "D123456783", "@NameChi", SqlDbType.NVarChar, "陳大同", "@Apno", SqlDbType.NVarChar, "004",
+                    "@ExampaperNo", SqlDbType.NVarChar, "E001", "@Score1", SqlDbType.NVarChar, "30", "@Err1", SqlDbType.NVarChar, "1",
+                    "@Score2", SqlDbType.NVarChar, "", "@Err2", SqlDbType.NVarChar, "", "@UserID", SqlDbType.NVarChar, "U001").ExecuteNonQuery();
+                con.Close();
+
+                // NoUpdateRoster: 未付款名單, then 未登打資料's export (a data adapter on the closed connection) and clearing
+                var unpaid = new DataTable();
+                new SqlServer.SqlDataAdapter(new SqlServer.SqlCommand("SELECT * FROM KeyinApply WHERE paystatus='0'", con)).Fill(unpaid);
+                var export = Procedure(con, "sp_ExportKeyinApplyNotYetUpdate", "@userid", SqlDbType.NVarChar, "U001");
+                var notYet = new DataTable("問題名單");
+                new SqlServer.SqlDataAdapter(export).Fill(notYet);
+                export.CommandText = "sp_DeleteApplyTempByUserID";
+                con.Open();
+                export.ExecuteNonQuery();
+
+                Assert.Equal("D123456783", unpaid.Rows.Cast<DataRow>().Single()["PersonID"]);
+                DataRow kept = notYet.Rows.Cast<DataRow>().Single();
+                Assert.Equal(new[] { "陳大同", "P001", "2024/11/12", "004", "30", "", "0" },
+                    new[] { "Name", "ExamPlaceNo", "dt_ExamDate", "APNo", "Score1", "Score2", "IsApply" }.Select(c => Convert.ToString(kept[c])));
+                Assert.Equal("U002", ExamServiceHost.Sql(con.Database + ".mdf", "select group_concat(insertUser) from KeyinApply"));
+            }
+        }
+
         [Fact]
         public void Crypt_DecryptsTheConfiguredConnectionString_ToTheCentralDatabase()
         {
