@@ -16,12 +16,11 @@ Partial Public Class CSFPPT2016
         Try
             FormatSet = False
             nPPTIndex = 0
-            ' Only sType 1 or 2 selects a presentation. Any other value leaves the index at 0,
+            ' sType is an index that get_ppt_index gives: 1 or 2 with two presentations open, 1 to 4
+            ' with four (answers first, then the candidate's). Any other value leaves the index at 0,
             ' which is outside the 1-based Presentations collection, so every lookup that uses it
             ' fails and the method returns Nothing.
-            If sType = 1 Then
-                nPPTIndex = sType
-            ElseIf sType = 2 Then
+            If sType >= 1 And sType <= 4 Then
                 nPPTIndex = sType
             End If
             ' objIndex codes used throughout: above 0 is a slide number, 0 the title master, -1

@@ -27,7 +27,7 @@ Public Class LannovexTests
             Directory.CreateDirectory(StuDir)
         End Sub
 
-        ''' <summary>The key encoded through rsa, and the answer file (in AnsDir) encoded through Module1.EnCoderFiles.</summary>
+        ''' <summary>The key encoded through rsa, and each answer file it lists (in AnsDir) encoded through Module1.EnCoderFiles.</summary>
         Public Sub Key(ByVal name As String, ByVal answerFile As String, ByVal ParamArray records() As String)
             Dim anw As String = Path.Combine(Dir, name & ".anw")
             File.WriteAllLines(anw, New String() {answerFile}.Concat(records))
@@ -40,9 +40,11 @@ Public Class LannovexTests
                                        Next
                                    End Sub
                 t.Start()
-                LANNOVEX.Module1.EnCoderFiles("", Path.GetExtension(answerFile).Substring(1), AnsDir & "/", answerFile, AnsDir & "/", False)
+                For Each f As String In answerFile.Split(","c)
+                    LANNOVEX.Module1.EnCoderFiles("", Path.GetExtension(f).Substring(1), AnsDir & "/", f, AnsDir & "/", False)
+                    File.Delete(Path.Combine(AnsDir, f))
+                Next
             End Using
-            File.Delete(Path.Combine(AnsDir, answerFile))
         End Sub
 
         ''' <summary>Runs LANNOVEX.exe with "mode|ID|name|subject|class|lib no|key folder|student folder|f8|f9|exam no" (\ paths).</summary>
@@ -160,6 +162,23 @@ Public Class LannovexTests
         ' Record 2 is right but follows the failed 0-point record 1; record 3 follows a scored record.
         Dim score As String = File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default)
         Assert.Contains("本題原始配分:6，實得總分為2", score)
+    End Sub
+
+    <Fact>
+    Public Sub PowerPoint_N_ATwoFileKeyComparesEachAnswerFileWithTheCandidatesOwn()
+        Dim job As New Job("PP301", "PP2016")
+        MakePptx(Path.Combine(job.AnsDir, "PP301-A.pptx"), 45, "Sales")
+        MakePptx(Path.Combine(job.AnsDir, "PP301-B.pptx"), 30, "Costs")
+        job.Key("PPA01", "PP301-A.pptx,PP301-B.pptx",
+                "1|1|2|1|1|文字方塊|Sales|Rotation|PP301-A.pptx",
+                "1|2|3|12|1|文字方塊|Costs|Rotation|PP301-B.pptx")
+        MakePptx(Path.Combine(job.StuDir, "PP301-A.pptx"), 45, "Sales")
+        MakePptx(Path.Combine(job.StuDir, "PP301-B.pptx"), 30, "Costs")
+
+        job.Run("N", "POWERPOINT2016", "", "301", "ClassA")
+
+        ' Four presentations are open: the answers are 1 and 2, the candidate's files 3 and 4.
+        Assert.Contains("本題原始配分:5，實得總分為5", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
     End Sub
 
     <Fact>
