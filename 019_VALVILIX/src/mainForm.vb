@@ -93,7 +93,7 @@ Public Class mainForm
 
 
                 If access.Checked = True Then
-                    ansFile = txtAnsFile.Text & "\aca" & num1.Value.ToString("00") & ".ans"
+                    ansFile = txtAnsFile.Text & "\ACA" & num1.Value.ToString("00") & ".ans"
                     If Not File.Exists(ansFile) Then
                         MessageBox.Show("核分檔不存在")
                         Exit Sub
