@@ -37,13 +37,12 @@ namespace Enterprise.Tests
                 Directory.CreateDirectory(Path.Combine(_dir, sub));
             File.WriteAllText(Path.Combine(_dir, "svc", "BELVIFENExamService.exe.config"),
                 "<configuration><appSettings><add key=\"Port\" value=\"8080\" /></appSettings></configuration>");
-            File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BELVIFENExam.ini"), Common.StringEncrypt(string.Join("\r\n",
-                "[ExamMang]", "DataFolder=" + _dir + "/DATA\\", "SCRCenterFolder=" + _dir + "/SCR\\",
-                "[Initialize]", "UILanguage=en-us", "UILanguageList=en-us", "ItemClass=TQC|ITE", "AdminPassword=pw",
-                "ExamServicePath=" + _dir + "/svc/", "ScoreServicePath=" + _dir + "/score/",
-                "[ExamClient]", "TestVersion=1", "LocalPort=8080", "[WebAPI]", "MainURL=http://127.0.0.1:8080/",
-                "[TQC]", "PrintScorePaper=1", "[ITE]", "PrintScorePaper=1",
-                "[SkillExamOnline]", "Count=1", "[SkillExamOnline1]", "ItemClassNo=TQC", "SubjectNo=S1", "DisplayName=App", "ExamPath=http://127.0.0.1/exam")), Encoding.ASCII);
+            // The settings ini the build made beside ValdaLor, its folders moved into this test's own.
+            string bin = Path.Combine(Repo, "011_ValdaLor/src/bin/Debug/net48/"), ini = Common.StringDecrypt(File.ReadAllText(bin + "BELVIFENExam.ini"));
+            ini = ini.Replace(bin + "SCRCenter", _dir + "/SCR").Replace(bin, _dir + "/").Replace(Path.Combine(Repo, "013_SydeRio/host/bin/Debug/net48/"), _dir + "/svc/")
+                .Replace(Path.Combine(Repo, "016_RalnoVex/service/bin/Debug/net48/"), _dir + "/score/").Replace("[SkillExamOnline]\nCount=0",
+                    "[SkillExamOnline]\nCount=1\n[SkillExamOnline1]\nItemClassNo=TQC\nSubjectNo=S1\nDisplayName=App\nExamPath=http://127.0.0.1/exam");
+            File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BELVIFENExam.ini"), Common.StringEncrypt(ini), Encoding.ASCII);
             string row = "('P1', 'Centre', '{0}', '{1}', '{2}', '{3}', '{4}', '" + Enc("W1") + "', '" + Enc("1234") + "', '\\TQC\\{5}', 'TQC', 'Office', 'S1', '{6}', '{7}', 30, 60, 'R1', '1', '20261215', '0')";
             Sql("insert into Examinee (EXAMPLCNO, EXAMPLCNAME, EXAMNO, SUBNAME, SEATNO, ID, NAME, CARDID, CARDPASS, DIRADD, ITEMCLASSNAME, ITEMNAME, SubjectNo, BGNTIME, ENDTIME, COURSETIME, SKILLTIME, CLASSROOMNAME, CLASSROOMNO, EXAMDATE, ISABSET) values " +
                 string.Join(", ", new[] {
@@ -140,7 +139,7 @@ namespace Enterprise.Tests
             Assert.NotEqual(DialogResult.OK, LogIn("W1", "9999"));
             Assert.Equal(new[] { "The card ID or the password is wrong." }, _seen);
             Assert.Null(Mod("UserInfo"));
-            Assert.Equal(DialogResult.OK, LogIn("admin", "pw"));
+            Assert.Equal(DialogResult.OK, LogIn("admin", "admin"));
             Assert.Equal(99, ((ExamWorker)Mod("UserInfo")).mPrivilege);
             Assert.Equal(DialogResult.OK, LogIn("W1", "1234"));
             Assert.Equal(0, ((ExamWorker)Mod("UserInfo")).mPrivilege);
@@ -162,7 +161,7 @@ namespace Enterprise.Tests
         [Fact]
         public void Config_SavesTheSettingsEncrypted_DeploysThem_AndWritesAPortChangeToTheExamService()
         {
-            LogIn("admin", "pw");
+            LogIn("admin", "admin");
             var config = Shown(new ValdaLor.frmConfig());
             Assert.Equal("127.0.0.1:8080", Find<TextBox>(config, "txtServerName").Text);
             Assert.Equal("S1", Find<TextBox>(config, "txtSettingValue_1_2").Text);   // the administrator's tab
