@@ -50,7 +50,7 @@ namespace System.ServiceProcess
                 Process p = Process.GetProcessById(int.Parse(File.ReadAllText(PidFile).Trim()));
                 return p.HasExited ? null : p;
             }
-            catch (ArgumentException)
+            catch (Exception e) when (e is ArgumentException || e is FormatException || e is IOException)   // no such process, or a pid file Start is writing or Stop has removed
             {
                 return null;
             }
