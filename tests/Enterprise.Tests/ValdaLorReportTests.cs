@@ -179,7 +179,7 @@ namespace Enterprise.Tests
                 Find<Button>(form, step.Item1).PerformClick();
                 WaitFor(() => list.Items[1].SubItems[1].Text == "RalnoVexProcessService " + step.Item2);
             }
-            Assert.Equal(new[] { "Install BELVIFENExamService?", "Examinees may not log in.", "Examinees may log in.", "Stop BELVIFENExamService ?", "Uninstall BELVIFENExamService ?",
+            Assert.Equal(new[] { "Install BELVIFENExamService?", "Stop examinees from logging in?", "Let examinees log in?", "Stop BELVIFENExamService ?", "Uninstall BELVIFENExamService ?",
                 "Install RalnoVexProcessService?", "Stop RalnoVexProcessService ?", "Uninstall RalnoVexProcessService ?" }, _seen);
         }
 
