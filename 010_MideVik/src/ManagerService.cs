@@ -228,12 +228,12 @@ namespace MideVik
         }
 
         /// <summary>
-        /// 試卷 CSV 加密(bEncode)或解密，寫回原檔
+        /// 試卷 CSV 加密(bEncode)或解密，以讀入時的編碼寫回原檔(不加 BOM)
         /// </summary>
         public static void ProcessExamPaperCSV(string sCSVFile, bool bEncode)
         {
             string sText = File.ReadAllText(sCSVFile, Encoding.Default);
-            File.WriteAllText(sCSVFile, CommonFunction.DoEnDecrypt(sText, bEncode), Encoding.Default);
+            File.WriteAllBytes(sCSVFile, Encoding.Default.GetBytes(CommonFunction.DoEnDecrypt(sText, bEncode)));
         }
 
         /// <summary>

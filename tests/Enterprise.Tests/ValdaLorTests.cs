@@ -207,7 +207,7 @@ namespace Enterprise.Tests
             Find<TextBox>(form, "txtSCRCenter").Text = Path.Combine(_dir, "SCR");
             Find<Button>(form, "btnDecode").PerformClick();
             WaitFor(() => _seen.Contains("Done."));
-            Assert.Equal("1,A,10\r\n2,B,20\r\n", File.ReadAllText(csv));
+            Assert.Equal(Encoding.ASCII.GetBytes("1,A,10\r\n2,B,20\r\n"), File.ReadAllBytes(csv));   // the bytes encoded, no BOM added
         }
 
         [Fact]
