@@ -308,7 +308,7 @@ namespace MideVik
             return ret;
         }
 
-        public static DataTable GetAllScore()
+        public static DataTable GetALLScore()
         {
             return Open(MDBProcess.GetAllScore);
         }
@@ -354,7 +354,7 @@ namespace MideVik
         /// <summary>
         /// 合併另一部考場主機的 Examinee.mdb：到考考生及其作答、成績、異動紀錄
         /// </summary>
-        public static void MergeExaminees(string sDBFile, string ExamPlaceNo, string ExamDate)
+        public static void MergeExaminees(string ExamPlaceNo, string ExamDate, string sDBFile)
         {
             checkMergeDataIsValid(sDBFile, ExamPlaceNo, ExamDate);
             using (OleDbConnection src = OpenExamineeDb(sDBFile))

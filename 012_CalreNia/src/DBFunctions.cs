@@ -133,7 +133,7 @@ namespace CalreNia
 
         public static DataTable GetAllScore()
         {
-            return ManagerService.GetAllScore();
+            return ManagerService.GetALLScore();
         }
 
         public static DataTable GetAllSELANS()
@@ -430,7 +430,7 @@ namespace CalreNia
 
         public static void MergeExaminees(string sDBFile, string ExamPlaceNo, string ExamDate)
         {
-            ManagerService.MergeExaminees(sDBFile, ExamPlaceNo, ExamDate);
+            ManagerService.MergeExaminees(ExamPlaceNo, ExamDate, sDBFile);
         }
 
         #region ClientCheck
