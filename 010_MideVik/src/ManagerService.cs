@@ -228,12 +228,12 @@ namespace MideVik
         }
 
         /// <summary>
-        /// 試卷 CSV 加密(bEncode)或解密，寫回原檔
+        /// 試卷 CSV 加密(bEncode)或解密，以讀入時的編碼寫回原檔(不加 BOM)
         /// </summary>
         public static void ProcessExamPaperCSV(string sCSVFile, bool bEncode)
         {
             string sText = File.ReadAllText(sCSVFile, Encoding.Default);
-            File.WriteAllText(sCSVFile, CommonFunction.DoEnDecrypt(sText, bEncode), Encoding.Default);
+            File.WriteAllBytes(sCSVFile, Encoding.Default.GetBytes(CommonFunction.DoEnDecrypt(sText, bEncode)));
         }
 
         /// <summary>
@@ -308,7 +308,7 @@ namespace MideVik
             return ret;
         }
 
-        public static DataTable GetAllScore()
+        public static DataTable GetALLScore()
         {
             return Open(MDBProcess.GetAllScore);
         }
@@ -354,7 +354,7 @@ namespace MideVik
         /// <summary>
         /// 合併另一部考場主機的 Examinee.mdb：到考考生及其作答、成績、異動紀錄
         /// </summary>
-        public static void MergeExaminees(string sDBFile, string ExamPlaceNo, string ExamDate)
+        public static void MergeExaminees(string ExamPlaceNo, string ExamDate, string sDBFile)
         {
             checkMergeDataIsValid(sDBFile, ExamPlaceNo, ExamDate);
             using (OleDbConnection src = OpenExamineeDb(sDBFile))
