@@ -117,7 +117,7 @@ namespace VelteFen
 
                 if (_ScoreHistory != null)
                 {
-                    System.Array.Clear(_ScoreHistory, 0, (_ScoreHistory.Length - 1));
+                    _ScoreHistory = null;
                 }
                 _sPptxFile = value;
             }
@@ -254,6 +254,8 @@ namespace VelteFen
            DecodeOpenFile();
            //***********************************************
             StreamReader ansInfo = new StreamReader(_ansFile);
+            try
+            {
 
             string Line;
             //習題
@@ -288,10 +290,11 @@ namespace VelteFen
 
                     utility.set_data("開啟學生做答檔", "開啟失敗", temp_windowsorder, false, msg_dt);
 
-                    _pt.ActivePresentation.Close();
+                    closePresentations();
                     //檢查檔不存在，個別刪除copy之檔
-                    if (System.IO.File.Exists(activePPT))
-                        System.IO.File.Delete(activePPT);
+                    for (int j = 0; j < i; j++)
+                        if (System.IO.File.Exists(_sPptxPath + "\\" + sFilecopy[j]))
+                            System.IO.File.Delete(_sPptxPath + "\\" + sFilecopy[j]);
 
                     _outputStr = sFile[i] + " is not found";
                     return;
@@ -384,6 +387,7 @@ namespace VelteFen
 
                     if (Operators.CompareString(errMsg.Substring(0, 1), "'", false) != 0)
                     {     //只相容之前CP版0或是RSA版1
+                        returnvalue = false;
                         switch (compare)
                         {
                             case "3":   //***** 檔案不同判斷 ********
@@ -521,8 +525,12 @@ namespace VelteFen
             while (!(Line == null));
             //-------
 
-            _Log.Close();
-            ansInfo.Close();
+            }
+            finally
+            {
+                if (_Log != null) _Log.Close();
+                ansInfo.Close();
+            }
         }
         
 
