@@ -389,16 +389,16 @@ namespace MideVik
             {
              
                 string SQLString = "";
-                SQLString = "Delete From APANS where ID in(select tmpID from Examinee)";
+                SQLString = "Delete From APANS where ID in(select ID from Examinee)";
                 mdbConn.Execute(SQLString);
 
-                SQLString = "Delete From OAANS where ID in(select tmpID from Examinee)";
+                SQLString = "Delete From OAANS where ID in(select ID from Examinee)";
                 mdbConn.Execute(SQLString);
 
-                SQLString = "Delete From SELANS where ID in(select tmpID from Examinee)";
+                SQLString = "Delete From SELANS where ID in(select ID from Examinee)";
                 mdbConn.Execute(SQLString);
 
-                SQLString = "Delete From SCORE where CardID in(select tmpID from Examinee)";
+                SQLString = "Delete From SCORE where CardID in(select ID from Examinee)";
                 mdbConn.Execute(SQLString);
 
                 SQLString = "DELETE FROM Examinee";
@@ -613,7 +613,7 @@ namespace MideVik
                 SQLString = SQLString + "'" + tmpDR["ID"].ToString() + "',";
                 SQLString = SQLString + tmpDR["EXAMID"].ToString() + ",";
                 SQLString = SQLString + "'" + tmpDR["TNO"].ToString() + "',";
-                SQLString = SQLString + "'" + tmpDR["ANSWER"].ToString() + "',";
+                SQLString = SQLString + "'" + SqlText(tmpDR["ANSWER"].ToString()) + "',";
                 SQLString = SQLString + tmpDR["SPENDTIME"].ToString() + ")";
                 mdbConnTarget.Execute(SQLString);
             }
@@ -632,7 +632,7 @@ namespace MideVik
                 SQLString = SQLString + "'" + tmpDR["ID"].ToString() + "',";
                 SQLString = SQLString + tmpDR["EXAMID"].ToString() + ",";
                 SQLString = SQLString + "'" + tmpDR["TNO"].ToString() + "',";
-                SQLString = SQLString + "'" + tmpDR["ANSWER"].ToString() + "',";
+                SQLString = SQLString + "'" + SqlText(tmpDR["ANSWER"].ToString()) + "',";
                 SQLString = SQLString + tmpDR["SPENDTIME"].ToString() + ")";
                 mdbConnTarget.Execute(SQLString);
             }
@@ -921,6 +921,11 @@ namespace MideVik
             return sResult;
         }
 
+        private static string SqlText(string sInput)
+        {
+            return (sInput ?? "").Replace("'", "''");
+        }
+
         public static void MergeDB(OleDbConnection mdbSource, OleDbConnection mdbConn)
         {
             string strCMD = "";
@@ -958,9 +963,9 @@ namespace MideVik
                     exampNo = dr["ExamNo"].ToString();
                     if (strCMD.Substring(1, 1) == "1")
                     {
-                        if (Convert.ToInt32(dr["CourseNum"].ToString() ?? "") > 0)
+                        if (Convert.ToInt32(dr["CourseNum"].ToString() == "" ? "0" : dr["CourseNum"].ToString()) > 0)
                         {
-                            if (Convert.ToInt32(dr["Coursetime"].ToString() ?? "") > 0)
+                            if (Convert.ToInt32(dr["Coursetime"].ToString() == "" ? "0" : dr["Coursetime"].ToString()) > 0)
                             {
                                 MergeSELANS(mySelDT, mdbConn, drEncyID, exampNo);
                                 MergeSCORE(myScrDT, mdbConn, drEncyID, exampNo, "1");
@@ -969,9 +974,9 @@ namespace MideVik
                     }
                     if (strCMD.Substring(0, 1) == "2")
                     {
-                        if (Convert.ToInt32(dr["SkillNum"].ToString() ?? "") > 0)
+                        if (Convert.ToInt32(dr["SkillNum"].ToString() == "" ? "0" : dr["SkillNum"].ToString()) > 0)
                         {
-                            if (Convert.ToInt32(dr["SkillTime"].ToString() ?? "") > 0)
+                            if (Convert.ToInt32(dr["SkillTime"].ToString() == "" ? "0" : dr["SkillTime"].ToString()) > 0)
                             {
                                 MergeOAANS(myOAscDT, mdbConn, drEncyID, exampNo);
                                 MergeSCORE(myScrDT, mdbConn, drEncyID, exampNo, "2");
@@ -980,9 +985,9 @@ namespace MideVik
                     }
                     if (strCMD.Substring(0, 1) == "3")
                     {
-                        if (Convert.ToInt32(dr["SkillNum"].ToString() ?? "") > 0)
+                        if (Convert.ToInt32(dr["SkillNum"].ToString() == "" ? "0" : dr["SkillNum"].ToString()) > 0)
                         {
-                            if (Convert.ToInt32(dr["SkillTime"].ToString() ?? "") > 0)
+                            if (Convert.ToInt32(dr["SkillTime"].ToString() == "" ? "0" : dr["SkillTime"].ToString()) > 0)
                             {
                                 MergeAPANS(myAScrDT, mdbConn, drEncyID, exampNo);
                                 MergeSCORE(myScrDT, mdbConn, drEncyID, exampNo, "2");
@@ -1029,57 +1034,57 @@ namespace MideVik
         
         public static void MergeExaminee(DataRow dr, OleDbConnection mdbConn)
         {
-            string SQLString = "select [ID] from Examinee where EXAMPLCNO='" + dr["EXAMPLCNO"].ToString() +
-                               "' and EXAMNO='" + dr["ExamNo"].ToString() + "' and ID='" + dr["ID"].ToString() + "'";
+            string SQLString = "select [ID] from Examinee where EXAMPLCNO='" + SqlText(dr["EXAMPLCNO"].ToString()) +
+                               "' and EXAMNO='" + SqlText(dr["ExamNo"].ToString()) + "' and ID='" + SqlText(dr["ID"].ToString()) + "'";
             try
             {
                 if (MDBProcess.GetDataTable(mdbConn, SQLString).Rows.Count > 0)
                 {
                     SQLString = "update Examinee set ";
-                    SQLString = SQLString + "EXAMNO='" + dr["ExamNo"].ToString() + "',";
-                    SQLString = SQLString + "ITEMNO='" + dr["ITEMNO"].ToString() + "',";
-                    SQLString = SQLString + "ITEMNAME='" + dr["ITEMNAME"].ToString() + "',";
-                    SQLString = SQLString + "SUBNAME='" + dr["SUBNAME"].ToString() + "',";
-                    SQLString = SQLString + "SubjectName='" + dr["SubjectName"].ToString() + "',";
-                    SQLString = SQLString + "APName='" + dr["APName"].ToString() + "',";
-                    SQLString = SQLString + "EXAMCLASSNAME='" + dr["EXAMCLASSNAME"].ToString() + "',";
-                    SQLString = SQLString + "ClassroomNo='" + dr["ClassroomNo"].ToString() + "',";
-                    SQLString = SQLString + "ClassroomName='" + dr["ClassroomName"].ToString() + "',";
-                    SQLString = SQLString + "[NAME]='" + dr["NAME"].ToString() + "',";
-                    SQLString = SQLString + "DIRADD='" + dr["DIRADD"].ToString() + "',";
-                    SQLString = SQLString + "MODEL='" + dr["MODEL"].ToString() + "',";
+                    SQLString = SQLString + "EXAMNO='" + SqlText(dr["ExamNo"].ToString()) + "',";
+                    SQLString = SQLString + "ITEMNO='" + SqlText(dr["ITEMNO"].ToString()) + "',";
+                    SQLString = SQLString + "ITEMNAME='" + SqlText(dr["ITEMNAME"].ToString()) + "',";
+                    SQLString = SQLString + "SUBNAME='" + SqlText(dr["SUBNAME"].ToString()) + "',";
+                    SQLString = SQLString + "SubjectName='" + SqlText(dr["SubjectName"].ToString()) + "',";
+                    SQLString = SQLString + "APName='" + SqlText(dr["APName"].ToString()) + "',";
+                    SQLString = SQLString + "EXAMCLASSNAME='" + SqlText(dr["EXAMCLASSNAME"].ToString()) + "',";
+                    SQLString = SQLString + "ClassroomNo='" + SqlText(dr["ClassroomNo"].ToString()) + "',";
+                    SQLString = SQLString + "ClassroomName='" + SqlText(dr["ClassroomName"].ToString()) + "',";
+                    SQLString = SQLString + "[NAME]='" + SqlText(dr["NAME"].ToString()) + "',";
+                    SQLString = SQLString + "DIRADD='" + SqlText(dr["DIRADD"].ToString()) + "',";
+                    SQLString = SQLString + "MODEL='" + SqlText(dr["MODEL"].ToString()) + "',";
                     SQLString = SQLString + "COURSENUM=" + (((dr["COURSENUM"].ToString() ?? "") == "") ? "0" : dr["COURSENUM"].ToString()) + ",";
                     SQLString = SQLString + "SKILLNUM=" + (((dr["SKILLNUM"].ToString() ?? "") == "") ? "0" : dr["SKILLNUM"].ToString()) + ",";
-                    SQLString = SQLString + "COURSEDIS='" + dr["COURSEDIS"].ToString() + "',";
-                    SQLString = SQLString + "SkillDis='" + dr["SkillDis"].ToString() + "',";
-                    SQLString = SQLString + "BGNTIME='" + dr["BGNTIME"].ToString() + "',";
-                    SQLString = SQLString + "ENDTIME='" + dr["ENDTIME"].ToString() + "',";
+                    SQLString = SQLString + "COURSEDIS='" + SqlText(dr["COURSEDIS"].ToString()) + "',";
+                    SQLString = SQLString + "SkillDis='" + SqlText(dr["SkillDis"].ToString()) + "',";
+                    SQLString = SQLString + "BGNTIME='" + SqlText(dr["BGNTIME"].ToString()) + "',";
+                    SQLString = SQLString + "ENDTIME='" + SqlText(dr["ENDTIME"].ToString()) + "',";
                     SQLString = SQLString + "COURSETIME=" + (((dr["COURSETIME"].ToString() ?? "") == "") ? "0" : dr["COURSETIME"].ToString()) + ",";
                     SQLString = SQLString + "SKILLTIME=" + (((dr["SKILLTIME"].ToString() ?? "") == "") ? "0" : dr["SKILLTIME"].ToString()) + ",";
                     SQLString = SQLString + "CourseScore=" + (((dr["CourseScore"].ToString() ?? "") == "") ? "0" : dr["CourseScore"].ToString()) + ",";
                     SQLString = SQLString + "SkillScore=" + (((dr["SkillScore"].ToString() ?? "") == "") ? "0" : dr["SkillScore"].ToString()) + ",";
-                    SQLString = SQLString + "ISABSET='" + dr["ISABSET"].ToString() + "',";
-                    SQLString = SQLString + "PCNAME='" + (((dr["PCNAME"].ToString() ?? "") == "") ? " " : dr["PCNAME"].ToString()) + "',";
+                    SQLString = SQLString + "ISABSET='" + SqlText(dr["ISABSET"].ToString()) + "',";
+                    SQLString = SQLString + "PCNAME='" + SqlText((((dr["PCNAME"].ToString() ?? "") == "") ? " " : dr["PCNAME"].ToString())) + "',";
                     SQLString = SQLString + "CourseSPENDTIME=" + (((dr["CourseSPENDTIME"].ToString() ?? "") == "") ? "0" : dr["CourseSPENDTIME"].ToString()) + ",";
                     SQLString = SQLString + "SPENDTIME=" + (((dr["SPENDTIME"].ToString() ?? "") == "") ? "0" : dr["SPENDTIME"].ToString()) + ",";
-                    SQLString = SQLString + "REMARK1='" + (((dr["REMARK1"].ToString() ?? "") == "") ? " " : dr["REMARK1"].ToString()) + "',";
-                    SQLString = SQLString + "REMARK2='" + (((dr["REMARK2"].ToString() ?? "") == "") ? " " : dr["REMARK2"].ToString()) + "',";
-                    SQLString = SQLString + "REMARK3='" + (((dr["REMARK3"].ToString() ?? "") == "") ? " " : dr["REMARK3"].ToString()) + "',";
-                    SQLString = SQLString + "REMARK4='" + (((dr["REMARK4"].ToString() ?? "") == "") ? " " : dr["REMARK4"].ToString()) + "',";
-                    SQLString = SQLString + "REMARK5='" + (((dr["REMARK5"].ToString() ?? "") == "") ? " " : dr["REMARK5"].ToString()) + "',";
-                    SQLString = SQLString + "REMARK6='" + (((dr["REMARK6"].ToString() ?? "") == "") ? " " : dr["REMARK6"].ToString()) + "',";
-                    SQLString = SQLString + "REMARK7='" + (((dr["REMARK7"].ToString() ?? "") == "") ? " " : dr["REMARK7"].ToString()) + "',";
-                    SQLString = SQLString + "REMARK8='" + (((dr["REMARK8"].ToString() ?? "") == "") ? " " : dr["REMARK8"].ToString()) + "',";
-                    SQLString = SQLString + "REMARK9='" + (((dr["REMARK9"].ToString() ?? "") == "") ? " " : dr["REMARK9"].ToString()) + "',";
+                    SQLString = SQLString + "REMARK1='" + SqlText((((dr["REMARK1"].ToString() ?? "") == "") ? " " : dr["REMARK1"].ToString())) + "',";
+                    SQLString = SQLString + "REMARK2='" + SqlText((((dr["REMARK2"].ToString() ?? "") == "") ? " " : dr["REMARK2"].ToString())) + "',";
+                    SQLString = SQLString + "REMARK3='" + SqlText((((dr["REMARK3"].ToString() ?? "") == "") ? " " : dr["REMARK3"].ToString())) + "',";
+                    SQLString = SQLString + "REMARK4='" + SqlText((((dr["REMARK4"].ToString() ?? "") == "") ? " " : dr["REMARK4"].ToString())) + "',";
+                    SQLString = SQLString + "REMARK5='" + SqlText((((dr["REMARK5"].ToString() ?? "") == "") ? " " : dr["REMARK5"].ToString())) + "',";
+                    SQLString = SQLString + "REMARK6='" + SqlText((((dr["REMARK6"].ToString() ?? "") == "") ? " " : dr["REMARK6"].ToString())) + "',";
+                    SQLString = SQLString + "REMARK7='" + SqlText((((dr["REMARK7"].ToString() ?? "") == "") ? " " : dr["REMARK7"].ToString())) + "',";
+                    SQLString = SQLString + "REMARK8='" + SqlText((((dr["REMARK8"].ToString() ?? "") == "") ? " " : dr["REMARK8"].ToString())) + "',";
+                    SQLString = SQLString + "REMARK9='" + SqlText((((dr["REMARK9"].ToString() ?? "") == "") ? " " : dr["REMARK9"].ToString())) + "',";
                     SQLString = SQLString + "autoscore=" + ((bool)dr["autoscore"] ? "1" : "0") + ",";
                     SQLString = SQLString + "SkillAutoScore=" + ((bool)dr["SkillAutoScore"] ? "1" : "0") + ",";
-                    SQLString = SQLString + "[UPDATESTATUS]='" + dr["UPDATESTATUS"].ToString() + "',";
-                    SQLString = SQLString + "SubjectNo='" + dr["SubjectNo"].ToString() + "',";
+                    SQLString = SQLString + "[UPDATESTATUS]='" + SqlText(dr["UPDATESTATUS"].ToString()) + "',";
+                    SQLString = SQLString + "SubjectNo='" + SqlText(dr["SubjectNo"].ToString()) + "',";
                     SQLString = SQLString + "IsExaming=" + ((bool)dr["IsExaming"] ? "1" : "0") + ",";
-                    SQLString = SQLString + "LoginTime='" + dr["LoginTime"].ToString() + "',";
-                    SQLString = SQLString + "LogoutTime='" + dr["LogoutTime"].ToString() + "',";
-                    SQLString = SQLString + "tmpID='" + dr["tmpID"].ToString() + "',";
-                    SQLString = SQLString + "tmpName='" + dr["tmpName"].ToString() + "',";
+                    SQLString = SQLString + "LoginTime='" + SqlText(dr["LoginTime"].ToString()) + "',";
+                    SQLString = SQLString + "LogoutTime='" + SqlText(dr["LogoutTime"].ToString()) + "',";
+                    SQLString = SQLString + "tmpID='" + SqlText(dr["tmpID"].ToString()) + "',";
+                    SQLString = SQLString + "tmpName='" + SqlText(dr["tmpName"].ToString()) + "',";
                     if (dr["SkillSubNum"] == System.DBNull.Value)
                     {
                         SQLString = SQLString + "SkillSubNum=0,";
@@ -1089,13 +1094,13 @@ namespace MideVik
                         SQLString = SQLString + "SkillSubNum=" + (((dr["SkillSubNum"].ToString() ?? "") == "") ? "0" : dr["SkillSubNum"].ToString()) + ",";
                     }
 
-                    SQLString = SQLString + "ISExistsScoreReport='" + dr["ISExistsScoreReport"].ToString() + "',";
-                    SQLString = SQLString + "ISExistsAnswerFiles='" + dr["ISExistsAnswerFiles"].ToString() + "',";
-                    SQLString = SQLString + "ISExistsAggregation='" + dr["ISExistsAggregation"].ToString() + "',";
+                    SQLString = SQLString + "ISExistsScoreReport='" + SqlText(dr["ISExistsScoreReport"].ToString()) + "',";
+                    SQLString = SQLString + "ISExistsAnswerFiles='" + SqlText(dr["ISExistsAnswerFiles"].ToString()) + "',";
+                    SQLString = SQLString + "ISExistsAggregation='" + SqlText(dr["ISExistsAggregation"].ToString()) + "',";
                     SQLString = SQLString + "ClientStatus=" + (((dr["ClientStatus"].ToString() ?? "") == "") ? "0" : dr["ClientStatus"].ToString()) + ",";
-                    SQLString = SQLString + "IsSecondLogin='" + dr["IsSecondLogin"].ToString() + "' ";
-                    SQLString = SQLString + "where EXAMPLCNO='" + dr["EXAMPLCNO"].ToString() + "' " +
-                                "and EXAMNO='" + dr["ExamNo"].ToString() + "' and [ID]='" + dr["ID"].ToString() + "'";
+                    SQLString = SQLString + "IsSecondLogin='" + SqlText(dr["IsSecondLogin"].ToString()) + "' ";
+                    SQLString = SQLString + "where EXAMPLCNO='" + SqlText(dr["EXAMPLCNO"].ToString()) + "' " +
+                                "and EXAMNO='" + SqlText(dr["ExamNo"].ToString()) + "' and [ID]='" + SqlText(dr["ID"].ToString()) + "'";
                 }
                 else
                 {
@@ -1107,59 +1112,59 @@ namespace MideVik
                                 "PCNAME, CourseSPENDTIME, SPENDTIME, REMARK1, REMARK2, REMARK3, REMARK4, REMARK5, REMARK6, REMARK7, REMARK8, REMARK9, AutoScore, SkillAutoScore," +
                                 "[UPDATESTATUS], SOURCEDATA, SubjectNo, studentid, CEntryName, SkillSubNum, IsExaming, LoginTime, LogoutTime, tmpID, tmpName, ISExistsScoreReport, ISExistsAnswerFiles, ISExistsAggregation, ClientStatus, IsSecondLogin)" +
                                 " values(";
-                    SQLString = SQLString + "'" + dr["EXAMPLCNO"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["EXAMPLCNAME"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["ExamNo"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["ITEMNO"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["ITEMNAME"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["ItemClassName"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["SUBNAME"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["SubjectName"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["APName"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["EXAMCLASSNAME"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["ClassroomNo"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["ClassroomName"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["classname"].ToString() + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["EXAMPLCNO"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["EXAMPLCNAME"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["ExamNo"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["ITEMNO"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["ITEMNAME"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["ItemClassName"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["SUBNAME"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["SubjectName"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["APName"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["EXAMCLASSNAME"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["ClassroomNo"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["ClassroomName"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["classname"].ToString()) + "',";
                     SQLString = SQLString + dr["SeatNo"].ToString() + ",";
-                    SQLString = SQLString + "'" + dr["ID"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["NAME"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["PASSWORD"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["ExamDate"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["DIRADD"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["FileRouteAdd"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["MODEL"].ToString() + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["ID"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["NAME"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["PASSWORD"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["ExamDate"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["DIRADD"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["FileRouteAdd"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["MODEL"].ToString()) + "',";
                     SQLString = SQLString + ((dr["COURSENUM"].ToString() ?? "") == "" ? "0" : dr["COURSENUM"].ToString()) + ",";
                     SQLString = SQLString + ((dr["SKILLNUM"].ToString() ?? "") == "" ? "0" : dr["SKILLNUM"].ToString()) + ",";
-                    SQLString = SQLString + "'" + dr["COURSEDIS"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["SkillDis"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["BGNTIME"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["ENDTIME"].ToString() + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["COURSEDIS"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["SkillDis"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["BGNTIME"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["ENDTIME"].ToString()) + "',";
                     SQLString = SQLString + ((dr["COURSETIME"].ToString() ?? "") == "" ? "0" : dr["COURSETIME"].ToString()) + ",";
                     SQLString = SQLString + ((dr["SKILLTIME"].ToString() ?? "") == "" ? "0" : dr["SKILLTIME"].ToString()) + ",";
                     SQLString = SQLString + ((dr["CourseScore"].ToString() ?? "") == "" ? "0" : dr["CourseScore"].ToString()) + ",";
                     SQLString = SQLString + ((dr["SkillScore"].ToString() ?? "") == "" ? "0" : dr["SkillScore"].ToString()) + ",";
-                    SQLString = SQLString + "'" + dr["ISABSET"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["CARDID"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["CARDPASS"].ToString() + "',";
-                    SQLString = SQLString + "'" + (((dr["PCNAME"].ToString() ?? "") == "") ? " " : dr["PCNAME"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["ISABSET"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["CARDID"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["CARDPASS"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(((dr["PCNAME"].ToString() ?? "") == "") ? " " : dr["PCNAME"].ToString()) + "',";
                     SQLString = SQLString + ((dr["CourseSPENDTIME"].ToString() ?? "") == "" ? "0" : dr["CourseSPENDTIME"].ToString()) + ",";
                     SQLString = SQLString + ((dr["SPENDTIME"].ToString() ?? "") == "" ? "0" : dr["SPENDTIME"].ToString()) + ",";
-                    SQLString = SQLString + "'" + (((dr["REMARK1"].ToString() ?? "") == "") ? " " : dr["REMARK1"].ToString()) + "',";
-                    SQLString = SQLString + "'" + (((dr["REMARK2"].ToString() ?? "") == "") ? " " : dr["REMARK2"].ToString()) + "',";
-                    SQLString = SQLString + "'" + (((dr["REMARK3"].ToString() ?? "") == "") ? " " : dr["REMARK3"].ToString()) + "',";
-                    SQLString = SQLString + "'" + (((dr["REMARK4"].ToString() ?? "") == "") ? " " : dr["REMARK4"].ToString()) + "',";
-                    SQLString = SQLString + "'" + (((dr["REMARK5"].ToString() ?? "") == "") ? " " : dr["REMARK5"].ToString()) + "',";
-                    SQLString = SQLString + "'" + (((dr["REMARK6"].ToString() ?? "") == "") ? " " : dr["REMARK6"].ToString()) + "',";
-                    SQLString = SQLString + "'" + (((dr["REMARK7"].ToString() ?? "") == "") ? " " : dr["REMARK7"].ToString()) + "',";
-                    SQLString = SQLString + "'" + (((dr["REMARK8"].ToString() ?? "") == "") ? " " : dr["REMARK8"].ToString()) + "',";
-                    SQLString = SQLString + "'" + (((dr["REMARK9"].ToString() ?? "") == "") ? " " : dr["REMARK9"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(((dr["REMARK1"].ToString() ?? "") == "") ? " " : dr["REMARK1"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(((dr["REMARK2"].ToString() ?? "") == "") ? " " : dr["REMARK2"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(((dr["REMARK3"].ToString() ?? "") == "") ? " " : dr["REMARK3"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(((dr["REMARK4"].ToString() ?? "") == "") ? " " : dr["REMARK4"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(((dr["REMARK5"].ToString() ?? "") == "") ? " " : dr["REMARK5"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(((dr["REMARK6"].ToString() ?? "") == "") ? " " : dr["REMARK6"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(((dr["REMARK7"].ToString() ?? "") == "") ? " " : dr["REMARK7"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(((dr["REMARK8"].ToString() ?? "") == "") ? " " : dr["REMARK8"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(((dr["REMARK9"].ToString() ?? "") == "") ? " " : dr["REMARK9"].ToString()) + "',";
                     SQLString = SQLString + ((bool)dr["autoscore"] ? "1" : "0") + ",";
                     SQLString = SQLString + ((bool)dr["SkillAutoScore"] ? "1" : "0") + ",";
-                    SQLString = SQLString + "'" + dr["UPDATESTATUS"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["SOURCEDATA"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["SubjectNo"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["studentid"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["CEntryName"].ToString() + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["UPDATESTATUS"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["SOURCEDATA"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["SubjectNo"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["studentid"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["CEntryName"].ToString()) + "',";
                     if (dr["SkillSubNum"] == System.DBNull.Value)
                     {
                         SQLString = SQLString + "0,";
@@ -1169,15 +1174,15 @@ namespace MideVik
                         SQLString = SQLString + ((dr["SkillSubNum"].ToString() ?? "") == "" ? "0" : dr["SkillSubNum"].ToString()) + ",";
                     }
                     SQLString = SQLString + ((bool)dr["IsExaming"] ? "1" : "0") + ",";
-                    SQLString = SQLString + "'" + dr["LoginTime"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["LogoutTime"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["tmpID"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["tmpName"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["ISExistsScoreReport"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["ISExistsAnswerFiles"].ToString() + "',";
-                    SQLString = SQLString + "'" + dr["ISExistsAggregation"].ToString() + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["LoginTime"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["LogoutTime"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["tmpID"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["tmpName"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["ISExistsScoreReport"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["ISExistsAnswerFiles"].ToString()) + "',";
+                    SQLString = SQLString + "'" + SqlText(dr["ISExistsAggregation"].ToString()) + "',";
                     SQLString = SQLString + ((dr["ClientStatus"].ToString() ?? "") == "" ? "0" : dr["ClientStatus"].ToString()) + ",";
-                    SQLString = SQLString + "'" + dr["IsSecondLogin"].ToString() + "' ";
+                    SQLString = SQLString + "'" + SqlText(dr["IsSecondLogin"].ToString()) + "' ";
                     SQLString = SQLString + ")";
                 }
                 mdbConn.Execute(SQLString);
@@ -1202,12 +1207,12 @@ namespace MideVik
                 foreach (DataRow myDataRow in tmpDR)
                 {
                     sSQLString = "insert into SELANS(EXAMPLCNO,EXAMNO,[ID],EXAMID,TNO,ANSWER,SPENDTIME) values(";
-                    sSQLString = sSQLString + "'" + myDataRow["EXAMPLCNO"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["EXAMNO"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["ID"].ToString() + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["EXAMPLCNO"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["EXAMNO"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ID"].ToString()) + "',";
                     sSQLString = sSQLString + myDataRow["EXAMID"].ToString() + ",";
-                    sSQLString = sSQLString + "'" + myDataRow["TNO"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["ANSWER"].ToString() + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["TNO"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ANSWER"].ToString()) + "',";
                     sSQLString = sSQLString + myDataRow["SPENDTIME"].ToString() + ")";
                     mdbConn.Execute(sSQLString);
                 }
@@ -1227,12 +1232,12 @@ namespace MideVik
                 foreach (DataRow myDataRow in tmpDR)
                 {
                     sSQLString = "insert into APANS(EXAMPLCNO,EXAMNO,[ID],EXAMID,TNO,ANSWER,SPENDTIME) values(";
-                    sSQLString = sSQLString + "'" + myDataRow["EXAMPLCNO"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["EXAMNO"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["ID"].ToString() + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["EXAMPLCNO"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["EXAMNO"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ID"].ToString()) + "',";
                     sSQLString = sSQLString + myDataRow["EXAMID"].ToString() + ",";
-                    sSQLString = sSQLString + "'" + myDataRow["TNO"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["ANSWER"].ToString() + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["TNO"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ANSWER"].ToString()) + "',";
                     sSQLString = sSQLString + myDataRow["SPENDTIME"].ToString() + ")";
                     mdbConn.Execute(sSQLString);
                 }
@@ -1253,12 +1258,12 @@ namespace MideVik
                 foreach (DataRow myDataRow in tmpDR)
                 {
                     sSQLString = "insert into OAANS(ExamplaceNo,ExamNo,[ID],ExamID,Score,Status) values(";
-                    sSQLString = sSQLString + "'" + myDataRow["ExamplaceNo"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["ExamNo"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["ID"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["ExamID"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["Score"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["Status"].ToString() + "')";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ExamplaceNo"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ExamNo"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ID"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ExamID"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["Score"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["Status"].ToString()) + "')";
                     mdbConn.Execute(sSQLString);
                 }
             }
@@ -1278,13 +1283,13 @@ namespace MideVik
                 foreach (DataRow myDataRow in tmpDR)
                 {
                     sSQLString = "INSERT INTO SCORE (cardid, examno, examplaceno, serialno, typeno, tno, answer, ans, score, updatedt, updateid, errflag) values(";
-                    sSQLString = sSQLString + "'" + myDataRow["cardid"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["examno"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["examplaceno"].ToString() + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["cardid"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["examno"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["examplaceno"].ToString()) + "',";
                     sSQLString = sSQLString + myDataRow["serialno"].ToString() + ",";
-                    sSQLString = sSQLString + "'" + TypeNo + "', '" + myDataRow["tno"].ToString() + "', '" + myDataRow["answer"].ToString() + "', '" + myDataRow["ans"].ToString() + "',";
+                    sSQLString = sSQLString + "'" + TypeNo + "', '" + SqlText(myDataRow["tno"].ToString()) + "', '" + SqlText(myDataRow["answer"].ToString()) + "', '" + SqlText(myDataRow["ans"].ToString()) + "',";
                     sSQLString = sSQLString + myDataRow["Score"].ToString() + ",";
-                    sSQLString = sSQLString + "'" + Convert.ToDateTime(myDataRow["updatedt"]).ToString("yyyy/MM/dd HH:mm:ss") + "', '" + myDataRow["updateid"].ToString() + "', '" + myDataRow["errflag"].ToString() + "')";
+                    sSQLString = sSQLString + "'" + Convert.ToDateTime(myDataRow["updatedt"]).ToString("yyyy/MM/dd HH:mm:ss") + "', '" + SqlText(myDataRow["updateid"].ToString()) + "', '" + SqlText(myDataRow["errflag"].ToString()) + "')";
                     mdbConn.Execute(sSQLString);
                 }
             }
@@ -1304,33 +1309,33 @@ namespace MideVik
                 foreach (DataRow myDataRow in tmpDR)
                 {
                     sSQLString = "insert into ModifyLog([ID], [Name], SubName, ExamNo, BgnTime, EndTime, CourseTime, SkillTime, ExamPlaceNo, ClassRoomName, ExamPaperNo, SkillAutoScore, ISABSET, N_ID, N_Name, N_SubName, N_ExamNo, N_BgnTIme, N_EndTIme, N_CourseTime, N_SkillTime, N_ClassRoomName, N_ExamPaperNo, N_SkillAutoScore, N_ISABSET, ModifyTime, UpdateStatus) values(";
-                    sSQLString = sSQLString + "'" + myDataRow["ID"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["Name"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["SubName"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["ExamNo"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["BgnTime"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["EndTime"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["CourseTime"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["SkillTime"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["ExamPlaceNo"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["ClassRoomName"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["ExamPaperNo"].ToString() + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ID"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["Name"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["SubName"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ExamNo"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["BgnTime"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["EndTime"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["CourseTime"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["SkillTime"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ExamPlaceNo"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ClassRoomName"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ExamPaperNo"].ToString()) + "',";
                     sSQLString = sSQLString + ((myDataRow["SkillAutoScore"].ToString().ToLower()=="true")?"1":"0") + ",";
-                    sSQLString = sSQLString + "'" + myDataRow["ISABSET"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["N_ID"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["N_Name"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["N_SubName"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["N_ExamNo"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["N_BgnTIme"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["N_EndTIme"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["N_CourseTime"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["N_SkillTime"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["N_ClassRoomName"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["N_ExamPaperNo"].ToString() + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ISABSET"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["N_ID"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["N_Name"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["N_SubName"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["N_ExamNo"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["N_BgnTIme"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["N_EndTIme"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["N_CourseTime"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["N_SkillTime"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["N_ClassRoomName"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["N_ExamPaperNo"].ToString()) + "',";
                     sSQLString = sSQLString + ((myDataRow["N_SkillAutoScore"].ToString().ToLower() == "true") ? "1" : "0") + ",";
-                    sSQLString = sSQLString + "'" + myDataRow["N_ISABSET"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["ModifyTime"].ToString() + "',";
-                    sSQLString = sSQLString + "'" + myDataRow["UpdateStatus"].ToString() + "')";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["N_ISABSET"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["ModifyTime"].ToString()) + "',";
+                    sSQLString = sSQLString + "'" + SqlText(myDataRow["UpdateStatus"].ToString()) + "')";
                     mdbConn.Execute(sSQLString);
                 }
             }
