@@ -298,6 +298,7 @@ namespace ValdaLor
             catch (Exception e)
             {
                 modSystem.myLog.WriteLog("x ScorePaperProcess.GetAndFillScore_Course : " + e.Message);
+                throw;
             }
 
             return nCourseScore;
