@@ -45,6 +45,10 @@ namespace ValdaLor
             oFilter.ExamNo = sExamNo;
 
             string dataJson = await WebAPIPost(sURL, oFilter);
+            if (string.IsNullOrEmpty(dataJson))
+            {
+                return sDefaultValue;
+            }
             JavaScriptSerializer serializer = new JavaScriptSerializer();
             String ret = serializer.Deserialize<string>(dataJson);
 
