@@ -101,6 +101,12 @@ namespace ValdaLor
                         ProcessCSVbyFolder(sPath, bEncode);
                     });
                 }
+                else
+                {
+                    this.Cursor = Cursors.Default;
+                    MessageBox.Show(modSystem.myResource.GetString("FORM_DecodeCSV", "MSG_SelectSCRCenterPath"), modSystem.myResource.GetString("General", "MSG_Title"), MessageBoxButtons.OK, MessageBoxIcon.Warning);
+                    return;
+                }
                 this.Cursor = Cursors.Default;
                 MessageBox.Show(modSystem.myResource.GetString("FORM_DecodeCSV", "MSG_Done"), modSystem.myResource.GetString("General", "MSG_Title"), MessageBoxButtons.OK, MessageBoxIcon.Information);
             }
