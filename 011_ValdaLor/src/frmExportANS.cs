@@ -614,7 +614,7 @@ namespace ValdaLor
                                     myExaminee.DIRADD.Substring(myExaminee.DIRADD.LastIndexOf("\\") + 1).Trim() + @"\" +
                                     myExaminee.ID;
 
-                            foreach (string temp in Directory.GetDirectories(sFrom))
+                            foreach (string temp in Directory.Exists(sFrom) ? Directory.GetDirectories(sFrom) : new string[0])
                             {
                                 foreach (string file in Directory.GetFiles(temp))
                                 {
