@@ -594,7 +594,7 @@ namespace ValdaLor {
                     else if (ScoreRange > 0) { //其他科有設定原始題數與1題總題數
                         for (int j = 0; j <= SScoreDetail.GetUpperBound(0); j++) {
                             mSkillOneScore = mSkillOneScore + Convert.ToSingle(SScoreDetail[j, 3]);
-                            if (j > 0 && j % ScoreRange == 0) {
+                            if ((j + 1) % ScoreRange == 0) {
                                 col++;
                                 excelRow[col] = mSkillOneScore.ToString();
                                 mSkilTotalScore = mSkilTotalScore + mSkillOneScore;
