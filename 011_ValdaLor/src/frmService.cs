@@ -109,9 +109,14 @@ namespace ValdaLor
         private delegate void SetControlValue(object value);
         private void TimerUp(Object value)
         {
-            if (threadTimer != null)
+            if (threadTimer != null && !this.IsDisposed)
             {
-                this.Invoke(new SetControlValue(TimerUpdateStatus), listView2);
+                try
+                {
+                    this.Invoke(new SetControlValue(TimerUpdateStatus), listView2);
+                }
+                catch (ObjectDisposedException) { }
+                catch (InvalidOperationException) { }
             }
         }
 
@@ -304,7 +309,7 @@ namespace ValdaLor
                 int i = 0;
                 while (true)
                 {
-                    Thread.Sleep(1000);
+                    await Task.Delay(1000);
 
                     if (!WSFunctions.IsServiceExisted(ServiceName))
                     {
@@ -356,7 +361,7 @@ namespace ValdaLor
                 int i = 0;
                 while (true)
                 {
-                    Thread.Sleep(1000);
+                    await Task.Delay(1000);
 
                     if (WSFunctions.IsServiceExisted(ServiceName))
                     {
