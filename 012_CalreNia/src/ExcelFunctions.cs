@@ -38,6 +38,8 @@ namespace CalreNia
                 var srcWorkbook = new XSSFWorkbook(fs);
 
                 //複制Sheet到要產生的excel範本
+                int iOldIdx = tgtWorkbook.GetSheetIndex(srcWorkbook.GetSheetName(0));
+                if (iOldIdx >= 0) tgtWorkbook.RemoveSheetAt(iOldIdx);
                 (srcWorkbook.GetSheetAt(0) as XSSFSheet).CopyTo(tgtWorkbook, srcWorkbook.GetSheetName(0), true, true);
             }
             using (System.IO.FileStream fs = new System.IO.FileStream(TargetFile, System.IO.FileMode.OpenOrCreate, FileAccess.Write))
@@ -67,11 +69,12 @@ namespace CalreNia
             int iRowIdx = 6;
             foreach (var item in examinees)
             {
-                worksheet.GetRow(iRowIdx).Cells[0].SetCellValue(item.SeatNo);
-                worksheet.GetRow(iRowIdx).Cells[1].SetCellValue(item.PersonalID);
+                IRow row = worksheet.GetRow(iRowIdx) ?? worksheet.CreateRow(iRowIdx);
+                (row.GetCell(0) ?? row.CreateCell(0)).SetCellValue(item.SeatNo);
+                (row.GetCell(1) ?? row.CreateCell(1)).SetCellValue(item.PersonalID);
                 iRowIdx++;
             }
-            using (System.IO.FileStream fs = System.IO.File.Open(TargetFile, FileMode.OpenOrCreate, FileAccess.ReadWrite))
+            using (System.IO.FileStream fs = System.IO.File.Open(TargetFile, FileMode.Create, FileAccess.ReadWrite))
             {
                 wb.Write(fs);
                 fs.Close();
