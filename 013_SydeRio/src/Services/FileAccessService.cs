@@ -165,6 +165,7 @@ namespace SydeRio.Services
             if (!Path.EndsWith(@"\")) Path += @"\";
 
             SourceFilePath = Path + @"\EXAMCENTER.BELVIFEN\" + DIRFile ; 
+            CheckPathInFolder(Path + @"EXAMCENTER.BELVIFEN\", SourceFilePath);
             if (File.Exists(SourceFilePath))
             {
                 strReturn = SourceFilePath;
@@ -206,6 +207,8 @@ namespace SydeRio.Services
             if (!Path.EndsWith(@"\")) Path += @"\";
 
             string SourceFilePath = Path + DIRADD + ".7z";
+            CheckPathInFolder(Path, Path + DIRADD);
+            CheckPathInFolder(Path, SourceFilePath);
             if (File.Exists(SourceFilePath))
             {
                 strReturn = SourceFilePath;
@@ -258,6 +261,7 @@ namespace SydeRio.Services
             if (!Path.EndsWith(@"\")) Path += @"\";
 
             String SourceFilePath = Path + @"TestResult\" + DIRADD;
+            CheckPathInFolder(Path + @"TestResult\", SourceFilePath);
             if (File.Exists(SourceFilePath))
             {
                 strReturn = SourceFilePath;
@@ -309,7 +313,7 @@ namespace SydeRio.Services
             string sTargetFile = sTargetDir + @filter.FileName;
             CheckPathInFolder(sTargetDir, sTargetFile);
 
-            if (File.Exists(sTargetFile)) File.Delete(sTargetFile);
+            if (File.Exists(sTargetDir + System.IO.Path.GetFileNameWithoutExtension(sTargetFile) + ".tmp")) File.Delete(sTargetDir + System.IO.Path.GetFileNameWithoutExtension(sTargetFile) + ".tmp");
 
             string ClientIP = filter.SourcePath.Replace("http://","");
             
@@ -324,6 +328,7 @@ namespace SydeRio.Services
                 {
                     try
                     {
+                        if (File.Exists(sTargetFile)) File.Delete(sTargetFile);
                         File.Move(sTargetDir + System.IO.Path.GetFileNameWithoutExtension(sTargetFile) + ".tmp", sTargetFile);
                         ManagerService.UpdateStatus_logClientCheck(ClientIP, 0);
                     }
