@@ -23,6 +23,10 @@ namespace DORVELIXScore
                 {
                     throw new Exception("無法刪除資料夾(" + sFolderPath + ")，" + e.Message);
                 }
+                if (Directory.Exists(sFolderPath))
+                {
+                    throw new Exception("無法刪除資料夾(" + sFolderPath + ")，" + ex.Message);
+                }
 
             }
         }
@@ -37,6 +41,8 @@ namespace DORVELIXScore
             oProcess.StartInfo.RedirectStandardError = true;
             oProcess.StartInfo.CreateNoWindow = true;
             oProcess.Start();
+            oProcess.BeginOutputReadLine();
+            oProcess.BeginErrorReadLine();
             oProcess.StandardInput.WriteLine(Command);
             oProcess.StandardInput.WriteLine("exit");
 
@@ -82,8 +88,7 @@ namespace DORVELIXScore
                     sErr = ex.Message;
                     if (Directory.Exists(sFolder))
                     {
-                        sErr = "";
-                        break;
+                        clsModel.DeleteFolder(sFolder);
                     }
                     continue;
                 }
