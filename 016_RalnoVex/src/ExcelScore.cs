@@ -82,6 +82,7 @@ namespace RalnoVex
             if (!OpenStudentFile())
             {
                 _Log.Flush();
+                _Log.Close();
                 return;
             }
 
