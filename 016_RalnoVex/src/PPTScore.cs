@@ -148,6 +148,7 @@ namespace RalnoVex
             if (!OpenStudentFile()) //開啟考生檔案
             {
                 _Log.Flush();
+                _Log.Close();
                 return;
             }
             global::belvifen_rsa.AnswerReader ppta = new global::belvifen_rsa.AnswerReader();
