@@ -113,8 +113,13 @@ namespace RalnoVex.PowerPoint {
                         var imgs = Stu_doc.PresentationPart.SlideParts.ElementAt(0).ImageParts;
                         foreach (DocumentFormat.OpenXml.Packaging.ImagePart ip in imgs)
                         {
-                            byte[] imageData = new byte[ip.GetStream().Length];
-                            ip.GetStream().Read(imageData, 0, Convert.ToInt32(ip.GetStream().Length - 1));
+                            byte[] imageData;
+                            using (System.IO.Stream imgStream = ip.GetStream())
+                            using (System.IO.MemoryStream ms = new System.IO.MemoryStream())
+                            {
+                                imgStream.CopyTo(ms);
+                                imageData = ms.ToArray();
+                            }
 
                             string base64Output = Convert.ToBase64String(imageData);
                             if (base64Output.IndexOf(ObjData.Trim()) > -1)
