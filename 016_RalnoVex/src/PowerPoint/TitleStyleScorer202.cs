@@ -99,7 +99,7 @@ namespace RalnoVex.PowerPoint
         {
             Level1ParagraphProperties l = sm.SlideMaster.TextStyles.TitleStyle.Level1ParagraphProperties;
             string Result = "";
-            if (PropertyName.Trim().ToLower() == "alignment")
+            if (PropertyName.Trim().ToLower() == "alignment" && l.Alignment != null)
             {
                 Result = l.Alignment.Value.ToString();
             }
