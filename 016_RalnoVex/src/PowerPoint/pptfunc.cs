@@ -146,7 +146,9 @@ namespace RalnoVex.PowerPoint
                 {
                     System.IO.Stream stream = s.GetStream();
                     byte[] imgBytes = new byte[stream.Length];
-                    stream.Read(imgBytes, 0, Convert.ToInt32(stream.Length - 1));
+                    int offset = 0, n;
+                    while (offset < imgBytes.Length && (n = stream.Read(imgBytes, offset, imgBytes.Length - offset)) > 0)
+                        offset += n;
 
                     return Convert.ToBase64String(imgBytes);
 
@@ -170,7 +172,9 @@ namespace RalnoVex.PowerPoint
                 {
                     System.IO.Stream stream = s.GetStream();
                     byte[] imgBytes = new byte[stream.Length];
-                    stream.Read(imgBytes, 0, Convert.ToInt32(stream.Length - 1));
+                    int offset = 0, n;
+                    while (offset < imgBytes.Length && (n = stream.Read(imgBytes, offset, imgBytes.Length - offset)) > 0)
+                        offset += n;
 
                     return Convert.ToBase64String(imgBytes);
 
