@@ -751,7 +751,7 @@ namespace RalnoVex.word
                         break;
                     case "orientation":
                         //取得紙張方向
-                        strvalue = pageSize.Orient.Value.ToString();
+                        strvalue = pageSize.Orient == null ? PageOrientationValues.Portrait.ToString() : pageSize.Orient.Value.ToString();
                         rtnv = compare(strvalue.ToLower(), ObjData);
                         break;
                     default:
