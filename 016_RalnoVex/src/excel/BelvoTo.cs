@@ -429,6 +429,7 @@ namespace RalnoVex.excel
 				}//switch (ObjType.ToLower().Trim())
 				ObjData = ObjData.Replace(" ","");
 				ObjData = ObjData.Replace("\0","");
+				stuStr = stuStr.Replace(" ","");
 				bool chkflag = compare(stuStr.Trim(), ObjData.Trim());
                 if (!chkflag)
                     err = errs[0];
