@@ -107,6 +107,8 @@ namespace RalnoVex.excel
                 Cell c = exfunc.GetCell(Stu_ws.GetFirstChild<SheetData>(), CellAddress);
 
                 String innertext = c.CellValue.Text.ToString();
+                if (c.DataType != null && c.DataType.Value == CellValues.SharedString)
+                    innertext = Stu_doc.WorkbookPart.SharedStringTablePart.SharedStringTable.ChildElements[int.Parse(innertext)].InnerText;
                 Flag = compare(innertext.Trim(), ObjData.Trim());
                 if (!Flag)
                 {
