@@ -168,7 +168,7 @@ namespace RalnoVex.excel
             }
             else if (this.Compare == "2")
             {
-                string[] objData = this.ObjData.Trim().Split(new char[]
+                string[] objData = a.Trim().Split(new char[]
                                                            {
                                                                '^'
                                                            });
