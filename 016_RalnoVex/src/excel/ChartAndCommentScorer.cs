@@ -59,6 +59,8 @@ namespace RalnoVex.excel
             }
             try
             {
+                if (ObjType.Trim().ToLower() == "cell_comment")
+                    return chkcomment();
                 ChartPart p = Stu_ws.WorksheetPart.DrawingsPart.ChartParts.First();
                 if (p == null)
                 {
