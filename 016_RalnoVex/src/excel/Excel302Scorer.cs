@@ -235,6 +235,17 @@ namespace RalnoVex.excel
                     log.WriteLine(this.errMsg);
                 }
             }
+            else if (Compare == "2")
+            {
+                if (s.Contains(a))
+                {
+                    result = true;
+                }
+                else {
+                    this.errMsg = lineNum + topic + ObjType + "." + PropertyName + "錯誤，因為" + s + "不包含" + a;
+                    log.WriteLine(this.errMsg);
+                }
+            }
             return result;
         }
         #endregion
