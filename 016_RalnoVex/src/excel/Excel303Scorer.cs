@@ -110,6 +110,8 @@ namespace RalnoVex.excel
                 foreach (TwoCellAnchor A in lT_Anchor)
                 {
                     Picture oC_Picture = A.GetFirstChild<Picture>();
+                    if (oC_Picture == null)
+                        continue;
                     NonVisualDrawingProperties oC_NVDP = oC_Picture.GetFirstChild<NonVisualPictureProperties>().GetFirstChild<NonVisualDrawingProperties>();
                     if (oC_NVDP.Description.Value.ToString() == this.CellAddress)
                     {
@@ -258,7 +260,7 @@ namespace RalnoVex.excel
                 String item = "";
                 if (ObjType.ToLower().Trim() == "chart_location_topleft")
                 {
-                    FromMarker fm = Stu_ws.WorksheetPart.DrawingsPart.WorksheetDrawing.GetFirstChild<TwoCellAnchor>().GetFirstChild<FromMarker>();
+                    FromMarker fm = Stu_ws.WorksheetPart.DrawingsPart.WorksheetDrawing.Elements<TwoCellAnchor>().First(a => a.Descendants<DocumentFormat.OpenXml.Drawing.Charts.ChartReference>().Any()).GetFirstChild<FromMarker>();
                     if (PropertyName.ToLower().Trim() == "rowid")
                     {
                         item = fm.RowId.Text.ToString();
@@ -270,7 +272,7 @@ namespace RalnoVex.excel
                 }
                 else if (ObjType.ToLower().Trim() == "chart_location_bottomright")
                 {
-                    ToMarker tm = Stu_ws.WorksheetPart.DrawingsPart.WorksheetDrawing.GetFirstChild<TwoCellAnchor>().GetFirstChild<ToMarker>();
+                    ToMarker tm = Stu_ws.WorksheetPart.DrawingsPart.WorksheetDrawing.Elements<TwoCellAnchor>().First(a => a.Descendants<DocumentFormat.OpenXml.Drawing.Charts.ChartReference>().Any()).GetFirstChild<ToMarker>();
                     if (PropertyName.ToLower().Trim() == "rowid")
                     {
                         item = tm.RowId.Text.ToString();
