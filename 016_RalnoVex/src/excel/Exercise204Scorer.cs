@@ -88,7 +88,8 @@ namespace RalnoVex.excel
                                 if (PropertyName.ToLower().Trim() == "numberformat")
                                 {
                                     object obj = Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.CellFormats.ElementAt(Convert.ToInt32(cell.StyleIndex.Value));
-                                    string t = ((DocumentFormat.OpenXml.Spreadsheet.NumberingFormat)Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.NumberingFormats.Elements<DocumentFormat.OpenXml.Spreadsheet.NumberingFormat>().Where(i => i.NumberFormatId.Value == ((DocumentFormat.OpenXml.Spreadsheet.CellFormat)obj).NumberFormatId.Value).First()).FormatCode.Value.ToString();
+                                    DocumentFormat.OpenXml.Spreadsheet.NumberingFormat nf = Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.NumberingFormats == null ? null : Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.NumberingFormats.Elements<DocumentFormat.OpenXml.Spreadsheet.NumberingFormat>().Where(i => i.NumberFormatId.Value == ((DocumentFormat.OpenXml.Spreadsheet.CellFormat)obj).NumberFormatId.Value).FirstOrDefault();
+                                    string t = nf == null ? "" : nf.FormatCode.Value.ToString();
                                     if (!compare(t.Trim(), ObjData.Trim(), false))
                                         ad += "," + cell.CellReference.Value.ToString();
                                 }
