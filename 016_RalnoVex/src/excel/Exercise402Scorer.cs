@@ -160,6 +160,7 @@ namespace RalnoVex.excel
                     int lColumn = exfunc.GetColumnNumber(exfunc.GetColumnName(CellAddress.Substring(CellAddress.IndexOf(":"))));
                     IEnumerable<Row> rows = Stu_ws.Descendants<Row>().Where(r => r.RowIndex.Value >= firstRowNum && r.RowIndex.Value <= lastRowNum);
                     string str = "";
+                    int visited = 0;
                     foreach (Row r in rows)
                     {
                         foreach (Cell c in r.Elements<Cell>())
@@ -167,6 +168,7 @@ namespace RalnoVex.excel
                             int cNum = exfunc.GetColumnNumber(exfunc.GetColumnName(c.CellReference.Value));
                             if (cNum >= fColumn && cNum <= lColumn)
                             {
+                                visited++;
                                 val = c.CellFormula.Text.Trim();
                                 result = compare(val.Trim(), ObjData.Trim(), false);
                                 if (!result)
@@ -174,6 +176,8 @@ namespace RalnoVex.excel
                             }
                         }
                     }
+                    if (visited < (lastRowNum - firstRowNum + 1) * (lColumn - fColumn + 1))
+                    { str = str + "," + CellAddress; }
                     if (str != "")
                     {
                         errMsg = lineNum + topic + ObjType + "之" + str.Substring(1) + "比對錯誤";
@@ -216,7 +220,7 @@ namespace RalnoVex.excel
             }
             else if (Compare == "2")
             {
-                string[] strexs = ObjData.Trim().Split('^');
+                string[] strexs = a.Trim().Split('^');
                 if (!exfunc.CheckStringExist(s, strexs, true))
                 {
                     if (writeErr)
