@@ -80,7 +80,8 @@ namespace RalnoVex.excel
             try
             {
                 bool b = false;
-                MergeCell mergeCell1 = Stu_ws.WorksheetPart.Worksheet.GetFirstChild<MergeCells>().GetFirstChild<MergeCell>();
+                MergeCells mergeCells = Stu_ws.WorksheetPart.Worksheet.GetFirstChild<MergeCells>();
+                MergeCell mergeCell1 = mergeCells.Elements<MergeCell>().FirstOrDefault(m => m.Reference != null && m.Reference.Value.Trim() == ObjData.Trim()) ?? mergeCells.GetFirstChild<MergeCell>();
                 if (PropertyName.ToLower().Trim() == "reference")
                 {                    
                     string sc = mergeCell1.Reference.Value.ToString();
