@@ -61,7 +61,8 @@ namespace RalnoVex.excel
             try
             {
                 Boolean flag = false;
-                MergeCell p = Stu_ws.WorksheetPart.Worksheet.GetFirstChild<MergeCells>().GetFirstChild<MergeCell>();
+                MergeCells mcs = Stu_ws.WorksheetPart.Worksheet.GetFirstChild<MergeCells>();
+                MergeCell p = mcs.Elements<MergeCell>().FirstOrDefault(m => m.Reference != null && m.Reference.Value.Trim() == ObjData.Trim()) ?? mcs.GetFirstChild<MergeCell>();
 
                 if (PropertyName.ToLower().Trim() == "reference")
                 {
