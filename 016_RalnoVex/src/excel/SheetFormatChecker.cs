@@ -107,7 +107,8 @@ namespace RalnoVex.excel
             try
             {
                 bool ret = false;
-                MergeCell c = Stu_ws.WorksheetPart.Worksheet.GetFirstChild<MergeCells>().GetFirstChild<MergeCell>();
+                MergeCells mcs = Stu_ws.WorksheetPart.Worksheet.GetFirstChild<MergeCells>();
+                MergeCell c = mcs.Elements<MergeCell>().FirstOrDefault(m => m.Reference != null && compare(m.Reference.Value.Trim(), ObjData.Trim(), false)) ?? mcs.GetFirstChild<MergeCell>();
                 if (PropertyName.ToLower().Trim() == "reference")
                 {
                     string s = c.Reference.Value.ToString();
@@ -132,6 +133,7 @@ namespace RalnoVex.excel
             try
             {
                 bool ret = false;
+                if (CellAddress.IndexOf("-") < 0) CellAddress = CellAddress + "-" + CellAddress;
                 if (CellAddress.IndexOf("-") > 0)
                 {
                     int firstColumn = Convert.ToInt32(CellAddress.Substring(0, CellAddress.IndexOf("-")));
