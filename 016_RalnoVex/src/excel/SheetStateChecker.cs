@@ -111,8 +111,8 @@ namespace RalnoVex.excel
                     Cell c = exfunc.GetCell(sd, cu);
 
                     //讀取格式
-                    CellFormat celfm = cfs[Convert.ToInt32(c.StyleIndex.Value)];
-                    bool hide = celfm.Protection.Hidden.Value;
+                    CellFormat celfm = cfs[c.StyleIndex != null ? Convert.ToInt32(c.StyleIndex.Value) : 0];
+                    bool hide = celfm.Protection != null && celfm.Protection.Hidden != null && celfm.Protection.Hidden.Value;
                     if (!compare(hide.ToString(), ObjData.Trim(), false))
                     {
                         allerr = allerr + "," + cu;
@@ -191,15 +191,15 @@ namespace RalnoVex.excel
                 switch (PropertyName.ToLower().Trim())
                 {
                     case "sheet":                                   //鎖定工作表
-                        bool sheet = SP.Sheet.Value;
+                        bool sheet = SP != null && SP.Sheet != null && SP.Sheet.Value;
                         str = sheet.ToString();
                         break;
                     case "objects":                                 //鎖定物件
-                        bool obj = SP.Objects.Value;
+                        bool obj = SP != null && SP.Objects != null && SP.Objects.Value;
                         str = obj.ToString();
                         break;
                     case "scenarios":                               //鎖定方案
-                        bool sn = SP.Scenarios.Value;
+                        bool sn = SP != null && SP.Scenarios != null && SP.Scenarios.Value;
                         str = sn.ToString();
                         break;
                 }
