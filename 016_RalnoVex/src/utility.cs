@@ -290,7 +290,7 @@ namespace RalnoVex
         // 輸出錯誤訊息
         public static void WriteErrorLog(Exception tmpEX)
         {
-            string errLog = "";
+            string errLog = log_DebugLog;
             System.IO.StreamWriter logfile = new System.IO.StreamWriter(Application.StartupPath + "\\" + errLog, true, System.Text.Encoding.Default);
             logfile.WriteLine("訊息日期:" + DateTime.Today.ToString("yyyy/MM/dd"));
             logfile.WriteLine("錯誤訊息:" + tmpEX.Message.ToString());
