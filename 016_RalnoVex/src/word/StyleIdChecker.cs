@@ -83,7 +83,7 @@ namespace RalnoVex.word
                         switch (PropertyName.ToLower().Trim())
                         {
                             case "color":
-                                com = styles.First().StyleRunProperties.Color.Val.ToString();
+                                com = styles.First().StyleRunProperties.Shading.Fill.Value.ToString();
                                 break;
                         }
 
