@@ -90,7 +90,7 @@ namespace RalnoVex.word
                     if (o[0].Width.Value.ToString() == o[1].Width.Value.ToString()
                           || o[1].Width.Value.ToString() == o[2].Width.Value.ToString()
                           || o[0].Width.Value.ToString() == o[2].Width.Value.ToString()
-                          || o[1].Width.Value.ToString() == o[3].Width.Value.ToString())
+                          || (o.Count > 3 && o[1].Width.Value.ToString() == o[3].Width.Value.ToString()))
                     {
                         n = "[equal]";
                     }
