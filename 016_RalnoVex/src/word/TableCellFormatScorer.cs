@@ -133,7 +133,7 @@ namespace RalnoVex.word
             {
                 Table tb = Stu_doc.MainDocumentPart.Document.Body.GetFirstChild<Table>();
                 string[] cellindex = objIndex.Split(',');
-                TableCell cell = tb.ElementAt<OpenXmlElement>(Convert.ToInt32(cellindex[0].ToString())).ElementAt<OpenXmlElement>(Convert.ToInt32(cellindex[1].ToString())) as TableCell;
+                TableCell cell = getTablecell(tb, cellindex[0].Trim(), cellindex[1].Trim());
 
                 string n = "";
                
