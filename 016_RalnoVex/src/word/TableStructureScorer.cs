@@ -73,7 +73,7 @@ namespace RalnoVex.word
                 //檢查第一列資料
                 TableRow  tg = tbrow[0];
 
-                string n = "";
+                string n = "[null]";
 
                 if (tg.TableRowProperties != null)
                 {
