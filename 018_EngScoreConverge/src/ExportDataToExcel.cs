@@ -23,9 +23,11 @@ namespace Eng_Score_Converge
     {
         public static bool ExportDataTableToExcel(DataTable dt, string outputPath)
         {
+            Excel.ApplicationClass excel = null;
+            ShowProgressBar showprocess = null;
             try
             {
-                Excel.ApplicationClass excel = new Excel.ApplicationClass();
+                excel = new Excel.ApplicationClass();
                 Excel.Workbook workBook = excel.Workbooks.Add(System.Reflection.Missing.Value);
                 int n = 0;
 
@@ -40,7 +42,7 @@ namespace Eng_Score_Converge
                 ((Excel.Range)workSheet.Rows[1]).Font.Bold = true;
 
 
-                ShowProgressBar showprocess = new ShowProgressBar(dt.Columns.Count);
+                showprocess = new ShowProgressBar(dt.Columns.Count);
                 showprocess.Show();
                 int num = 0;
                 for (int i = 0; i < dt.Columns.Count; i++)
@@ -71,6 +73,13 @@ namespace Eng_Score_Converge
             }
             catch (System.Exception er)
             {
+                if (showprocess != null)
+                    showprocess.Close();
+                if (excel != null)
+                {
+                    excel.DisplayAlerts = false;
+                    excel.Quit();
+                }
                 MessageBox.Show(er.ToString());
 
                 return false;
