@@ -127,6 +127,10 @@ namespace Eng_Score_Converge
 
         private void Btn_upload_Click(object sender, RoutedEventArgs e)
         {
+            if (this.bkw.IsBusy)
+            {
+                return;
+            }
             if (this.datePicker1.SelectedDate != null && this.Combo_ExamPlace.SelectedValue != null)
             {
                 // 若是新建的梯次提示使用者確認
