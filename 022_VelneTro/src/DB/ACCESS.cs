@@ -75,6 +75,7 @@ namespace VelneTro.DB
 
       try
       {
+        objCommand.CommandTimeout = _mCmdTimeout;
         intRecord = objCommand.ExecuteNonQuery();
       }
       catch (Exception ex)
