@@ -78,6 +78,7 @@ namespace VelneTro.DB
         while ((intRecord == 0) && (retry < 3))
         {
           SqlCommand objCommand = new SqlCommand(strSQL, this._objConn);
+          objCommand.CommandTimeout = _mCmdTimeout;
 
           try
           {
