@@ -75,16 +75,33 @@ namespace Enterprise.Tests
             string other = Path.Combine(Path.GetDirectoryName(_db), "Other.mdb");
             File.Copy(_db, other);
             ExamServiceHost.Sql(other, "delete from Examinee; delete from SCORE; delete from SELANS;" +
-                "insert into Examinee (EXAMPLCNO, EXAMNO, EXAMDATE, SEATNO, ID, MODEL, COURSENUM, COURSETIME, SKILLNUM, SKILLTIME, ISABSET, CourseScore) values " +
-                "('P1', 'E2', '20260105', 5, '" + Enc("C3") + "', '31', 1, 30, 0, 0, '1', 2.5), ('P1', 'E2', '20260105', 6, '" + Enc("D4") + "', '31', 1, 30, 0, 0, '0', 0);" +
+                "insert into Examinee (EXAMPLCNO, EXAMPLCNAME, EXAMNO, EXAMDATE, SEATNO, ID, MODEL, COURSENUM, COURSETIME, SKILLNUM, SKILLTIME, ISABSET, CourseScore) values " +
+                "('P1', 'St. Mary''s', 'E2', '20260105', 5, '" + Enc("C3") + "', '31', 1, 30, 0, 0, '1', 2.5), ('P1', '', 'E2', '20260105', 6, '" + Enc("D4") + "', '31', 1, 30, 0, 0, '0', 0), " +
+                "('P1', '', 'E2', '20260105', 7, '" + Enc("E5") + "', '31', null, null, null, null, '1', 0);" +
                 "insert into SCORE values ('" + Enc("C3") + "', 'E2', 'P1', 1, '1', 'T1', 'B', 'B', 2.5, '2026/01/05 10:00:00', '', ' ');" +
                 "insert into SELANS values ('P1', 'E2', '" + Enc("C3") + "', 1, 'T1', 'B', 10);");
 
             Assert.Throws<Exception>(() => DBFunctions.checkMergeDataIsValid(other, "P2", "20260105"));
             DBFunctions.MergeExaminees(other, "P1", "20260105");
-            Assert.Equal(new[] { "A1", "C3" }, DBFunctions.GetExaminees(1).Select(e => e.ID).OrderBy(id => id));
+            DBFunctions.MergeExaminees(other, "P1", "20260105");
+            Assert.Equal(new[] { "A1", "C3", "E5" }, DBFunctions.GetExaminees(1).Select(e => e.ID).OrderBy(id => id));
+            Assert.Equal("St. Mary's", Sql("select EXAMPLCNAME from Examinee where SEATNO = 5"));
             Assert.Equal(new[,] { { "1", "B", "B", "2.5" } }, DBFunctions.GetScoreDetail(Enc("C3"), "E2", "1"));
             Assert.Equal("1", Sql("select count(*) from SELANS where EXAMNO = 'E2'"));
+        }
+
+        [Fact]
+        public void ReleasedData_ReplacesTheTestData_WithoutTheTestAnswersAndScores()
+        {
+            DBFunctions.ConvertTestData();
+            string testId = Sql("select ID from Examinee");
+            Assert.NotEqual(Enc("A1"), testId);
+            Sql("insert into SCORE (cardid, examno, serialno, typeno, answer, ans, score) values ('" + testId + "', 'E1', 1, '1', 'B', 'B', 2.5);" +
+                "insert into SELANS (EXAMNO, ID, EXAMID, ANSWER) values ('E1', '" + testId + "', 1, 'B');");
+
+            DBFunctions.ConvertReleasedData();
+            Assert.Equal("A1", DBFunctions.GetExaminees(1).Single().ID);
+            Assert.Equal("0|0|4", Sql("select (select count(*) from SCORE where cardid = '" + testId + "'), (select count(*) from SELANS where ID = '" + testId + "'), (select count(*) from SCORE)"));
         }
 
         [Fact]
