@@ -77,7 +77,7 @@ Partial Public Class CSFACCESS2016
             _Score = 0
             _eScore = 0
             If Not _ScoreHistory Is Nothing Then
-                Array.Clear(_ScoreHistory, 0, _ScoreHistory.Length - 1)
+                _ScoreHistory = Nothing
             End If
             _sAcdbFile = Value
         End Set

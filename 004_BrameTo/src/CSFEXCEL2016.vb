@@ -129,7 +129,7 @@ Partial Public Class CSFEXCEL2016
             _eScore = 0
             If Not _ex Is Nothing Then closeWorkbook()
 
-            If Not _ScoreHistory Is Nothing Then Array.Clear(_ScoreHistory, 0, _ScoreHistory.Length - 1)
+            If Not _ScoreHistory Is Nothing Then _ScoreHistory = Nothing
             _sXlsxFile = value
         End Set
 

@@ -87,7 +87,7 @@ Partial Public Class CSFPPT2016
             _eScore = 0
             With _pt
                 If Not _ScoreHistory Is Nothing Then
-                    Array.Clear(_ScoreHistory, 0, _ScoreHistory.Length - 1)
+                    _ScoreHistory = Nothing
                 End If
             End With
             _sPptxFile = Value

@@ -70,7 +70,7 @@ Partial Public Class CSFWORD2016
             _Score = 0
             _eScore = 0
             '處理第二個以後的題目-----------------------------------
-            If Not _ScoreHistory Is Nothing Then Array.Clear(_ScoreHistory, 0, _ScoreHistory.Length - 1)
+            If Not _ScoreHistory Is Nothing Then _ScoreHistory = Nothing
             '----------------------------------------------------
 
             _sDocxFile = value

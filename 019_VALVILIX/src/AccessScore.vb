@@ -88,7 +88,7 @@ Partial Public Class AccessScore
 
             End If
             If _ScoreHistory IsNot Nothing Then
-                Array.Clear(_ScoreHistory, 0, _ScoreHistory.Length - 1)
+                _ScoreHistory = Nothing
             End If
             _sAcdbFile = value
         End Set

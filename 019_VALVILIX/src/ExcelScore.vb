@@ -168,7 +168,7 @@ Partial Public Class ExcelScore
                 closeWorkbook()
             End If
             If _ScoreHistory IsNot Nothing Then
-                System.Array.Clear(_ScoreHistory, 0, _ScoreHistory.Length - 1)
+                _ScoreHistory = Nothing
             End If
             _sXlsxFile = value
         End Set

@@ -69,7 +69,7 @@ Partial Public Class PPTScore
             _eScore = 0
 
             If _ScoreHistory IsNot Nothing Then
-                Array.Clear(_ScoreHistory, 0, _ScoreHistory.Length - 1)
+                _ScoreHistory = Nothing
             End If
             _sPptxFile = value
 

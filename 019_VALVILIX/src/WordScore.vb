@@ -42,7 +42,7 @@ Partial Public Class WordScore
             If Not _wd Is Nothing Then
             End If
             If Not _ScoreHistory Is Nothing Then
-                System.Array.Clear(_ScoreHistory, 0, _ScoreHistory.Length - 1)
+                _ScoreHistory = Nothing
             End If
             _sDocxFile = value
         End Set
