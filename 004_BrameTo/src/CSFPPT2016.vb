@@ -338,6 +338,7 @@ Partial Public Class CSFPPT2016
                 ' A message starting with an apostrophe skips the check entirely: no history entry
                 ' and no possible points.
                 If errMsg.Substring(0, 1) <> "'" Then
+                    isCorrect = False
                     Select Case compare
                         Case "1"
                             Dim obj As Object = getObject(get_ppt_index(1))

@@ -350,6 +350,7 @@ Partial Public Class PPTScore
                 ' nor recorded.
                 If errMsg.Substring(0, 1) <> "'" Then      '非標題
 
+                    getResult = False
                     If compare = "1" Then
                         [cObj] = getObject(1)
                         cObj1 = getObject(2)
