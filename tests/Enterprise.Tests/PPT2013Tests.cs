@@ -100,6 +100,17 @@ namespace Enterprise.Tests
 
             Assert.Equal("PP305.pptx is not found", ppt.outputStr);
             Assert.Equal(0, ppt.Score);
+
+            // With the second of two files missing, the first stays as the candidate saved it and its copy goes.
+            string dir = NewDir();
+            ppt = Scorer(dir, new[] { "PP305.pptx", "1|PP01|5|1|0|投影片數|0|Count" });
+            ppt.sPptxFile = "PP305.pptx,PP306.pptx";
+            MakePptx(Path.Combine(dir, "stu", "PP305.pptx"), 1);
+
+            ppt.execScore();
+
+            Assert.Equal("PP306.pptx is not found", ppt.outputStr);
+            Assert.Equal(new[] { Path.Combine(dir, "stu", "PP305.pptx") }, Directory.GetFiles(Path.Combine(dir, "stu")));
         }
     }
 }
