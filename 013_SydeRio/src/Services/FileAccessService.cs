@@ -83,6 +83,7 @@ namespace SydeRio.Services
             if (!Path.EndsWith(@"\")) Path += @"\";
 
             SourceFilePath = Path + @"EXAMCENTER.BELVIFEN" + DIRADD + @"\ANS\ANS.7z";
+            CheckPathInFolder(Path + @"EXAMCENTER.BELVIFEN\", SourceFilePath);
 
             if (!File.Exists(SourceFilePath))
             {
@@ -108,6 +109,7 @@ namespace SydeRio.Services
             if (!Path.EndsWith(@"\")) Path += @"\";
 
             SourceFilePath = Path + @"EXAMCENTER.BELVIFEN" + DIRADD + @"\EXAM\EXAM.7z";
+            CheckPathInFolder(Path + @"EXAMCENTER.BELVIFEN\", SourceFilePath);
             if (!File.Exists(SourceFilePath))
             {
                 if (ObraBex.Common.DoCompressDir(Path + @"EXAMCENTER.BELVIFEN" + DIRADD + @"\EXAM\", SourceFilePath, _ExceptFiles + "EXAM.7Z|", "", 3,true ) == 1)
@@ -231,6 +233,7 @@ namespace SydeRio.Services
             string[] DIRArr = SourceFilePath.Split('\\');
             string strFile = DIRArr[DIRArr.Length - 1];
             SourceFilePath = SourceFilePath + @"\" + strFile + ".PDF";
+            CheckPathInFolder(Path + @"EXAMCENTER.BELVIFEN\", SourceFilePath);
             
             if (File.Exists(SourceFilePath))
             {
