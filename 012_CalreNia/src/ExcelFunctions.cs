@@ -42,7 +42,7 @@ namespace CalreNia
                 if (iOldIdx >= 0) tgtWorkbook.RemoveSheetAt(iOldIdx);
                 (srcWorkbook.GetSheetAt(0) as XSSFSheet).CopyTo(tgtWorkbook, srcWorkbook.GetSheetName(0), true, true);
             }
-            using (System.IO.FileStream fs = new System.IO.FileStream(TargetFile, System.IO.FileMode.OpenOrCreate, FileAccess.Write))
+            using (System.IO.FileStream fs = new System.IO.FileStream(TargetFile, System.IO.FileMode.Create, FileAccess.Write))
             {
                 tgtWorkbook.Write(fs);
                 fs.Close();
