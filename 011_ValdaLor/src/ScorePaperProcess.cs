@@ -492,6 +492,7 @@ namespace ValdaLor
             catch (Exception e)
             {
                 modSystem.myLog.WriteLog("x ScorePaperProcess.GetAndFillScore_Skill : " + e.Message);
+                throw;
             }
 
             return nSkillScore;
@@ -559,6 +560,7 @@ namespace ValdaLor
             catch (Exception e)
             {
                 modSystem.myLog.WriteLog("x ScorePaperProcess.GetAndFillScore_Skill3 : " + e.Message);
+                throw;
             }
 
             return nSkill3Score;
