@@ -177,7 +177,7 @@ namespace Enterprise.Tests
             foreach (var step in new[] { Tuple.Create("btnInstall", "is running."), Tuple.Create("btnStop", "is out of service."), Tuple.Create("btnUninstall", "is not installed.") })
             {
                 Find<Button>(form, step.Item1).PerformClick();
-                WaitFor(() => list.Items[1].SubItems[1].Text == "RalnoVexProcessService " + step.Item2);
+                WaitFor(() => list.Items[1].SubItems[1].Text == "RalnoVexProcessService " + step.Item2 && form.Cursor == Cursors.Default);   // and the click's wait has ended
             }
             Assert.Equal(new[] { "Install BELVIFENExamService?", "Stop examinees from logging in?", "Let examinees log in?", "Stop BELVIFENExamService ?", "Uninstall BELVIFENExamService ?",
                 "Install RalnoVexProcessService?", "Stop RalnoVexProcessService ?", "Uninstall RalnoVexProcessService ?" }, _seen);
