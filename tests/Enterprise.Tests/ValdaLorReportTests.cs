@@ -108,6 +108,25 @@ namespace Enterprise.Tests
         }
 
         [Fact]
+        public void Report3_SumsTheSkillItems_InQuestionsOfTheSubjectsGroupSize()
+        {
+            Scores();
+            Sql("update Examinee set SKILLNUM=3, SkillSubNum=2; insert into SCORE (cardid, examno, serialno, typeno, answer, ans, score) values " +
+                "('" + Enc("A1") + "', 'E1', 2, '2', ' ', ' ', 5), ('" + Enc("A1") + "', 'E1', 3, '2', ' ', ' ', 7)");
+            ValdaLor.GetType("ValdaLor.modSystem").GetField("examinees").SetValue(null, CalreNia.DBFunctions.GetExaminees(1).ToList());
+            var form = Shown(new ValdaLor.frmReport());
+            var list = Find<ListBox>(form, "lstReport");
+            list.SelectedIndex = 2;
+            Find<Button>(form, "btnGeneral").PerformClick();
+            Find<Button>(form, "btnExportExcel").PerformClick();
+            WaitFor(() => Find<GroupBox>(form, "groupBox1").Enabled);
+            string file = AppDomain.CurrentDomain.BaseDirectory + "2026-12-15 Centre(" + list.Items[2] + ").xlsx";
+            var book = new XSSFWorkbook(new MemoryStream(File.ReadAllBytes(file)));
+            File.Delete(file);
+            Assert.Equal(new[] { "30", "25", "7", "32", "62" }, Sheet(book, 0)[1].Skip(8).Take(5));   // questions of items 1-2 and 3
+        }
+
+        [Fact]
         public void ExportANS_ExtractsOrCopiesEachAnswerFolder_IntoTheChosenLayers()
         {
             Scores();
@@ -213,6 +232,20 @@ namespace Enterprise.Tests
             foreach (string part in new[] { "TQCScoreReport", "Name:Amy", "ID:A1", "Right/points:1/40", "Wrong/pointsoff:1/-10", "Questions/coursescore:2/30", "30/Failed" })
                 Assert.Contains(part, text["E1"]);
             Assert.Contains("80/Passed", text["E3"]);
+        }
+
+        [Fact]
+        public void ScorePaper_IsNotWritten_WhenTheCourseScoringIsMalformed()
+        {
+            Scores();
+            Sql("update Examinee set MODEL='11', COURSEDIS='40'");
+            LogIn("W1", "1234");
+            var main = Shown(new ValdaLor.frmMain());
+            var grid = Find<DataGridView>(main, "dgvExaminee");
+            grid.CurrentCell = grid.Rows.Cast<DataGridViewRow>().First(r => ((Examinee)r.DataBoundItem).EXAMNO == "E1").Cells[0];
+            Find<Button>(main, "btnGenerateScorePaper").PerformClick();
+            Assert.NotEmpty(_seen);
+            Assert.False(File.Exists(Path.Combine(_dir, "SCR", "ScorePaper", "E1", "A1_Score.PDF")));
         }
 
         [Fact]
