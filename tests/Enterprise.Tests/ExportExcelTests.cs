@@ -1,5 +1,6 @@
 using System.Data;
 using System.IO;
+using System.Linq;
 using MileVik;
 using NPOI.XSSF.UserModel;
 using Xunit;
@@ -32,6 +33,21 @@ namespace Enterprise.Tests
             Assert.Equal("Absent", sheet.GetRow(0).GetCell(1).StringCellValue);
             Assert.Equal("Bob", sheet.GetRow(2).GetCell(0).StringCellValue);
             Assert.NotEqual(sheet.GetRow(1).GetCell(0).CellStyle.GetFont(wb).Color, sheet.GetRow(2).GetCell(0).CellStyle.GetFont(wb).Color);
+        }
+
+        [Fact]
+        public void ManualScoreReport_WritesEachExamineeFromRow7_PastTheTemplatesRows()
+        {
+            string template = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".xlsx"), file = template + ".out.xlsx";
+            var book = new XSSFWorkbook();
+            book.CreateSheet("P01-1").CreateRow(6).CreateCell(0);
+            using (var fs = File.Create(template))
+                book.Write(fs);
+            var examinees = new[] { "01", "02" }.Select(s => new CalreNia.ExcelFunctions.typeTempExamimee { SeatNo = s, PersonalID = "A" + s }).OrderBy(x => x.SeatNo);
+            CalreNia.ExcelFunctions.ExportManualScoreReport(template, file, "P01-1", examinees);
+
+            var sheet = new XSSFWorkbook(file).GetSheet("P01-1");
+            Assert.Equal(new[] { "01", "A01", "02", "A02" }, new[] { 6, 7 }.SelectMany(r => new[] { 0, 1 }.Select(c => sheet.GetRow(r).GetCell(c).StringCellValue)));
         }
     }
 }
