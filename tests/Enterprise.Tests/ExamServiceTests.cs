@@ -256,6 +256,16 @@ namespace Enterprise.Tests
         }
 
         [Fact]
+        public async Task FileAccess_PullUploadOfOAAnswers_KeepsTheLastFile_WhenTheExamPCsFileIsMissing()
+        {
+            File.WriteAllText(Path.Combine(_host.PC, "oa2.txt"), "from PC: oa2.txt");
+            Func<string, object> filter = (name) => new { ExamNo = "K1", ExamPaperNo = "P01", ID = "A1", FileName = "A1_oa.txt", SourcePath = _host.PCUrl + name };
+            await Json(Post("FileAccess/UploadOAANS", filter("oa2.txt")));
+            Assert.Equal(HttpStatusCode.BadRequest, (await Post("FileAccess/UploadOAANS", filter("missing.txt"))).StatusCode);
+            Assert.Equal("from PC: oa2.txt", File.ReadAllText(Path.Combine(_host.Scr, "K1", "P01", "A1", "A1_oa.txt")));
+        }
+
+        [Fact]
         public async Task FileAccess_MultipartUploadsSaveTheSentFile()
         {
             Func<string, string, string, MultipartFormDataContent> form = (filterJson, fileName, version) =>
