@@ -122,5 +122,21 @@ namespace Enterprise.Tests
 
             Assert.StartsWith(Path.Combine(ans, "Broken.odp"), ex.Message.Replace("\\", "/").Replace("//", "/"));
         }
+
+        [Fact]
+        public void GetExtractFolder_NamesTheAnswerThatBreaksOffPartway()
+        {
+            string std = AnswerFiles.Dir("lo_std"), ans = AnswerFiles.Dir("lo_ans"), file = Path.Combine(ans, "Cut.odt");
+            byte[] zip = File.ReadAllBytes(Odf(file, "application/vnd.oasis.opendocument.text", "<office:text/>"));
+            int second = System.Text.Encoding.ASCII.GetString(zip).IndexOf("PK\u0003\u0004", 4);   // content.xml's data spoilt, after mimetype
+            int data = second + 30 + BitConverter.ToUInt16(zip, second + 26) + BitConverter.ToUInt16(zip, second + 28);
+            for (int i = data; i < data + 4; i++)
+                zip[i] = 0xFF;
+            File.WriteAllBytes(file, zip);
+
+            Exception ex = Assert.ThrowsAny<Exception>(() => new clsTypeN { sSTDDir = std, sANSDir = ans }.GetExtractFolder());
+
+            Assert.StartsWith(file, ex.Message.Replace("\\", "/").Replace("//", "/"));
+        }
     }
 }
