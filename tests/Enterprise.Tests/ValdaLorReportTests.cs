@@ -150,6 +150,22 @@ namespace Enterprise.Tests
         }
 
         [Fact]
+        public void ExportANS_BySubject_GoesOnPastAnExamineeWithoutAnswers()
+        {
+            Scores();
+            Directory.CreateDirectory(Path.Combine(_dir, "SCR", "E3", "P02-1", "B2", "Q1"));
+            File.WriteAllText(Path.Combine(_dir, "SCR", "E3", "P02-1", "B2", "Q1", "ans.docx"), "bob");
+            var form = Shown(new ValdaLor.frmExportANS());
+            string export = Path.Combine(_dir, "export") + "/";
+            Find<TextBox>(form, "txtExportDir").Text = export;
+            Find<ComboBox>(form, "cmbLayer1").Text = "Answer files by subject";
+            Find<Button>(form, "btnExportANS").PerformClick();
+            WaitFor(() => _seen.Any());
+            Assert.Equal(new[] { "Export done: 4" }, _seen);   // seat 1 has no answers in SCR
+            Assert.Equal("bob", File.ReadAllText(export + "S1/E3_P02-1_B2_ans.docx"));
+        }
+
+        [Fact]
         public void Service_InstallsStartsStopsAndUninstallsTheExamService_AndTheLoginSwitchReachesIt()
         {
             Environment.SetEnvironmentVariable("SERVICE_MANAGER_DIR", Path.Combine(_dir, "services"));
