@@ -456,12 +456,12 @@ namespace ValdaLor
             evLog.Log = "Application";
             try
             {
-                IEnumerable<c<string, string, DateTime, EventLogEntryType>> all =
+                IEnumerable<Tuple<string, string, DateTime, EventLogEntryType>> all =
                    from EventLogEntry e2 in evLog.Entries.Cast<EventLogEntry>()
                    where e2.Source == ServiceName &&
                    e2.TimeGenerated > DateTime.Now.AddDays(-1) &&
                    e2.TimeGenerated < DateTime.Now
-                   select new c<string, string, DateTime, EventLogEntryType>(e2.Source, e2.Message, e2.TimeGenerated, e2.EntryType);
+                   select new Tuple<string, string, DateTime, EventLogEntryType>(e2.Source, e2.Message, e2.TimeGenerated, e2.EntryType);
 
                 dgvEventLog.DataSource = all.ToList();
                 this.Cursor = System.Windows.Forms.Cursors.Default;
