@@ -6,7 +6,7 @@ using Xunit;
 
 namespace Enterprise.Tests
 {
-    /// <summary>VelneTro's DBFunction ACCESS (L4) on the Access database stand-in, with the Jet SQL the parts send.</summary>
+    /// <summary>VelneTro's DBFunction ACCESS on the Access database stand-in, with the Jet SQL the parts send.</summary>
     public class AccessDatabaseTests
     {
         private static IDatabase Open(string file)

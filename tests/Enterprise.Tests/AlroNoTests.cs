@@ -42,7 +42,7 @@ namespace Enterprise.Tests
         }
     }
 
-    /// <summary>AlroNo scoring App Inventor projects against an answer key (L2).</summary>
+    /// <summary>AlroNo scoring App Inventor projects against an answer key.</summary>
     public class AlroNoTests
     {
         private static string Aia(string dir, string name, string labelProperty, string title)

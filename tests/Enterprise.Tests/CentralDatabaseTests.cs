@@ -11,7 +11,7 @@ using Xunit;
 namespace Enterprise.Tests
 {
     /// <summary>
-    /// The central exam database on the SQL Server stand-in (L4, L5): CalreNia.DBFunctions' uploads, VelneTro's MSSQL and
+    /// The central exam database on the SQL Server stand-in: CalreNia.DBFunctions' uploads, VelneTro's MSSQL and
     /// MileVik.ExportExcelFileFromSQL. Each test gets its own copy of TQCexamonline.mdf, read back with sqlite3.
     /// </summary>
     public class CentralDatabaseTests

@@ -8,7 +8,7 @@ using Xunit;
 
 namespace Enterprise.Tests
 {
-    /// <summary>CalreNia.CheckFunctions (L5): an exam PC's check log over HTTP (the PC played by a loopback file server) and the exam folders' archives.</summary>
+    /// <summary>CalreNia.CheckFunctions: an exam PC's check log over HTTP (the PC played by a loopback file server) and the exam folders' archives.</summary>
     public class CheckFunctionsTests
     {
         private static string NewFolder()

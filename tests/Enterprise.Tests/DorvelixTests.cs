@@ -7,7 +7,7 @@ using Xunit;
 
 namespace Enterprise.Tests
 {
-    /// <summary>DORVELIX scoring LibreOffice answers through ILOScore in N and Y mode (L1). Y mode writes into the
+    /// <summary>DORVELIX scoring LibreOffice answers through ILOScore in N and Y mode. Y mode writes into the
     /// Temp/ans.mdb that QuavaLio's tests copy as the program's empty database: not at the same time, and taken out again.</summary>
     [Collection("Temp/ans.mdb")]
     public class DorvelixTests

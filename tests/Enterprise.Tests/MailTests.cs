@@ -10,7 +10,7 @@ using Xunit;
 
 namespace Enterprise.Tests
 {
-    /// <summary>VelneTro.clsEMail (L4) through an SMTP server on this machine's port 25, the port clsEMail sends to.</summary>
+    /// <summary>VelneTro.clsEMail through an SMTP server on this machine's port 25, the port clsEMail sends to.</summary>
     public class MailTests
     {
         /// <summary>A loopback SMTP server for one mail: it answers every command and hands back the commands and the message.</summary>

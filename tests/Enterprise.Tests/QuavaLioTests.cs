@@ -10,7 +10,7 @@ using Xunit;
 
 namespace Enterprise.Tests
 {
-    /// <summary>QuavaLio loading the CSFPython3 plug-in, which asks the scoring web service (P5).</summary>
+    /// <summary>QuavaLio loading the CSFPython3 plug-in, which asks the scoring web service.</summary>
     [Collection("Temp/ans.mdb")]
     public class QuavaLioTests
     {

@@ -7,7 +7,7 @@ using Xunit;
 
 namespace Enterprise.Tests
 {
-    /// <summary>clsScoreProcess.exe (P6): one aggregation pass over Examinee.mdb and the answer databases under SCR\TestResult.</summary>
+    /// <summary>clsScoreProcess.exe: one aggregation pass over Examinee.mdb and the answer databases under SCR\TestResult.</summary>
     public class ScoreProcessTests
     {
         private static string Enc(string s) { return ExamServiceHost.Enc(s); }

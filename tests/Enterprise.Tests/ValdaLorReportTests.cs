@@ -15,7 +15,7 @@ using Xunit;
 
 namespace Enterprise.Tests
 {
-    /// <summary>ValdaLor's reports, answer export, services, score papers and exam date (issue 10), on the data of ValdaLorTests.</summary>
+    /// <summary>ValdaLor's reports, answer export, services, score papers and exam date, on the data of ValdaLorTests.</summary>
     public partial class ValdaLorTests
     {
         private static readonly string Repo = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."));
