@@ -184,7 +184,7 @@ namespace RalnoVex.excel
             }
             else if (Compare == "2")
             {
-                string[] arrStr = ObjData.Trim().Split('^');
+                string[] arrStr = a.Trim().Split('^');
 
                 if (!exfunc.CheckStringExist(s, arrStr, true))
                 {
