@@ -160,7 +160,7 @@ namespace RalnoVex.excel
             }
             else if (Compare == "2")
             {
-                string[] strexs = ObjData.Trim().Split('^');
+                string[] strexs = a.Trim().Split('^');
                 if (!exfunc.CheckStringExist(s, strexs, true))
                 {
                     if (writeErr)
