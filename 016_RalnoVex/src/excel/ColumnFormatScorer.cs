@@ -66,6 +66,7 @@ namespace RalnoVex.excel
             {
                Boolean flag = false;
                //CellAddress =2-16
+                if (CellAddress.IndexOf("-") < 0) CellAddress = CellAddress + "-" + CellAddress;
                 if (CellAddress.IndexOf("-") > 0)
                 {
                     int firstColumn = Convert.ToInt32(CellAddress.Substring(0, CellAddress.IndexOf("-")));
