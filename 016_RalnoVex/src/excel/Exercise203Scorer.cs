@@ -68,11 +68,11 @@ namespace RalnoVex.excel
                 DocumentFormat.OpenXml.Spreadsheet.SheetProtection sp = Stu_ws.GetFirstChild<DocumentFormat.OpenXml.Spreadsheet.SheetProtection>();
                 string t = "";
                 if (PropertyName.ToLower().Trim() == "sheet")
-                    t = sp.Sheet.Value.ToString();
+                    t = (sp != null && sp.Sheet != null && sp.Sheet.Value).ToString();
                 else if (PropertyName.ToLower().Trim() == "objects")
-                    t = sp.Objects.Value.ToString();
+                    t = (sp != null && sp.Objects != null && sp.Objects.Value).ToString();
                 else if (PropertyName.ToLower().Trim() == "scenarios")
-                    t = sp.Scenarios.Value.ToString();
+                    t = (sp != null && sp.Scenarios != null && sp.Scenarios.Value).ToString();
                 bool rs = compare(t.Trim(), ObjData.Trim(), true);
                 if (!rs)
                     err = errs[0];
@@ -104,7 +104,7 @@ namespace RalnoVex.excel
                 {
                     DocumentFormat.OpenXml.Spreadsheet.Cell c = exfunc.GetCell(sd, addr);
                     string t = "";
-                    DocumentFormat.OpenXml.Spreadsheet.CellFormat cf = (DocumentFormat.OpenXml.Spreadsheet.CellFormat)Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.CellFormats.ElementAt(Convert.ToInt32(c.StyleIndex.Value));
+                    DocumentFormat.OpenXml.Spreadsheet.CellFormat cf = (DocumentFormat.OpenXml.Spreadsheet.CellFormat)Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.CellFormats.ElementAt(c.StyleIndex != null ? Convert.ToInt32(c.StyleIndex.Value) : 0);
                     if (PropertyName.ToLower().Trim() == "numberformat")
                     {
                         t = ((DocumentFormat.OpenXml.Spreadsheet.NumberingFormat)Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.NumberingFormats.Elements<DocumentFormat.OpenXml.Spreadsheet.NumberingFormat>().Where(i => i.NumberFormatId.Value == cf.NumberFormatId.Value).First()).FormatCode.Value.ToString();
@@ -113,7 +113,7 @@ namespace RalnoVex.excel
                     }
                     else if (PropertyName.ToLower().Trim() == "hidden")
                     {
-                        bool b = cf.Protection.Hidden.Value;
+                        bool b = cf.Protection != null && cf.Protection.Hidden != null && cf.Protection.Hidden.Value;
                         t = b.ToString();
                         if (!compare(t.Trim(), ObjData.Trim(), false))
                             s += "," + addr;
