@@ -137,7 +137,8 @@ namespace RalnoVex.excel
                                     {
                                         var stl = Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet; //2
                                         var f = stl.CellFormats.ElementAt((int)CellT.StyleIndex.Value);
-                                        string nuf = stl.NumberingFormats.Elements<NumberingFormat>().Where(i => i.NumberFormatId.Value == ((CellFormat)f).NumberFormatId.Value).First().FormatCode;
+                                        NumberingFormat nf = stl.NumberingFormats == null ? null : stl.NumberingFormats.Elements<NumberingFormat>().Where(i => i.NumberFormatId.Value == ((CellFormat)f).NumberFormatId.Value).FirstOrDefault();
+                                        string nuf = nf == null ? "" : nf.FormatCode.Value;
                                         flag = this.compare(nuf.Trim(), ObjData.Trim(), false);
                                         if (!flag)
                                         {
