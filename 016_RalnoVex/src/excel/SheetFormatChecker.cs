@@ -202,9 +202,10 @@ namespace RalnoVex.excel
                                 if (PropertyName.ToLower().Trim() == "numberformat")
                                 {
                                     object cfi = Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.CellFormats.ElementAt((int)c.StyleIndex.Value);
-                                    string nfi = (from i in Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.NumberingFormats.Elements<NumberingFormat>()
+                                    NumberingFormat nf = Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.NumberingFormats == null ? null : (from i in Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.NumberingFormats.Elements<NumberingFormat>()
                                                   where i.NumberFormatId.Value == ((CellFormat)cfi).NumberFormatId.Value
-                                                  select i).First().FormatCode;
+                                                  select i).FirstOrDefault();
+                                    string nfi = nf == null ? "" : nf.FormatCode.Value;
                                     ret = compare(nfi.Trim(), ObjData.Trim(), false);
                                     if (ret == false) { s = s + "," + c.CellReference.Value.ToString(); }
                                 }
