@@ -107,7 +107,8 @@ namespace RalnoVex.excel
                     DocumentFormat.OpenXml.Spreadsheet.CellFormat cf = (DocumentFormat.OpenXml.Spreadsheet.CellFormat)Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.CellFormats.ElementAt(c.StyleIndex != null ? Convert.ToInt32(c.StyleIndex.Value) : 0);
                     if (PropertyName.ToLower().Trim() == "numberformat")
                     {
-                        t = ((DocumentFormat.OpenXml.Spreadsheet.NumberingFormat)Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.NumberingFormats.Elements<DocumentFormat.OpenXml.Spreadsheet.NumberingFormat>().Where(i => i.NumberFormatId.Value == cf.NumberFormatId.Value).First()).FormatCode.Value.ToString();
+                        DocumentFormat.OpenXml.Spreadsheet.NumberingFormat nf = Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.NumberingFormats == null ? null : Stu_doc.WorkbookPart.WorkbookStylesPart.Stylesheet.NumberingFormats.Elements<DocumentFormat.OpenXml.Spreadsheet.NumberingFormat>().Where(i => i.NumberFormatId.Value == cf.NumberFormatId.Value).FirstOrDefault();
+                        t = nf == null ? "" : nf.FormatCode.Value.ToString();
                         if (!compare(t.Trim(), ObjData.Trim(), false))
                             s += "," + addr;
                     }
