@@ -49,13 +49,23 @@ namespace Enterprise.Tests
 
         private static ExcelScore ScoreExcel(string id, params string[] records)
         {
+            return ScoreExcel(id, null, records);
+        }
+
+        /// <summary>Scores the Xlsx workbook after edit has changed its Sheet1.</summary>
+        private static ExcelScore ScoreExcel(string id, Action<WorksheetPart> edit, params string[] records)
+        {
             string dir = Path.Combine(Path.GetTempPath(), "ralnovex_" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(dir);
             var steps = new DataTable();
             steps.Columns.Add("id", typeof(int));
             steps.Columns.Add("項目");
             steps.Columns.Add("結果");
-            var excel = new ExcelScore { ScoreNum = id, SpreadsheetFile = Xlsx(dir, "Total 2019", "12.5"), AnsFile = Key(dir, records), AppPath = dir, msg_dt = steps };
+            string file = Xlsx(dir, "Total 2019", "12.5");
+            if (edit != null)
+                using (var doc = SpreadsheetDocument.Open(file, true))
+                    edit(doc.WorkbookPart.WorksheetParts.First());
+            var excel = new ExcelScore { ScoreNum = id, SpreadsheetFile = file, AnsFile = Key(dir, records), AppPath = dir, msg_dt = steps };
             excel.ExecScore();
             return excel;
         }
@@ -142,6 +152,72 @@ namespace Enterprise.Tests
 
             Assert.Equal(0, excel.Score);
             Assert.Equal(5, excel.EScore);
+        }
+
+        [Theory]
+        [InlineData("401", "1|EX401|5|1|0|Sheet1|A1|cell|text|Total 2019")]                  // shared-string text
+        [InlineData("302", "1|EX302|5|2|0|Sheet1|A1|cell|textvalue|Total")]                   // mode 2 contains
+        [InlineData("204", "1|EX204|5|2|0|Sheet1|A1,B1|cell|textvalue|Total^2019,12.5")]      // mode 2, each cell its own value
+        [InlineData("205", "1|EX205|5|2|0|Sheet1|A1,B1|cell|textvalue|Total^2019,12.5")]
+        [InlineData("504", "1|EX504|5|2|0|Sheet1|A1,B1|cell|textvalue|Total^2019,12.5")]
+        [InlineData("402", "1|EX402|5|2|0|Sheet1|A1,B1|cell|text|0,1")]
+        [InlineData("405", "1|EX405|5|2|0|Sheet1|A1,B1|cell|text|0,1")]
+        [InlineData("202", "1|EX202|5|1|0|Sheet1||sheetprotect|sheet|False")]                 // no sheet protection
+        [InlineData("203", "1|EX203|5|1|0|Sheet1||sheetprotect|sheet|False")]
+        public void Scoring_ARightAnswerGetsItsPoints(string id, string record)
+        {
+            Assert.Equal(5, ScoreExcel(id, record).Score);
+        }
+
+        [Theory]
+        [InlineData("102")]
+        [InlineData("103")]
+        [InlineData("105")]
+        public void Scoring_TheExpectedMergedRangeIsFoundAmongSeveral(string id)
+        {
+            ExcelScore excel = ScoreExcel(id, ws => ws.Worksheet.Append(new S.MergeCells(new S.MergeCell { Reference = "A1:B1" }, new S.MergeCell { Reference = "C1:D1" })),
+                "1|EX" + id + "|5|1|0|Sheet1|A1|cell_merge|reference|C1:D1");
+
+            Assert.Equal(5, excel.Score);
+        }
+
+        [Theory]
+        [InlineData("101")]
+        [InlineData("103")]
+        public void Scoring_ASingleColumnWidthIsChecked(string id)
+        {
+            ExcelScore excel = ScoreExcel(id, ws => ws.Worksheet.InsertAt(new S.Columns(new S.Column { Min = 2, Max = 2, Width = 20, CustomWidth = true }), 0),
+                "1|EX" + id + "|5|3|0|Sheet1|2|column|columnwidth|20|0.5", "2|EX" + id + "|3|3|0|Sheet1|2|column|columnwidth|30|0.5");
+
+            Assert.Equal(5, excel.Score);
+        }
+
+        [Fact]
+        public void Scoring_ACellCommentOnASheetWithoutAChartIsScored()
+        {
+            ExcelScore excel = ScoreExcel("304", ws => ws.AddNewPart<WorksheetCommentsPart>().Comments = new S.Comments(new S.Authors(new S.Author("A")),
+                new S.CommentList(new S.Comment(new S.CommentText(new S.Text("Check"))) { Reference = "A1", AuthorId = 0 })),
+                "1|EX304|5|1|0|Sheet1|A1|cell_comment|text|Check");
+
+            Assert.Equal(5, excel.Score);
+        }
+
+        [Fact]
+        public void Scoring_AHeaderTextWithSpacesIsScored()
+        {
+            ExcelScore excel = ScoreExcel("605", ws => ws.Worksheet.Append(new S.HeaderFooter(new S.OddHeader("&CSales Report"))),
+                "1|EX605|5|1|0|Sheet1||pagesetup_oddheader|text|&CSales Report");
+
+            Assert.Equal(5, excel.Score);
+        }
+
+        [Fact]
+        public void Scoring_AFormulaRangeWithAnEmptyCellIsWrong()
+        {
+            ExcelScore excel = ScoreExcel("402", ws => { foreach (S.Cell c in ws.Worksheet.Descendants<S.Cell>()) c.CellFormula = new S.CellFormula("SUM(X1)"); },
+                "1|EX402|5|1|0|Sheet1|A1:C1|cell_formula|innertext|SUM(X1)");
+
+            Assert.Equal(0, excel.Score);
         }
     }
 }
