@@ -144,8 +144,9 @@ namespace RalnoVex.PowerPoint
                     {
                         if (mp.GetIdOfPart(i) == embId)
                         {
-                            byte[] b = new byte[i.GetStream().Length];
-                            i.GetStream().Read(b, 0, Convert.ToInt32(i.GetStream().Length - 1));
+                            MemoryStream ms = new MemoryStream();
+                            i.GetStream().CopyTo(ms);
+                            byte[] b = ms.ToArray();
                             if (Convert.ToBase64String(b).IndexOf(ObjData.Trim()) > -1)
                                 return true;
                         }
