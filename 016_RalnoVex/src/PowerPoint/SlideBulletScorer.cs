@@ -157,8 +157,9 @@ namespace RalnoVex.PowerPoint
                     {
                         if (sp.GetIdOfPart(part) == img_id)
                         {
-                            byte[] imgBytes = new byte[part.GetStream().Length];
-                            part.GetStream().Read(imgBytes, 0, Convert.ToInt32(part.GetStream().Length - 1));
+                            MemoryStream ms = new MemoryStream();
+                            part.GetStream().CopyTo(ms);
+                            byte[] imgBytes = ms.ToArray();
                             if (Convert.ToBase64String(imgBytes).IndexOf(ObjData.Trim()) > -1)
                             {
                                 return true;
