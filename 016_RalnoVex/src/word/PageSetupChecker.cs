@@ -81,7 +81,7 @@ namespace RalnoVex.word
                         checkdata = pagesetup.Height.Value.ToString();
                         break;
                     case "orient":
-                        checkdata = pagesetup.Orient.Value.ToString();
+                        checkdata = pagesetup.Orient == null ? WP.PageOrientationValues.Portrait.ToString() : pagesetup.Orient.Value.ToString();
                         break;
 
                     default:
