@@ -55,7 +55,8 @@ namespace RalnoVex.word
                     case "pagesetup_pagesize":
                         if (PropertyName.ToLower().Trim() == "orient")
                         {
-                            data = Stu_doc.MainDocumentPart.Document.Body.GetFirstChild<DocumentFormat.OpenXml.Wordprocessing.SectionProperties>().GetFirstChild<DocumentFormat.OpenXml.Wordprocessing.PageSize>().Orient.Value.ToString();
+                            DocumentFormat.OpenXml.Wordprocessing.PageSize size = Stu_doc.MainDocumentPart.Document.Body.GetFirstChild<DocumentFormat.OpenXml.Wordprocessing.SectionProperties>().GetFirstChild<DocumentFormat.OpenXml.Wordprocessing.PageSize>();
+                            data = size.Orient == null ? DocumentFormat.OpenXml.Wordprocessing.PageOrientationValues.Portrait.ToString() : size.Orient.Value.ToString();
                             isTrue = compare(data.Trim(), ObjData.Trim());
                         }
                         break;
