@@ -47,6 +47,13 @@ namespace Enterprise.Tests
             return file;
         }
 
+        private static string NewDir()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "ralnovex_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            return dir;
+        }
+
         private static ExcelScore ScoreExcel(string id, params string[] records)
         {
             return ScoreExcel(id, null, records);
@@ -55,8 +62,7 @@ namespace Enterprise.Tests
         /// <summary>Scores the Xlsx workbook after edit has changed its Sheet1.</summary>
         private static ExcelScore ScoreExcel(string id, Action<WorksheetPart> edit, params string[] records)
         {
-            string dir = Path.Combine(Path.GetTempPath(), "ralnovex_" + Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(dir);
+            string dir = NewDir();
             var steps = new DataTable();
             steps.Columns.Add("id", typeof(int));
             steps.Columns.Add("項目");
@@ -218,6 +224,92 @@ namespace Enterprise.Tests
                 "1|EX402|5|1|0|Sheet1|A1:C1|cell_formula|innertext|SUM(X1)");
 
             Assert.Equal(0, excel.Score);
+        }
+
+        /// <summary>A portrait page without the orientation attribute, a 3-column table of unequal widths whose first row has
+        /// no row properties and whose first cell is shaded FFFF00, and a style "Note" shaded FFFF00.</summary>
+        private static string Docx(string dir)
+        {
+            string file = Path.Combine(dir, "WP.docx");
+            using (var doc = WordprocessingDocument.Create(file, DocumentFormat.OpenXml.WordprocessingDocumentType.Document))
+            {
+                MainDocumentPart main = doc.AddMainDocumentPart();
+                main.AddNewPart<StyleDefinitionsPart>().Styles = new W.Styles(new W.Style(new W.StyleName { Val = "Note" },
+                    new W.StyleRunProperties(new W.Shading { Val = W.ShadingPatternValues.Clear, Fill = "FFFF00" })) { Type = W.StyleValues.Character, StyleId = "Note" });
+                main.Document = new W.Document(new W.Body(new W.Table(new W.TableProperties(),
+                        new W.TableGrid(new W.GridColumn { Width = "1000" }, new W.GridColumn { Width = "2000" }, new W.GridColumn { Width = "3000" }),
+                        new W.TableRow(new W.TableCell(new W.TableCellProperties(new W.Shading { Val = W.ShadingPatternValues.Clear, Fill = "FFFF00" }), new W.Paragraph()))),
+                    new W.SectionProperties(new W.PageSize { Width = 11906, Height = 16838 })));
+            }
+            return file;
+        }
+
+        [Theory]
+        [InlineData("101", "1|WP101|5|1|0|pagesetup|portrait|orientation")]
+        [InlineData("104", "1|WP104|5|1|0|pagesetup_pagesize|Portrait|orient")]
+        [InlineData("704", "1|WP704|5|1|0|pagesetup|Portrait|orient")]
+        [InlineData("405", "1|WP405|5|1|Note|style_name_shading|FFFF00|color")]
+        [InlineData("502", "1|WP502|5|1|0|table_header|[null]|header")]
+        [InlineData("503", "1|WP503|5|1|0|table_colwd|[not equal]|width")]
+        [InlineData("505", "1|WP505|5|1|0,0|table_cell_shading|FFFF00|fill")]
+        public void Scoring_Word_ARightDocumentGetsThePoints(string id, string record)
+        {
+            string dir = NewDir();
+            var word = new WordScore { ScoreNum = id, SDocxFile = Docx(dir), SDocxPath = dir, AnsFile = Key(dir, record), AppPath = dir };
+            word.ExecScore();
+
+            Assert.Equal(5, word.Score);
+        }
+
+        /// <summary>Slide 1 has a background, a picture and a picture bullet, and the master a background picture,
+        /// all the image bytes 1, 2, 3 (base64 AQID); the master's title style has no alignment.</summary>
+        private static string Pptx(string dir)
+        {
+            string file = Path.Combine(dir, "PP.pptx");
+            using (var doc = PresentationDocument.Create(file, DocumentFormat.OpenXml.PresentationDocumentType.Presentation))
+            {
+                PresentationPart pres = doc.AddPresentationPart();
+                SlidePart slide = pres.AddNewPart<SlidePart>();
+                ImagePart image = slide.AddImagePart(ImagePartType.Png);
+                image.FeedData(new MemoryStream(new byte[] { 1, 2, 3 }));
+                string id = slide.GetIdOfPart(image);
+                slide.Slide = new P.Slide(new P.CommonSlideData(new P.Background(new P.BackgroundProperties()), new P.ShapeTree(
+                    new P.Picture(new P.BlipFill(new D.Blip { Embed = id })),
+                    new P.Shape(new P.NonVisualShapeProperties(new P.NonVisualDrawingProperties { Id = 2, Name = "內容版面配置區" }),
+                        new P.TextBody(new D.BodyProperties(), new D.Paragraph(new D.ParagraphProperties(new D.PictureBullet(new D.Blip { Embed = id }))))))));
+                SlideMasterPart master = pres.AddNewPart<SlideMasterPart>();
+                ImagePart masterImage = master.AddImagePart(ImagePartType.Png);
+                masterImage.FeedData(new MemoryStream(new byte[] { 1, 2, 3 }));
+                master.SlideMaster = new P.SlideMaster(new P.CommonSlideData(new P.Background(new P.BackgroundProperties(
+                    new D.BlipFill(new D.Blip { Embed = master.GetIdOfPart(masterImage) }))), new P.ShapeTree()),
+                    new P.TextStyles(new P.TitleStyle(new D.Level1ParagraphProperties())));
+                pres.Presentation = new P.Presentation(new P.SlideIdList(new P.SlideId { Id = 256, RelationshipId = pres.GetIdOfPart(slide) }));
+            }
+            return file;
+        }
+
+        private static PPTScore ScorePowerPoint(string id, string record)
+        {
+            string dir = NewDir();
+            var ppt = new PPTScore { ScoreNum = id, SPptxFile = Pptx(dir), SPptxPath = dir, AnsFile = Key(dir, record), AppPath = dir };
+            ppt.ExecScore();
+            return ppt;
+        }
+
+        [Theory]
+        [InlineData("101", "1|PP101|5|1|0|background_fill_jpg|jpg|AQID")]
+        [InlineData("104", "1|PP104|5|1|-1|slidemaster_bg|innertext|AQID")]
+        [InlineData("204", "1|PP204|5|1|0|body_pbullet_p0|innertext|AQID")]
+        [InlineData("304", "1|PP304|5|1|0|picture_em|innertext|AQID")]
+        public void Scoring_PowerPoint_ThePictureIsReadWhole(string id, string record)
+        {
+            Assert.Equal(5, ScorePowerPoint(id, record).Score);
+        }
+
+        [Fact]
+        public void Scoring_PowerPoint_ATitleStyleWithoutAlignmentIsScoredWrongNotACrash()
+        {
+            Assert.Equal("第PP202題:母片設定錯誤\r\n", ScorePowerPoint("202", "1|PP202|5|1|0|textbox_byname|alignment|Center").OutputStr);
         }
     }
 }
