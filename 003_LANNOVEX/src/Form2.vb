@@ -105,9 +105,7 @@ Public Class Form2
                     Me.txtScoreFile.Text = ss(4).ToString
                     sr.Close()
                 Else
-                    encode.Checked = True
-                    excel.Checked = True
-                    anw.Checked = True
+                    Me.ex2013.Checked = True
                 End If
             Catch ex As Exception
 
@@ -390,7 +388,14 @@ Public Class Form2
 
             Else
 
-                DeCoderFiles("PPA", "ppt_", "pptx", sFileFolder, sFileName, TagFolder.Text, False)
+                Dim k As String = sFileName.Substring(sFileName.LastIndexOf(".") + 1)
+                If k = "pot_" Then
+                    DeCoderFiles("PPA", "pot_", "potx", sFileFolder, sFileName, TagFolder.Text, False)
+                ElseIf k = "thm_" Then
+                    DeCoderFiles("PPA", "thm_", "thmx", sFileFolder, sFileName, TagFolder.Text, False)
+                Else
+                    DeCoderFiles("PPA", "ppt_", "pptx", sFileFolder, sFileName, TagFolder.Text, False)
+                End If
 
             End If
 
@@ -501,6 +506,9 @@ Public Class Form2
             End If
             Dim DecodeFile As String = aFiles(j).Replace(SrcFolder, "")
             Dim TargetDecodeFile As String = TargetFolder & DecodeFile.Replace("." & eExtension, "." & dExtension)
+            If TargetDecodeFile <> aFiles(j) AndAlso System.IO.File.Exists(TargetDecodeFile) Then
+                System.IO.File.Delete(TargetDecodeFile)
+            End If
 
             Dim sFile As New System.IO.FileStream(aFiles(j), System.IO.FileMode.Open, System.IO.FileAccess.Read)
             Dim suBinaryReader As New System.IO.BinaryReader(sFile)
@@ -730,6 +738,9 @@ Public Class Form2
                 Cursor.Current = Cursors.Default
 
             Catch ex As Exception
+                MessageBox.Show(ex.Message)
+                MessageBox.Show(ex.StackTrace)
+                If sw IsNot Nothing Then sw.Close()
             End Try
         End If
 
