@@ -420,22 +420,24 @@ Module Module1
 
             ' CreateNew throws IOException if the decoded target already exists. Unlike
             ' EnCoderFiles, nothing is deleted first.
-            Dim tmpfilestream As System.IO.FileStream = New System.IO.FileStream(tmp_encodeFile, IO.FileMode.CreateNew)
-
-            Dim writer As System.IO.BinaryWriter = New System.IO.BinaryWriter(tmpfilestream)
-
-            reader.BaseStream.Position = 0
-
-            '取得第一個byte(隨機產生的前一次密碼RND)
-            Dim tmpFirstbyte As Byte = reader.ReadByte()
-
-            '聲明用來相互破解的byte
-            tmpByte2 = reader.ReadByte()
-
-            '再將第一byte寫入)
-            writer.Write(CByte(tmpFirstbyte Xor tmpByte2))
+            Dim writer As System.IO.BinaryWriter = Nothing
 
             Try
+                Dim tmpfilestream As System.IO.FileStream = New System.IO.FileStream(tmp_encodeFile, IO.FileMode.CreateNew)
+
+                writer = New System.IO.BinaryWriter(tmpfilestream)
+
+                reader.BaseStream.Position = 0
+
+                '取得第一個byte(隨機產生的前一次密碼RND)
+                Dim tmpFirstbyte As Byte = reader.ReadByte()
+
+                '聲明用來相互破解的byte
+                tmpByte2 = reader.ReadByte()
+
+                '再將第一byte寫入)
+                writer.Write(CByte(tmpFirstbyte Xor tmpByte2))
+
                 While True
                     'Byte相互串連
                     tmpByte = CByte(reader.ReadByte() Xor tmpByte2)
@@ -452,7 +454,7 @@ Module Module1
 
                 '關閉Stream
                 reader.Close()
-                writer.Close()
+                If writer IsNot Nothing Then writer.Close()
 
 
             End Try
@@ -584,6 +586,7 @@ Module Module1
                         tmpARGs.strFile = _Encodefile.files
                         ' IndexOf > 0 ignores a match at position 0. The potx and thmx steps build
                         ' on _strFile from the pptx step, so one list can mix all three types.
+                        tmpARGs._strFile = tmpARGs.strFile
                         If tmpARGs.strFile.IndexOf("pptx") > 0 Then
                             tmpARGs._strFile = tmpARGs.strFile.Replace("pptx", "ppt_")
                         End If
@@ -669,7 +672,7 @@ Module Module1
                 End Select
         End Select
         ' Every encoded name must exist beside Std_ANSFile1. The first missing one ends the step
-        ' without an exception.
+        ' with an exception.
         For intFile As Integer = 0 To files.Length - 1
             Dim fInfo As System.IO.FileInfo = New System.IO.FileInfo(tmpARGs.Std_ANSFile1)
             Dim ltdir As String = fInfo.Directory.FullName
@@ -677,7 +680,8 @@ Module Module1
             id = pg.set_data("檢查標準答案檔是否存在", "開始檢查", 0, True) '添加 log 信息
             If Not File.Exists(ltdir + "\" + files(intFile)) Then
                 pg.set_data("檢查核分檔是否存在", "標準答案檔不存在", id, False) '修改 log 信息
-                Exit Sub
+                pg.Dispose()
+                Throw New FileNotFoundException("標準答案檔不存在", ltdir + "\" + files(intFile))
             End If
         Next
         ' Updates only the row of the last check made in the loop.
@@ -830,11 +834,11 @@ Module Module1
             Cursor.Current = Cursors.Default
             Return
         Catch ex As Exception
-            ' The error is shown and logged but not rethrown, so ScoreControl still writes the log
-            ' and saves with the fields set so far.
+            ' The error is shown, then rethrown, so ScoreControl logs it and skips the score log
+            ' and the save for this pass.
+            pg.Dispose()
             MessageBox.Show(ex.Message)
-            WriteErrorLog(tmpARGs, strCommand, ex)
-            Exit Sub
+            Throw
         End Try
 
 
@@ -1030,6 +1034,7 @@ Module Module1
 
         Dim strType As String = tmpArray1(tmpArray1.Length - 2).Substring(0, 2) '取得學科類別
 
+        Try
         Select Case tmpARGs.ExamType
             Case "Y"
                 If strType = "MO" Then
@@ -1084,6 +1089,9 @@ Module Module1
                 End If
                 sw.Close()
         End Select
+        Finally
+            If sw IsNot Nothing Then sw.Close()
+        End Try
     End Sub
 #End Region
 
