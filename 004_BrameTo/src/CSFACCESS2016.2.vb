@@ -66,10 +66,13 @@ Partial Public Class CSFACCESS2016
                         rtn = _objl.fields
                     Case "recordset"
                         rtn = _objl.openrecordset
+                        _objl.Close()
                         ' DAO fills RecordCount only after MoveLast; MoveFirst puts the cursor
                         ' back on the first record.
-                        rtn.movelast()
-                        rtn.movefirst()
+                        If Not (rtn.BOF And rtn.EOF) Then
+                            rtn.movelast()
+                            rtn.movefirst()
+                        End If
                     Case Else
                         rtn = _objl
                 End Select
@@ -172,6 +175,7 @@ Partial Public Class CSFACCESS2016
                             _objl = objRS(objSub).Value.Fields(CInt(objSubName))
                             rtn = _objl
                         Else
+                            objRS.Close()
                             rtn = Nothing
                         End If
                     End If
