@@ -146,8 +146,9 @@ Partial Public Class CSFACCESS2016
                     Dim cv As String = CallByName(src.controls(i), pname, CallType.Get).ToString.ToLower()
                     For j As Integer = 0 To strContrlName.Length - 1
                         '1.姊教職字串未曾在屬性中出現
-                        If cv.IndexOf(strContrlName(j).ToString) = -1 And objindex Then
-                            Return Nothing
+                        If cv.IndexOf(strContrlName(j).ToString) = -1 Then
+                            objindex = False
+                            Exit For
                         End If
                         '2.姊教職字串第一次在屬性中出現
                         If cv.IndexOf(strContrlName(j).ToString) > -1 And objindex = False Then
@@ -241,7 +242,7 @@ Partial Public Class CSFACCESS2016
             Dim doy2 As String = o2.Properties(propertyName).Value.ToString.ToLower
             Dim validValu As String = _StrScore(9)
             If validValu.IndexOf(",") = -1 Then
-                validValu = doy2 & ","
+                validValu = validValu & ","
             End If
             ' Each comma-separated expected value only has to occur somewhere in the actual
             ' property text.
