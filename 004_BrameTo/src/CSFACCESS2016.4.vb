@@ -18,8 +18,18 @@ Partial Public Class CSFACCESS2016
 
         ' Both recordsets open from _db1, using the property values as table names or SQL.
         Dim rst1 As Object = _db1.OpenRecordset(strname1)
+        Dim rst2 As Object = Nothing
         Try
-            Dim rst2 As Object = _db1.OpenRecordset(strname2)
+            rst2 = _db1.OpenRecordset(strname2)
+
+            If Not rst1.EOF Then
+                rst1.MoveLast()
+                rst1.MoveFirst()
+            End If
+            If Not rst2.EOF Then
+                rst2.MoveLast()
+                rst2.MoveFirst()
+            End If
 
             If rst1.RecordCount <> rst2.RecordCount Then
                 _Log.WriteLine("error" & num & objName & "設定錯誤，因為資料來源筆數不同")
@@ -50,6 +60,9 @@ Partial Public Class CSFACCESS2016
         Catch ex As Exception
             _Log.WriteLine(num & " error =>" & ex.Message)
             Return False
+        Finally
+            If rst2 IsNot Nothing Then rst2.Close()
+            rst1.Close()
         End Try
 
     End Function
@@ -344,6 +357,7 @@ object1:
         If rst2.RecordCount = 0 Then
             Compare21 = False
             _Log.WriteLine("error" & num & objName & "找不到資料")
+            rst2.Close()
             Exit Function
         End If
 
@@ -368,6 +382,8 @@ object1:
             End Try
 
         End If
+
+        rst2.Close()
 
     End Function
 
