@@ -54,6 +54,8 @@ Partial Public Class CSFACCESS2016
                 Return result
             End If
 
+            r2.MoveLast()
+            r2.MoveFirst()
             If r2.RecordCount > 1 Then
                 result = False
                 _Log.WriteLine("error" & num & objName & "找到" & condition & "，但不止一筆")
@@ -66,7 +68,7 @@ Partial Public Class CSFACCESS2016
                 ' compared as lower-cased text, so case differences pass.
                 If r1(r1.Fields(strPro(index).Replace(Chr(0), "").Trim).Name).Value.ToString.ToLower <> r2(r2.Fields(strPro(index).Replace(Chr(0), "").Trim).Name).Value.ToString.ToLower Then
                     result = False
-                    _Log.WriteLine("error" & num & objName & "，因為" & r1.Fields(strPro(index).Trim).Value & "欄位錯誤")
+                    _Log.WriteLine("error" & num & objName & "，因為" & r1.Fields(strPro(index).Replace(Chr(0), "").Trim).Name & "欄位錯誤")
                     Return result
                 End If
             Next
@@ -243,6 +245,9 @@ Partial Public Class CSFACCESS2016
             Dim strPro() As String = propertyName.Split(",")
             form1.Recordset.Movefirst() '第一筆
             Dim rnumc As Integer = Convert.ToInt32(propertyName.Substring(0, 1))
+            For i = 1 To rnumc
+                form1.Recordset.MoveNext()
+            Next
 
             Dim co21 = getControl(form1, propertyName)
             If co21 Is Nothing Then
