@@ -125,6 +125,9 @@ Partial Public Class CSFACCESS2016
             _Log.WriteLine(num & objName & "設定正確")
             Return bl
         Catch ex As Exception
+            If objType = "5" Then
+                _ac2.DoCmd.Close(Microsoft.Office.Interop.Access.AcObjectType.acReport, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSavePrompt)
+            End If
 
             bl = False
             _Log.WriteLine("error" & ex.Message)
@@ -203,6 +206,11 @@ Partial Public Class CSFACCESS2016
             End If
 
         Catch ex As Exception
+            If objType = "5" Then
+                _ac2.DoCmd.Close(Microsoft.Office.Interop.Access.AcObjectType.acReport, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSavePrompt)
+            Else
+                _ac2.DoCmd.Close(Microsoft.Office.Interop.Access.AcObjectType.acForm, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSavePrompt)
+            End If
             bl = False
             _Log.WriteLine("error" & ex.Message)
             Return bl
@@ -243,6 +251,7 @@ Partial Public Class CSFACCESS2016
 
 
                 End If
+                _ac2.DoCmd.Close(Microsoft.Office.Interop.Access.AcObjectType.acReport, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSavePrompt)
 
             End If
 
@@ -269,6 +278,12 @@ Partial Public Class CSFACCESS2016
                     End If
 
 
+                Else
+                    _ac2.DoCmd.Close(Microsoft.Office.Interop.Access.AcObjectType.acForm, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSavePrompt)
+                    bl = False
+
+                    _Log.WriteLine("error" & num & objName & "設定錯誤，因為在" & objName & "報表找不到" & IIf(o1 Is Nothing, _StrScore(9), _StrScore(10)))
+                    Return bl
                 End If
             End If
             bl = True
@@ -280,6 +295,11 @@ Partial Public Class CSFACCESS2016
 
 
         Catch ex As Exception
+            If objType = "5" Then
+                _ac2.DoCmd.Close(Microsoft.Office.Interop.Access.AcObjectType.acReport, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSavePrompt)
+            ElseIf objType = "4" Then
+                _ac2.DoCmd.Close(Microsoft.Office.Interop.Access.AcObjectType.acForm, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSavePrompt)
+            End If
             bl = False
             _Log.WriteLine("error" & ex.Message)
             Return bl
