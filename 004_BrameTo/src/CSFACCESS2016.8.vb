@@ -42,6 +42,7 @@ Partial Public Class CSFACCESS2016
                 Else
                     If position = -1 Then
                         position = o.top + o.height
+                        isOK = True
                     Else
                         Dim new_position As Integer = o.top + o.height
                         If o.top < position Then
@@ -70,6 +71,7 @@ Partial Public Class CSFACCESS2016
                 Else
                     If position = -1 Then
                         position = o.left + o.width
+                        isOK = True
                     Else
                         Dim new_position As Integer = o.left + o.width
                         ' Same rule on the horizontal axis: each control's left must be at or past
@@ -114,12 +116,6 @@ Partial Public Class CSFACCESS2016
                 End If
 
                 Dim IdStr As String = Me._StrScore(9)
-
-                ' With no comma in the expected text, the object's own value is used as the list,
-                ' followed by a trailing comma.
-                If IdStr.IndexOf(",") = -1 Then
-                    IdStr = outPut0 & ","
-                End If
 
                 Dim TypeStr() As String = IdStr.ToLower().Split(",")
 
@@ -181,10 +177,17 @@ Partial Public Class CSFACCESS2016
 
                 Dim q1 As Object = o1.openrecordset
                 Dim objRecordSet1 As Object
-                objRecordSet1 = (o1.openrecordset)
+                objRecordSet1 = (o2.openrecordset)
 
-                Dim outPut0 As String = CallByName(q1, Me.propertyName, CallType.Get).ToString().ToLower()
-                Dim outPut1 As String = CallByName(q1, Me.propertyName, CallType.Get).ToString().ToLower()
+                Dim outPut0 As String = ""
+                Dim outPut1 As String = ""
+                Try
+                    outPut0 = CallByName(q1, Me.propertyName, CallType.Get).ToString().ToLower()
+                    outPut1 = CallByName(objRecordSet1, Me.propertyName, CallType.Get).ToString().ToLower()
+                Finally
+                    q1.Close()
+                    objRecordSet1.Close()
+                End Try
 
                 If outPut0 = outPut1 Then
                     isOK = True
@@ -254,7 +257,7 @@ Partial Public Class CSFACCESS2016
     ''' needs at least as many entries.
     ''' </summary>
     Public Sub delTempFile()
-        If Not _dAcdbFile.EndsWith("\") Then
+        If Not _dAcdbPath.EndsWith("\") Then
             _dAcdbPath += "\"
         End If
 
@@ -277,8 +280,14 @@ Partial Public Class CSFACCESS2016
     ''' </summary>
     Public Sub Close()
         Try
-            _db1.Close()
-            _db2.Close()
+            Try
+                _db1.Close()
+            Catch
+            End Try
+            Try
+                _db2.Close()
+            Catch
+            End Try
             System.Runtime.InteropServices.Marshal.ReleaseComObject(_db1)
             System.Runtime.InteropServices.Marshal.ReleaseComObject(_db2)
             _ac1.CloseCurrentDatabase()
