@@ -7,15 +7,15 @@ Partial Public Class CSFEXCEL2016
         Dim s1 As String
         Dim s2 As String
 
-        If IsNumeric(s(0).Substring(1, 1).ToLower) And IsNumeric(s(0).Substring(1, 1).ToLower) Then
+        If IsNumeric(s(0).Substring(1, 1).ToLower) And IsNumeric(s(1).Substring(1, 1).ToLower) Then
 
             s1 = s(0).Substring(0, 1)
             s2 = s(1).Substring(0, 1)
-        ElseIf IsNumeric(s(0).Substring(1, 1).ToLower) And Not IsNumeric(s(0).Substring(1, 1).ToLower) Then
+        ElseIf IsNumeric(s(0).Substring(1, 1).ToLower) And Not IsNumeric(s(1).Substring(1, 1).ToLower) Then
 
             s1 = s(0).Substring(0, 1)
             s2 = s(1).Substring(0, 2)
-        ElseIf Not IsNumeric(s(0).Substring(1, 1).ToLower) And Not IsNumeric(s(0).Substring(1, 1).ToLower) Then
+        ElseIf Not IsNumeric(s(0).Substring(1, 1).ToLower) And Not IsNumeric(s(1).Substring(1, 1).ToLower) Then
 
             s1 = s(0).Substring(0, 2)
             s2 = s(1).Substring(0, 2)
@@ -39,16 +39,16 @@ Partial Public Class CSFEXCEL2016
         Else
             Dim res1 As Integer
 
-            ' Different columns: width from character codes times height in rows, so "A1:B3" gives
-            ' (66 - 65 + 1) * (3 - 1 + 1) = 6.
-            res1 = Asc(s2.ToLower) - Asc(s1.ToLower) + 1
+            ' Different columns: width from column numbers times height in rows, so "A1:B3" gives
+            ' (2 - 1 + 1) * (3 - 1 + 1) = 6.
+            res1 = colNum(s2) - colNum(s1) + 1
 
             If res1 < 0 Then
                 res1 = 0 - res1
             End If
 
             Dim res2 As Integer
-            res2 = Convert.ToInt32(s(1).Substring(1)) - Convert.ToInt32(s(0).Substring(1)) + 1
+            res2 = Convert.ToInt32(s(1).Substring(s2.Length)) - Convert.ToInt32(s(0).Substring(s1.Length)) + 1
 
             If res2 < 0 Then
                 res2 = 0 - res2
@@ -62,6 +62,14 @@ Partial Public Class CSFEXCEL2016
 
         getCells = res
 
+    End Function
+
+    Private Function colNum(c As String) As Integer
+        Dim n As Integer = 0
+        For Each ch As Char In c.ToLower
+            n = n * 26 + (Asc(ch) - Asc("a"c) + 1)
+        Next
+        Return n
     End Function
 
     ''' <summary>
