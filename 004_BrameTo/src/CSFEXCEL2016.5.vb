@@ -107,7 +107,7 @@ Partial Public Class CSFEXCEL2016
                 Return True
             Else
                 _Log.WriteLine(num & "error:must set password.")
-                Return True
+                Return False
             End If
         Catch ex As Exception
             _Log.WriteLine(num & " error =>" & ex.Message)
@@ -137,14 +137,15 @@ Partial Public Class CSFEXCEL2016
             Dim tempEnd() As String = RangeIn(1).Split(":")
 
             Dim startRow As Integer = Convert.ToInt32(tempStart(0))
-            Dim startCol As Integer = Convert.ToInt32(tempStart(0))
+            Dim startCol As Integer = Convert.ToInt32(tempStart(1))
             Dim endRow As Integer = Convert.ToInt32(tempEnd(0))
-            Dim endCol As Integer = Convert.ToInt32(tempEnd(0))
+            Dim endCol As Integer = Convert.ToInt32(tempEnd(1))
 
             ' Every in-range shape of the second workbook needs a counterpart in the current file.
             ' Extra shapes in the current file are never looked at.
             For Each sp As Object In shapes2
-                If Convert.ToInt32(sp.TopLeftCell.Row) >= startRow And Convert.ToInt32(sp.TopLeftCell.Column) >= endRow Then
+                If Convert.ToInt32(sp.TopLeftCell.Row) >= startRow And Convert.ToInt32(sp.TopLeftCell.Column) >= startCol _
+                And Convert.ToInt32(sp.TopLeftCell.Row) <= endRow And Convert.ToInt32(sp.TopLeftCell.Column) <= endCol Then
                     Dim textStr As String = CallByName(sp, propertyName, CallType.Get).ToString
                     Dim line2 As Boolean
                     line2 = False
