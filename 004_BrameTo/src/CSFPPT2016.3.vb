@@ -262,6 +262,7 @@ Partial Public Class CSFPPT2016
 
         _pt.Presentations(Convert.ToInt32(fileName)).Windows(1).Activate()
         _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Select()
+        o.Select()
 
     End Sub
 
