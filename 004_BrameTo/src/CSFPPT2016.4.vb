@@ -16,7 +16,11 @@ Partial Public Class CSFPPT2016
                 ' returns Nothing.
                 Dim iShapeCount As Integer = _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes.Count
                 For iIndex = 1 To iShapeCount
-                    Dim iGroupCount As Integer = _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(iIndex).GroupItems.Count
+                    Dim iGroupCount As Integer = 0
+                    Try
+                        iGroupCount = _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(iIndex).GroupItems.Count
+                    Catch
+                    End Try
                     For gIndex As Integer = 1 To iGroupCount
                         ' This is a whole-value, case-insensitive match on AlternativeText,
                         ' searched only among the items inside groups.
@@ -43,7 +47,11 @@ Partial Public Class CSFPPT2016
             If sIndex > 0 Then
                 Dim iShapeCount As Integer = _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes.Count
                 For iIndex = 1 To iShapeCount
-                    Dim iGroupCount As Integer = _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(iIndex).GroupItems.Count
+                    Dim iGroupCount As Integer = 0
+                    Try
+                        iGroupCount = _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(iIndex).GroupItems.Count
+                    Catch
+                    End Try
                     For gIndex As Integer = 1 To iGroupCount
                         If _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(iIndex).GroupItems(gIndex).HasTextFrame Then
                             ' This is a substring match. The shape text is trimmed and
