@@ -417,7 +417,7 @@ Public Class Form2
             freader = New FileStream(Wordlist(Index), FileMode.Open,
             FileAccess.Read)
             breader = New BinaryReader(freader)
-            fwriter = New FileStream(dCodingFile, FileMode.CreateNew)
+            fwriter = New FileStream(dCodingFile, FileMode.Create)
 
             bwriter = New BinaryWriter(fwriter)
 
@@ -573,8 +573,8 @@ Public Class Form2
         Dim rpath As String = ""
         rpath = txtScoreFile.Text
         If ex2013.Checked = True Then
+            Dim rf As BRIRARIXScore.CSFEXCEL2021 = Nothing
             Try
-                Dim rf As BRIRARIXScore.CSFEXCEL2021
                 pg.root = rpath
                 objWriter = New StreamWriter(rpath + "score.txt")
                 objWriter.WriteLine("本次評分題號：Excel 2013 第 " + num.Text + "  題")
@@ -593,6 +593,7 @@ Public Class Form2
                 objWriter.WriteLine("本題原始配分:" + CStr(rf.eScore) + "，實得總分為" + CStr(rf.Score))
                 objWriter.Close()
                 rf.Close()
+                rf = Nothing
 
                 pg.lab.Text += "，評分完成"
                 pg.b1.Enabled = True
@@ -602,6 +603,10 @@ Public Class Form2
                 Cursor.Current = Cursors.Default
 
             Catch Ex As Exception
+                Cursor.Current = Cursors.Default
+                If rf IsNot Nothing Then
+                    rf.Close()
+                End If
                 MessageBox.Show(Ex.Message)
                 MessageBox.Show(Ex.StackTrace)
                 If objWriter IsNot Nothing Then
