@@ -310,6 +310,7 @@ Module Module1
                 Case "N"
                     anw.SrcFile = tmpARGs.Std_ANSFile2
                     tmpARGs.strFile = anw.files
+                    tmpARGs._strFile = tmpARGs.strFile
                     ' A template or theme file gets its own "_" extension in the answer-copy list.
                     If tmpARGs.strFile.IndexOf("pptx") > 0 Then
                         tmpARGs._strFile = tmpARGs.strFile.Replace("pptx", "ppt_")
@@ -412,7 +413,13 @@ Module Module1
                 ecScore.msg_dt = pg.dt
                 ecScore.examin_number = tmpARGs.ExamLibNo
                 ecScore.progress = pg.pg
-                ecScore.execScore()
+                Try
+                    ecScore.execScore()
+                Catch
+                    pg.Dispose()
+                    ecScore.Close()
+                    Throw
+                End Try
                 tmpARGs.outputStr = ecScore.outputStr
                 tmpARGs.Scoreconfiguration = ecScore.eScore
                 tmpARGs.RealScore = ecScore.Score
@@ -438,7 +445,13 @@ Module Module1
                 wdScore.msg_dt = pg.dt
                 wdScore.examin_number = tmpARGs.ExamLibNo
                 wdScore.progress = pg.pg
-                wdScore.execScore()
+                Try
+                    wdScore.execScore()
+                Catch
+                    pg.Dispose()
+                    wdScore.Close()
+                    Throw
+                End Try
                 tmpARGs.outputStr = wdScore.outputStr
                 tmpARGs.Scoreconfiguration = wdScore.eScore
                 tmpARGs.RealScore = wdScore.Score
@@ -464,7 +477,13 @@ Module Module1
                 pptScore.msg_dt = pg.dt
                 pptScore.examin_number = tmpARGs.ExamLibNo
                 pptScore.progress = pg.pg
-                pptScore.execScore()
+                Try
+                    pptScore.execScore()
+                Catch
+                    pg.Dispose()
+                    pptScore.Close()
+                    Throw
+                End Try
                 tmpARGs.outputStr = pptScore.outputStr
                 tmpARGs.Scoreconfiguration = pptScore.eScore
                 tmpARGs.RealScore = pptScore.Score
@@ -507,7 +526,7 @@ Module Module1
         Dim strFileName As String
         Dim strExam As String
         Dim bolMO As Boolean = False
-        If Microsoft.VisualBasic.Right(tmpSTDAnsFilePath.Trim, 1) = "\" Then tmpSTDAnsFilePath = tmpSTDAnsFilePath.Trim.Substring(0, tmpSTDAnsFilePath.Length - 1)
+        If Microsoft.VisualBasic.Right(tmpSTDAnsFilePath.Trim, 1) = "\" Then tmpSTDAnsFilePath = tmpSTDAnsFilePath.Trim.Substring(0, tmpSTDAnsFilePath.Trim.Length - 1)
         Dim stmp1() As String = tmpSTDAnsFilePath.Split("\")
         ' Case-sensitive here, unlike GetIsMOSubject.
         If stmp1(stmp1.Length - 1).Substring(0, 2) = "MO" Then bolMO = True
