@@ -83,6 +83,7 @@ Partial Public Class AccessScore
                         obj = row.fields
                     Case "記錄集"
                         obj = row.openrecordset
+                        row.close()
                         ' MoveLast then MoveFirst makes DAO's RecordCount cover every row and puts
                         ' the cursor back on the first one. On an empty recordset MoveLast raises
                         ' an error, which is logged and gives Nothing.
