@@ -386,6 +386,12 @@ Partial Public Class AccessScore
         Catch ex As Exception
             _Log.WriteLine(num & " error =>" & ex.Message)
             bRtn = False
+            Try
+                _ac2.DoCmd.Close(Microsoft.Office.Interop.Access.AcObjectType.acTable, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSaveNo)
+            Catch exClose As Exception
+                _Log.WriteLine(num & " error =>" & exClose.Message)
+            End Try
+            _ac2.Visible = False
         Finally
             ' Runs on every return path, so the progress form is shown again even after a failed
             ' check.
