@@ -54,6 +54,10 @@ Partial Public Class AccessScore
             rs2 = _db2.OpenRecordset(strsql & " where " & strWhere)
             ' Only rs2 must match exactly one row. rs1 is read at its current row without a count
             ' check.
+            If Not rs2.EOF Then
+                rs2.MoveLast()
+                rs2.MoveFirst()
+            End If
             If rs2.RecordCount = 0 Then
                 pass = False
                 Call _Log.WriteLine("error" & num & objName & "找不到" & strWhere)
@@ -69,7 +73,7 @@ Partial Public Class AccessScore
                 ' fail the check.
                 If rs1(rs1.Fields(arrPropertyName(i)).Name).Value.ToString.ToLower <> rs2(rs2.Fields(arrPropertyName(i)).Name).Value.ToString.ToLower Then
                     pass = False
-                    Call _Log.WriteLine("error" & num & objName & "，因為" & rs1.Fields(arrPropertyName(i)).Value & "欄位錯誤")
+                    Call _Log.WriteLine("error" & num & objName & "，因為" & arrPropertyName(i) & "欄位錯誤")
                     Return pass
                 End If
 
@@ -257,7 +261,7 @@ Partial Public Class AccessScore
                     Dim ctrl_X = getControl(sign, strsand)
                     If ctrl_X Is Nothing Then
                         pass = False
-                        Call _Log.WriteLine("error" & num & objName & "，因為找不到" & arrobjSubName(4) & arrobjSubName(1))
+                        Call _Log.WriteLine("error" & num & objName & "，因為找不到" & arrobjSubName(i))
                         Return False
                     End If
 
