@@ -15,10 +15,10 @@ Partial Public Class AccessScore
             If rpt.controls(i).controltype = c Then
                 ' 109 and 100 are the Access control types for a text box and a label.
                 If c = 109 Then
-                    Debug.Print(rpt.controls(i).value.tolower & "," & arr(1).ToLower)
+                    Debug.Print(rpt.controls(i).controlsource.tolower & "," & arr(1).ToLower)
 
                     ' Spaces are removed on both sides, so "=[a] + [b]" matches "=[a]+[b]".
-                    If Replace(rpt.controls(i).value.tolower, " ", "") = Replace(arr(1).ToLower, " ", "") Then
+                    If Replace(rpt.controls(i).controlsource.tolower, " ", "") = Replace(arr(1).ToLower, " ", "") Then
                         Return rpt.controls(i)
                     End If
                 ElseIf c = 100 Then
@@ -106,6 +106,12 @@ Partial Public Class AccessScore
         Catch ex As Exception
             RestlCompare = False
             _Log.WriteLine("error" & ex.Message)
+            Try
+                If objType = "5" Then
+                    _ac2.DoCmd.Close(AcObjectType.acReport, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSavePrompt)
+                End If
+            Catch
+            End Try
             Compare14 = RestlCompare
         End Try
     End Function
@@ -173,6 +179,14 @@ Partial Public Class AccessScore
         Catch ex As Exception
             RestlCompare = False
             _Log.WriteLine("error" & ex.Message)
+            Try
+                If objType = "5" Then
+                    _ac2.DoCmd.Close(AcObjectType.acReport, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSavePrompt)
+                Else
+                    _ac2.DoCmd.Close(AcObjectType.acForm, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSavePrompt)
+                End If
+            Catch
+            End Try
             Compare16 = RestlCompare
         End Try
     End Function
@@ -215,6 +229,8 @@ Partial Public Class AccessScore
                         Compare15 = RestlCompare
                         Exit Function
                     End If
+                Else
+                    _ac2.DoCmd.Close(AcObjectType.acReport, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSavePrompt)
                 End If
             End If
 
@@ -242,6 +258,12 @@ Partial Public Class AccessScore
                             Exit Function
                         End If
                     End If
+                Else
+                    _ac2.DoCmd.Close(AcObjectType.acForm, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSavePrompt)
+                    RestlCompare = False
+                    _Log.WriteLine("error" & num & objName & "設定錯誤，因為在" & objName & "找不到" & _StrScore(9) & "," & _StrScore(10))
+                    Compare15 = RestlCompare
+                    Exit Function
                 End If
             End If
 
@@ -251,6 +273,12 @@ Partial Public Class AccessScore
         Catch ex As Exception
             RestlCompare = False
             _Log.WriteLine("error" & ex.Message)
+            Try
+                If objType = "5" Then
+                    _ac2.DoCmd.Close(AcObjectType.acReport, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSavePrompt)
+                End If
+            Catch
+            End Try
             Compare15 = RestlCompare
         End Try
     End Function
