@@ -35,9 +35,6 @@ Partial Public Class AccessScore
 
 
             Dim sheet As String = _StrScore(9)
-            If sheet.IndexOf(",") = -1 Then
-                sheet = valuetoCehck + ","
-            End If
 
             Dim sheets As String() = sheet.ToLower.Split(","c)
             Dim ni As Integer = 0
