@@ -115,13 +115,14 @@ Partial Public Class ExcelScore
     '取讀取腳本驗證資料開始=柱
     Public Function getStart() As Integer
 
-        ' Returns the first entry from index 9 on that contains '^'. If none does, it returns 0.
+        ' Returns the first entry from index 9 on that contains '^'. If none does, it returns 10.
         Dim start As Integer = 10
         For i = 9 To _StrScore.Length - 1
             If _StrScore(i).IndexOf("^") > -1 Then
                 Return i
             End If
         Next
+        Return start
     End Function
     ''' <summary>
     ''' 有資料,有圖片
@@ -140,7 +141,7 @@ Partial Public Class ExcelScore
                     Dim cellarray = (_ex.Workbooks.Item(bookname).Sheets(sheetName).Range(cellAddress))
                     For i As Integer = 1 To cellarray.count
                         ' For a range, the first empty cell fails the check.
-                        If cellarray.cells(i).value = "" Then
+                        If Convert.ToString(cellarray.cells(i).value) = "" Then
                             result = False
                             _Log.WriteLine("error" & num & objectStr & "." & propertyName & "=有資料" & " ; " & objectStr & "." & propertyName & "=" & cellarray.cells(i).value)
                             Return result
@@ -184,7 +185,7 @@ Partial Public Class ExcelScore
                         Next
                         If judgeTag = False Then
                             result = False
-                            _Log.WriteLine("error" & num & objectStr & "." & propertyName & "=有圖片" & " ; " & objectStr & "." & cell2.Row & ":" & cell2.Column & "=無圖片")
+                            _Log.WriteLine("error" & num & objectStr & "." & propertyName & "=有圖片" & " ; " & objectStr & "." & th.Row & ":" & th.Column & "=無圖片")
                             Return result
                         End If
 
