@@ -17,8 +17,8 @@ Module Module1
         If StartExcel12() = False Then
             MessageBox.Show("啟動excel時發生錯誤")
         Else
-            ' A ScoreFile with no dot makes Substring throw.
-            Dim ansfilename = ScoreFile.Substring(0, ScoreFile.IndexOf(".")) + ".ans"
+            ' A ScoreFile with no extension gets ".ans" appended.
+            Dim ansfilename = Path.ChangeExtension(ScoreFile, ".ans")
             If File.Exists(ansfilename) = False Then
                 MessageBox.Show("找不到檔案，無法評分，請重新操作")
             Else
