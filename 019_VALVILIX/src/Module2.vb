@@ -253,6 +253,7 @@ Module Module2
         Dim checkNum As String = ""
         Dim tmpAnstr As String = ""
         Dim getFirstStr As String = ""
+        Dim objStream As System.IO.StreamWriter = Nothing
         '##################################################################
         '若執行時未有參數傳入，則開啟單題評分視窗 mainForm
         If args.ToString = "" Then
@@ -379,7 +380,6 @@ Module Module2
             Next
             Cursor.Current = Cursors.WaitCursor
             Dim curDisk As String
-            Dim objStream As System.IO.StreamWriter
             curDisk = Application.ExecutablePath.Substring(0, 3)
             '開啟明細檔或記錄檔(TQC+不會產生明細檔)
             If IsSingleScore = "N" Or IsSingleScore = "CCU1" Then
@@ -395,7 +395,7 @@ Module Module2
                 End If
             Else
                 objStream = New System.IO.StreamWriter(Application.StartupPath & "\T3Oascore.log", True, System.Text.Encoding.Default)
-                objStream.WriteLine(vbNewLine & tmpAnstr & " " & filenum & "0" & s(5) & _
+                objStream.WriteLine(vbNewLine & tmpAnstr & " " & checkNum & _
                     "     " & vbNewLine &
                     "評分日期:" & Date.Now.ToString & vbNewLine)
             End If
@@ -458,11 +458,14 @@ Module Module2
 
                     objStream.Close()
                     wScore.Close()
-                    ' TryKill is retried with no delay until the delete succeeds, so a file that
-                    ' stays locked keeps this loop spinning.
+                    ' TryKill is retried with a short pause until the delete succeeds or the
+                    ' attempts run out, so a file that stays locked is left in place.
                     If Dir(s(7) & "\" & "*.abcd") <> "" Then
+                        Dim abcdTries As Integer = 0
                         Do
-                        Loop Until TryKill(s(7), "*.abcd")
+                            If abcdTries > 0 Then Threading.Thread.Sleep(200)
+                            abcdTries += 1
+                        Loop Until TryKill(s(7), "*.abcd") OrElse abcdTries >= 10
                     End If
                 Case "E"
                     Dim eScore As New ExcelScore
@@ -554,8 +557,11 @@ Module Module2
             End Select
             ' Same cleanup for *.xxxx files left in the temporary folder AnsFilePath.
             If Dir(AnsFilePath & "\" & "*.xxxx") <> "" Then
+                Dim xxxxTries As Integer = 0
                 Do
-                Loop Until TryKill(AnsFilePath, "*.xxxx")
+                    If xxxxTries > 0 Then Threading.Thread.Sleep(200)
+                    xxxxTries += 1
+                Loop Until TryKill(AnsFilePath, "*.xxxx") OrElse xxxxTries >= 10
             End If
             If IsSingleScore = "N" Then
                 ' Only N mode opens Explorer on the candidate folder, which holds score.txt; Y and
@@ -565,6 +571,7 @@ Module Module2
             End If
             Cursor.Current = Cursors.Default
         Catch ex As Exception
+            If objStream IsNot Nothing Then objStream.Close()
             MsgBox(ex.Message, MsgBoxStyle.Critical, "MAIN Error")
             End
         End Try
