@@ -32,10 +32,9 @@ Partial Public Class PPTScore
                     With _pt.Presentations(Convert.ToInt32(fileName)).TitleMaster
                         For iMaster = 1 To .Shapes.Count
                             If .Shapes(iMaster).HasTextFrame Then
-                                ' sText is trimmed but not lowered, so it must already be
-                                ' lowercase to match. An empty sText matches the first shape that
-                                ' has a text frame.
-                                If .Shapes(iMaster).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText.Trim) > -1 Then
+                                ' sText is trimmed and lowered before matching. An empty sText
+                                ' matches the first shape that has a text frame.
+                                If .Shapes(iMaster).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText.Trim.ToLower) > -1 Then
                                     Return .Shapes(iMaster)
                                 End If
                             End If
@@ -47,7 +46,7 @@ Partial Public Class PPTScore
                     If CType(_pt.Presentations(Convert.ToInt32(fileName)), Presentation).SlideMaster.Shapes(iMaster).HasTextFrame Then
                         ' Unlike the title master branch, sText is used untrimmed here and in the
                         ' handout master branch.
-                        If CType(_pt.Presentations(Convert.ToInt32(fileName)), Presentation).SlideMaster.Shapes(iMaster).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText) > -1 Then
+                        If CType(_pt.Presentations(Convert.ToInt32(fileName)), Presentation).SlideMaster.Shapes(iMaster).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText.ToLower) > -1 Then
                             Return CType(_pt.Presentations(Convert.ToInt32(fileName)), Presentation).SlideMaster.Shapes(iMaster)
                         End If
                     End If
@@ -60,7 +59,7 @@ Partial Public Class PPTScore
                         If .Item(iMaster).Name = _StrScore(_StrScore.Length - 1) Then
                             For iCer = 1 To .Item(iMaster).shapes.count
                                 If .Item(iMaster).Shapes.Item(iCer).HasTextFrame Then
-                                    If .Item(iMaster).shapes(iCer).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText.Trim) > -1 Then
+                                    If .Item(iMaster).shapes(iCer).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText.Trim.ToLower) > -1 Then
                                         Return .Item(iMaster).Shapes.Item(iCer)
                                     End If
                                 End If
@@ -71,7 +70,7 @@ Partial Public Class PPTScore
             ElseIf sType = -3 Then 'HandoutMaster
                 For iMaster = 1 To CType(_pt.Presentations(Convert.ToInt32(fileName)), Presentation).HandoutMaster.Shapes.Count
                     If CType(_pt.Presentations(Convert.ToInt32(fileName)), Presentation).HandoutMaster.Shapes(iMaster).HasTextFrame Then
-                        If CType(_pt.Presentations(Convert.ToInt32(fileName)), Presentation).HandoutMaster.Shapes(iMaster).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText) > -1 Then
+                        If CType(_pt.Presentations(Convert.ToInt32(fileName)), Presentation).HandoutMaster.Shapes(iMaster).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText.ToLower) > -1 Then
                             Return CType(_pt.Presentations(Convert.ToInt32(fileName)), Presentation).HandoutMaster.Shapes(iMaster)
                         End If
                     End If
