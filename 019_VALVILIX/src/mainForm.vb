@@ -132,6 +132,7 @@ Public Class mainForm
                     xScore.WriteLine("評分日期:" & Date.Today.ToString("yyyy/MM/dd"))
 
                     Dim ExcelStack As ExcelScore = New ExcelScore
+                    Try
 
                     ' Every path and file name must be set before execScore, which reads them.
                     ExcelStack.aXlsxPath = txtAnsFile.Text
@@ -145,8 +146,10 @@ Public Class mainForm
                     xScore.WriteLine("本題原始配分:" & ExcelStack.eScore & "，實得總分為" & ExcelStack.Score)
                     ' The report is closed before Notepad opens it, so the whole text is flushed
                     ' to disk first.
-                    xScore.Close()
-                    ExcelStack.Close()
+                    Finally
+                        xScore.Close()
+                        ExcelStack.Close()
+                    End Try
 
                     ' Shell returns at once; the form does not wait for Notepad to close.
                     Dim result = Shell("notepad.exe " & currentPath & "score.txt", AppWinStyle.NormalFocus)
@@ -258,7 +261,7 @@ Public Class mainForm
     ''' </summary>
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         oFolder.SelectedPath = Application.ExecutablePath
-        oFolder.ShowDialog()
+        If oFolder.ShowDialog() <> DialogResult.OK Then Exit Sub
         If oFolder.SelectedPath = "" Then
             Exit Sub
         End If
@@ -319,7 +322,7 @@ Public Class mainForm
     ''' </summary>
     Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
         oFolder.SelectedPath = Application.ExecutablePath
-        oFolder.ShowDialog()
+        If oFolder.ShowDialog() <> DialogResult.OK Then Exit Sub
         If oFolder.SelectedPath = "" Then
             Exit Sub
         End If
