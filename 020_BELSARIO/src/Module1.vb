@@ -15,12 +15,14 @@ Module Module1
     Dim files() As String = Nothing
     Dim id As Integer = -1
     Dim stuans As String = ""
+    Dim bolANSFileMissing As Boolean = False
     Sub Main()
         System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
         Call WriteDebugLog(strCommand)
         Call GetExamLibINFO(strCommand, stcExamLibScore)
         Call KillOfficeProcess(stcExamLibScore)
         Call DeCodeANSFile(stcExamLibScore)
+        If bolANSFileMissing Then Exit Sub
         Call GetScore(stcExamLibScore)
         Call WriteScoreLog(stcExamLibScore)
         Call SaveScore(stcExamLibScore)
@@ -114,31 +116,31 @@ Module Module1
             Dim tempTarget As String
             Dim FS_Source As IO.FileStream
             Dim FS_Target As IO.FileStream
-            Dim BR As IO.BinaryReader
-            Dim bw As IO.BinaryWriter
+            Dim BR As IO.BinaryReader = Nothing
+            Dim bw As IO.BinaryWriter = Nothing
 
             tempFileName = arrFiles(i).Replace(SrcFolder, "")
             tempTarget = TargetFolder & tempFileName.Replace("." & eExtension, "." & dExtension)
 
-            FS_Source = New IO.FileStream(arrFiles(i), IO.FileMode.Open, IO.FileAccess.Read)
-            BR = New IO.BinaryReader(FS_Source)
-            FS_Target = New IO.FileStream(tempTarget, IO.FileMode.CreateNew)
-            bw = New IO.BinaryWriter(FS_Target)
-
-            BR.BaseStream.Position = 0
-
-            Dim r0 As Byte = BR.ReadByte
-            Dim r1 As Byte = BR.ReadByte
-            bw.Write(r0 Xor r1)
             Try
+                FS_Source = New IO.FileStream(arrFiles(i), IO.FileMode.Open, IO.FileAccess.Read)
+                BR = New IO.BinaryReader(FS_Source)
+                FS_Target = New IO.FileStream(tempTarget, IO.FileMode.CreateNew)
+                bw = New IO.BinaryWriter(FS_Target)
+
+                BR.BaseStream.Position = 0
+
+                Dim r0 As Byte = BR.ReadByte
+                Dim r1 As Byte = BR.ReadByte
+                bw.Write(r0 Xor r1)
                 Do While True
                     decodeByte = BR.ReadByte Xor r1
                     bw.Write(decodeByte)
                 Loop
             Catch endOf As IO.EndOfStreamException
             Finally
-                BR.Close()
-                bw.Close()
+                If BR IsNot Nothing Then BR.Close()
+                If bw IsNot Nothing Then bw.Close()
             End Try
         Next
         MessageBox.Show("OK")
@@ -165,6 +167,7 @@ Module Module1
         id = pg.set_data("檢查核分檔是否存在", "開始檢查", 0, True)
         If Not IO.File.Exists(tmpARGs.Std_ANSFile2) Then
             pg.set_data("檢查核分檔是否存在", "核分檔不存在", id, False)
+            bolANSFileMissing = True
             Exit Sub
         Else
             pg.set_data("檢查核分檔是否存在", "完成", id, False)
@@ -226,6 +229,7 @@ Module Module1
                     Case "N"
                         objanw.SrcFile = tmpARGs.Std_ANSFile2
                         tmpARGs.strFile = objanw.files
+                        tmpARGs._strFile = tmpARGs.strFile
                         If tmpARGs.strFile.IndexOf("pptx") > 0 Then
                             tmpARGs._strFile = tmpARGs.strFile.Replace("pptx", "ppt_")
                         End If
@@ -316,6 +320,7 @@ Module Module1
 
             If Not IO.File.Exists(strfilepath + "\" + files(i)) Then
                 pg.set_data("檢查核分檔是否存在", "標準答案檔不存在", id, False)
+                bolANSFileMissing = True
                 Exit Sub
             End If
         Next
@@ -325,7 +330,7 @@ Module Module1
     Private Function GetSTDAnsFileName(ByVal tmpSTDAnsFilePath As String, ByVal intFileType As Integer) As String
         Dim strFileCtl As String
         If Right(tmpSTDAnsFilePath.Trim, 1) = "\" Then
-            tmpSTDAnsFilePath = tmpSTDAnsFilePath.Trim.Substring(0, tmpSTDAnsFilePath.Length - 1)
+            tmpSTDAnsFilePath = tmpSTDAnsFilePath.Trim.Substring(0, tmpSTDAnsFilePath.Trim.Length - 1)
         End If
 
         Dim tmparr As String() = tmpSTDAnsFilePath.Split("\")
@@ -445,12 +450,15 @@ Module Module1
                 excel.msg_dt = pg.dt
                 excel.examin_number = tmpARGs.ExamLibNo
                 excel.progress = pg.pg
-                excel.execScore()
-                tmpARGs.outputStr = excel.outputStr
-                tmpARGs.Scoreconfiguration = excel.eScore
-                tmpARGs.RealScore = excel.Score
-                excel.Close()
-                Call KillFile(excel.aXlsxPath, excel.sXlsxPath)
+                Try
+                    excel.execScore()
+                    tmpARGs.outputStr = excel.outputStr
+                    tmpARGs.Scoreconfiguration = excel.eScore
+                    tmpARGs.RealScore = excel.Score
+                Finally
+                    excel.Close()
+                    Call KillFile(excel.aXlsxPath, excel.sXlsxPath)
+                End Try
             Case "WORD 2013", "WORD2013"
                 Dim Docx As New VelteFen.CSFWORD2013
 
