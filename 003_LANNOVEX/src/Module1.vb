@@ -862,7 +862,7 @@ Module Module1
 
         ' Strips one trailing backslash so the last Split element is the folder name.
         If Right(tmpSTDAnsFilePath.Trim, 1) = "\" Then
-            tmpSTDAnsFilePath = tmpSTDAnsFilePath.Trim.Substring(0, tmpSTDAnsFilePath.Length - 1)
+            tmpSTDAnsFilePath = tmpSTDAnsFilePath.Trim.Substring(0, tmpSTDAnsFilePath.Trim.Length - 1)
         End If
 
         Dim tmpArray1 As String() = tmpSTDAnsFilePath.Split("\")
