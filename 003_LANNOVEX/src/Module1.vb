@@ -725,7 +725,13 @@ Module Module1
                         .examin_number = tmpARGs.ExamLibNo
                         .progress = pg.pg
 
-                        .execScore()
+                        Try
+                            .execScore()
+                        Catch
+                            .Close()
+                            KillFile(.aXlsxPath, .sXlsxPath)
+                            Throw
+                        End Try
                         tmpARGs.outputStr = .outputStr '寫入資料庫之記錄
                         tmpARGs.Scoreconfiguration = .eScore '該題的配分
                         tmpARGs.RealScore = .Score '實得分數
@@ -753,7 +759,13 @@ Module Module1
                         .msg_dt = pg.dt
                         .examin_number = tmpARGs.ExamLibNo
                         .progress = pg.pg
-                        .execScore()
+                        Try
+                            .execScore()
+                        Catch
+                            .Close()
+                            KillFile(.aDocxPath, .sDocxPath)
+                            Throw
+                        End Try
                         tmpARGs.outputStr = .outputStr '寫入資料庫之記錄
                         tmpARGs.Scoreconfiguration = .eScore '該題的配分
                         tmpARGs.RealScore = .Score '實得分數
@@ -779,7 +791,13 @@ Module Module1
                         .msg_dt = pg.dt
                         .examin_number = tmpARGs.ExamLibNo
                         .progress = pg.pg
-                        .execScore()
+                        Try
+                            .execScore()
+                        Catch
+                            .Close()
+                            KillFile(.aPptxPath, .sPptxPath)
+                            Throw
+                        End Try
                         tmpARGs.outputStr = .outputStr '寫入資料庫之記錄
                         tmpARGs.Scoreconfiguration = .eScore '該題的配分
                         tmpARGs.RealScore = .Score '實得分數
@@ -804,7 +822,13 @@ Module Module1
                         .msg_dt = pg.dt
                         .examin_number = tmpARGs.ExamLibNo
                         .progress = pg.pg
-                        .execScore()
+                        Try
+                            .execScore()
+                        Catch
+                            .Close()
+                            KillFile(.aAcdbPath, .sAcdbPath)
+                            Throw
+                        End Try
                         tmpARGs.outputStr = .outputStr '寫入資料庫之記錄
                         tmpARGs.Scoreconfiguration = .eScore '該題的配分
                         tmpARGs.RealScore = .Score '實得分數
