@@ -515,6 +515,7 @@ Public Class Form2
             Dim tFile As New System.IO.FileStream(TargetDecodeFile, System.IO.FileMode.CreateNew)
             Dim tuBinaryWriter As New System.IO.BinaryWriter(tFile)
 
+            Try
             suBinaryReader.BaseStream.Position = 0
             Dim oB, eB As Byte
             oB = suBinaryReader.ReadByte
@@ -522,7 +523,6 @@ Public Class Form2
             tuBinaryWriter.Write(oB Xor eB)
 
 
-            Try
                 Do
                     Dim bBinaryStream As Integer = suBinaryReader.ReadByte
                     oB = bBinaryStream Xor eB
