@@ -707,6 +707,7 @@ Public Class Form2
         root = txtScoreFile.Text
 
         If access2013.Checked Then
+            Dim r_obj As BrameTo.CSFACCESS2016 = Nothing
             Try
                 pg.root = root
                 sw = New System.IO.StreamWriter(root & "score.txt")
@@ -714,7 +715,7 @@ Public Class Form2
                 sw.WriteLine("評分日期:" + DateTime.Now.ToString("yyyy/MM/dd"))
 
 
-                Dim r_obj As New BrameTo.CSFACCESS2016
+                r_obj = New BrameTo.CSFACCESS2016
 
 
                 r_obj.AppPath = Application.StartupPath + "\"
@@ -741,18 +742,20 @@ Public Class Form2
                 MessageBox.Show(ex.Message)
                 MessageBox.Show(ex.StackTrace)
                 If sw IsNot Nothing Then sw.Close()
+                If r_obj IsNot Nothing Then r_obj.Close()
             End Try
         End If
 
 
         If ex2013.Checked Then
+            Dim r_obj As BrameTo.CSFEXCEL2016 = Nothing
             Try
                 pg.root = root
                 sw = New System.IO.StreamWriter(root & "score.txt")
                 sw.WriteLine("本次評分題號：Excel 2013 第 " & num.Text & "  題")
                 sw.WriteLine("評分日期:" + DateTime.Now.ToString("yyyy/MM/dd"))
 
-                Dim r_obj As New BrameTo.CSFEXCEL2016
+                r_obj = New BrameTo.CSFEXCEL2016
 
                 r_obj.AppPath = Application.StartupPath + "\"
                 r_obj.sXlsxPath = New System.IO.FileInfo(txtScoreFile.Text).Directory.FullName
@@ -777,11 +780,13 @@ Public Class Form2
                 MessageBox.Show(ex.Message)
                 MessageBox.Show(ex.StackTrace)
                 If sw IsNot Nothing Then sw.Close()
+                If r_obj IsNot Nothing Then r_obj.Close()
             End Try
 
         End If
         If ppt2013.Checked Then
 
+            Dim r_obj As BrameTo.CSFPPT2016 = Nothing
             Try
                 pg.root = root
 
@@ -789,7 +794,7 @@ Public Class Form2
                 sw.WriteLine("本次評分題號：PowerPoint 2013 第 " & num.Text & "  題")
                 sw.WriteLine("評分日期:" + DateTime.Now.ToString("yyyy/MM/dd"))
 
-                Dim r_obj As New BrameTo.CSFPPT2016
+                r_obj = New BrameTo.CSFPPT2016
 
                 r_obj.AppPath = Application.StartupPath + "\"
                 r_obj.sPptxPath = New System.IO.FileInfo(txtScoreFile.Text).Directory.FullName
@@ -814,11 +819,13 @@ Public Class Form2
                 MessageBox.Show(ex.Message)
                 MessageBox.Show(ex.StackTrace)
                 If sw IsNot Nothing Then sw.Close()
+                If r_obj IsNot Nothing Then r_obj.Close()
             End Try
 
         End If
 
         If wd2013.Checked Then
+            Dim r_obj As BrameTo.CSFWORD2016 = Nothing
             Try
                 pg.root = root
 
@@ -826,7 +833,7 @@ Public Class Form2
                 sw.WriteLine("本次評分題號：Word 2013 第 " & num.Text & "  題")
                 sw.WriteLine("評分日期:" + DateTime.Now.ToString("yyyy/MM/dd"))
 
-                Dim r_obj As New BrameTo.CSFWORD2016
+                r_obj = New BrameTo.CSFWORD2016
 
                 r_obj.AppPath = Application.StartupPath + "\"
                 r_obj.sDocxPath = New System.IO.FileInfo(txtScoreFile.Text).Directory.FullName
@@ -851,6 +858,7 @@ Public Class Form2
                 MessageBox.Show(ex.Message)
                 MessageBox.Show(ex.StackTrace)
                 If sw IsNot Nothing Then sw.Close()
+                If r_obj IsNot Nothing Then r_obj.Close()
             End Try
 
         End If
