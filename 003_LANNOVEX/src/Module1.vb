@@ -501,11 +501,11 @@ Module Module1
 
         '========================================================
         id = pg.set_data("檢查核分檔是否存在", "開始檢查", 0, True) '添加 log 信息
-        ' A missing .ans file ends this step without an exception, so ScoreControl still goes on
-        ' to GetScore.
+        ' A missing .ans file ends this step with an exception, so ScoreControl skips GetScore.
         If Not File.Exists(tmpARGs.Std_ANSFile2) Then
             pg.set_data("檢查核分檔是否存在", "核分檔不存在", id, False) '修改 log 信息
-            Exit Sub
+            pg.Dispose()
+            Throw New FileNotFoundException("核分檔不存在", tmpARGs.Std_ANSFile2)
         Else
             pg.set_data("檢查核分檔是否存在", "完成", id, False) '修改 log 信息
         End If
