@@ -165,6 +165,18 @@ Public Class LannovexTests
     End Sub
 
     <Fact>
+    Public Sub PowerPoint_N_AKeyOfATemplateAloneIsScored()
+        Dim job As New Job("PP101", "PP2016")
+        MakePptx(Path.Combine(job.AnsDir, "PPA01.potx"), 45, "Sales")
+        job.Key("PPA01", "PPA01.potx", "1|1|2|1|1|文字方塊|Sales|Rotation")
+        MakePptx(Path.Combine(job.StuDir, "PPA01.potx"), 45, "Sales")
+
+        job.Run("N", "POWERPOINT2016", "", "101", "ClassA")
+
+        Assert.Contains("本題原始配分:2，實得總分為2", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
+    End Sub
+
+    <Fact>
     Public Sub PowerPoint_N_ATwoFileKeyComparesEachAnswerFileWithTheCandidatesOwn()
         Dim job As New Job("PP301", "PP2016")
         MakePptx(Path.Combine(job.AnsDir, "PP301-A.pptx"), 45, "Sales")
@@ -240,5 +252,20 @@ Public Class LannovexTests
         Dim log As String = File.ReadAllText(Path.Combine(job.Dir, Date.Now.ToString("yyyyMMdd") & ".log"), System.Text.Encoding.Default)
         Assert.Contains("參考資料:N|A123456789|Tester|EXCEL2016", log)
         Assert.False(File.Exists(Path.Combine(job.StuDir, "Score.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub AMissingAnswerCopyIsLogged_AndNotScored()
+        Dim job As New Job("EX101", "EX2016")
+        MakeXlsx(Path.Combine(job.AnsDir, "EXA01.xlsx"), "Total", "SUM(1,2)")
+        job.Key("EXA01", "EXA01.xlsx", "1|1|3|1|1|Sheet1|A1|cell|Value")
+        File.Delete(Path.Combine(job.AnsDir, "EXA01.xls_"))
+        MakeXlsx(Path.Combine(job.StuDir, "EXA01.xlsx"), "Total", "1+2")
+
+        job.Run("N", "EXCEL2016", "", "101", "ClassA")
+
+        Assert.Contains("錯誤訊息:標準答案檔不存在", File.ReadAllText(Path.Combine(job.Dir, Date.Now.ToString("yyyyMMdd") & ".log"), System.Text.Encoding.Default))
+        Assert.False(File.Exists(Path.Combine(job.StuDir, "Score.txt")))
+        Assert.Equal(0, job.Rows("TQCscore.mdb", "SELECT * FROM STD_Score").Rows.Count)
     End Sub
 End Class
