@@ -197,4 +197,29 @@ Public Class BrirarixTests
         Assert.NotEqual(File.ReadAllBytes(Path.Combine(root, "EXA01.xlsx")), File.ReadAllBytes(Path.Combine(enc, "EXA01.xls_")))
         Assert.DoesNotContain("Sheet1", File.ReadAllText(Path.Combine(enc, "EXA01.ans")))
     End Sub
+
+    <Fact>
+    Public Sub Form2_DecodesATemplateCopyTwiceIntoTheSameFolder_BackToTheTemplate()
+        Dim root As String = NewDir()
+        Dim enc As String = Path.Combine(root, "enc"), dec As String = Path.Combine(root, "dec")
+        Directory.CreateDirectory(enc)
+        Directory.CreateDirectory(dec)
+        File.WriteAllBytes(Path.Combine(root, "PPA01.potx"), Enumerable.Range(0, 300).Select(Function(i) CByte(i Mod 256)).ToArray())
+
+        Dim f As New LANNOVEX.Form2()
+        f.Show()
+        Find(Of TabControl)(f, "tab").SelectedIndex = 1
+        Find(Of RadioButton)(f, "ppt").Checked = True
+        Find(Of RadioButton)(f, "answer").Checked = True
+        For Each s As String() In {({"encode", Path.Combine(root, "PPA01.potx"), enc}), ({"decode", Path.Combine(enc, "PPA01.pot_"), dec}),
+                                   ({"decode", Path.Combine(enc, "PPA01.pot_"), dec})}
+            Find(Of RadioButton)(f, s(0)).Checked = True
+            Find(Of TextBox)(f, "SrcFile").Text = s(1)
+            Find(Of TextBox)(f, "TagFolder").Text = s(2) & "/"
+            CloseBoxes(Sub() Find(Of Button)(f, "btnExec").PerformClick())
+        Next
+        f.Close()
+
+        Assert.Equal(File.ReadAllBytes(Path.Combine(root, "PPA01.potx")), File.ReadAllBytes(Path.Combine(dec, "PPA01.potx")))
+    End Sub
 End Class
