@@ -616,8 +616,8 @@ Public Class Form2
 
         End If
         If ppt2013.Checked = True Then
+            Dim rf As BRIRARIXScore.CSFPPT2021 = Nothing
             Try
-                Dim rf As BRIRARIXScore.CSFPPT2021
                 pg.root = rpath
                 objWriter = New StreamWriter(rpath + "score.txt")
                 objWriter.WriteLine("本次評分題號：PowerPoint 2013 第 " + num.Text + "  題")
@@ -636,6 +636,7 @@ Public Class Form2
                 objWriter.WriteLine("本題原始配分:" + CStr(rf.eScore) + "，實得總分為" + CStr(rf.Score))
                 objWriter.Close()
                 rf.Close()
+                rf = Nothing
                 pg.lab.Text += "，評分完成"
                 pg.b1.Enabled = True
                 pg.b2.Enabled = True
@@ -644,6 +645,10 @@ Public Class Form2
 
                 Cursor.Current = Cursors.Default
             Catch Ex As Exception
+                Cursor.Current = Cursors.Default
+                If rf IsNot Nothing Then
+                    rf.Close()
+                End If
                 MessageBox.Show(Ex.Message)
                 MessageBox.Show(Ex.StackTrace)
                 If objWriter IsNot Nothing Then
@@ -652,8 +657,8 @@ Public Class Form2
             End Try
         End If
         If wd2013.Checked = True Then
+            Dim rf As BRIRARIXScore.CSFWORD2021 = Nothing
             Try
-                Dim rf As BRIRARIXScore.CSFWORD2021
                 pg.root = rpath
 
                 objWriter = New StreamWriter(rpath + "score.txt")
@@ -673,6 +678,7 @@ Public Class Form2
 
                 objWriter.Close()
                 rf.Close()
+                rf = Nothing
                 pg.lab.Text += "，評分完成"
                 pg.b1.Enabled = True
                 pg.b2.Enabled = True
@@ -680,6 +686,10 @@ Public Class Form2
                 pg.Button6_Click(Me, New System.EventArgs())
                 Cursor.Current = Cursors.Default
             Catch Ex As Exception
+                Cursor.Current = Cursors.Default
+                If rf IsNot Nothing Then
+                    rf.Close()
+                End If
                 MessageBox.Show(Ex.Message)
                 MessageBox.Show(Ex.StackTrace)
                 If objWriter IsNot Nothing Then
