@@ -423,10 +423,10 @@ Public Class Form2
 
 
             breader.BaseStream.Position = 0
-            key1 = breader.ReadByte()
-            key2 = breader.ReadByte()
-            bwriter.Write(CByte(key1 Xor key2))
             Try
+                key1 = breader.ReadByte()
+                key2 = breader.ReadByte()
+                bwriter.Write(CByte(key1 Xor key2))
                 While (True)
                     secureByte = CByte(breader.ReadByte() Xor key2)
                     bwriter.Write(secureByte)
