@@ -234,8 +234,9 @@ Module Module1
         id = pg.set_data("檢查核分檔是否存在", "開始檢查", 0, True)
         If Not System.IO.File.Exists(tmpARGs.Std_ANSFile2) Then
             pg.set_data("檢查核分檔是否存在", "核分檔不存在", id, False)
-            ' Returning here ends only this check; ScoreControl still goes on to GetScore.
-            Exit Sub
+            ' Thrown, so that ScoreControl logs it and neither scores nor saves this part.
+            pg.Dispose()
+            Throw New FileNotFoundException("核分檔不存在", tmpARGs.Std_ANSFile2)
         End If
 
         pg.set_data("檢查核分檔是否存在", "完成", id, False)
@@ -384,7 +385,8 @@ Module Module1
             id = pg.set_data("檢查標準答案檔是否存在", "開始檢查", 0, True)
             If Not System.IO.File.Exists(strANSPath & "\" & files(iFile)) Then
                 pg.set_data("檢查核分檔是否存在", "標準答案檔不存在", id, False)
-                Exit Sub
+                pg.Dispose()
+                Throw New FileNotFoundException("標準答案檔不存在", strANSPath & "\" & files(iFile))
             End If
         Next
         pg.set_data("檢查核分檔是否存在", "完成", id, False)
