@@ -472,12 +472,15 @@ Module Module1
                 Docx.examin_number = tmpARGs.ExamLibNo
                 Docx.ISBatchScore = tmpARGs.ExamType
                 Docx.progress = pg.pg
-                Docx.execScore()
-                tmpARGs.outputStr = Docx.outputStr
-                tmpARGs.Scoreconfiguration = Docx.eScore
-                tmpARGs.RealScore = Docx.Score
-                Docx.Close()
-                Call KillFile(Docx.aDocxPath, Docx.sDocxPath)
+                Try
+                    Docx.execScore()
+                    tmpARGs.outputStr = Docx.outputStr
+                    tmpARGs.Scoreconfiguration = Docx.eScore
+                    tmpARGs.RealScore = Docx.Score
+                Finally
+                    Docx.Close()
+                    Call KillFile(Docx.aDocxPath, Docx.sDocxPath)
+                End Try
             Case "POWERPOINT 2013", "POWERPOINT2013"
                 Dim PowerPnt As New VelteFen.CSFPPT2013
                 PowerPnt.AppPath = System.Windows.Forms.Application.StartupPath & "\"
@@ -490,12 +493,15 @@ Module Module1
                 PowerPnt.msg_dt = pg.dt
                 PowerPnt.examin_number = tmpARGs.ExamLibNo
                 PowerPnt.progress = pg.pg
-                PowerPnt.execScore()
-                tmpARGs.outputStr = PowerPnt.outputStr
-                tmpARGs.Scoreconfiguration = PowerPnt.eScore
-                tmpARGs.RealScore = PowerPnt.Score
-                PowerPnt.Close()
-                Call KillFile(PowerPnt.aPptxPath, PowerPnt.sPptxPath)
+                Try
+                    PowerPnt.execScore()
+                    tmpARGs.outputStr = PowerPnt.outputStr
+                    tmpARGs.Scoreconfiguration = PowerPnt.eScore
+                    tmpARGs.RealScore = PowerPnt.Score
+                Finally
+                    PowerPnt.Close()
+                    Call KillFile(PowerPnt.aPptxPath, PowerPnt.sPptxPath)
+                End Try
             Case "ACCESS 2013", "ACCESS2013"
                 Dim Accd As New VelteFen.CSFACCESS2013
                 Accd.AppPath = System.Windows.Forms.Application.StartupPath & "\"
@@ -507,12 +513,15 @@ Module Module1
                 Accd.msg_dt = pg.dt
                 Accd.examin_number = tmpARGs.ExamLibNo
                 Accd.progress = pg.pg
-                Accd.execScore()
-                tmpARGs.outputStr = Accd.outputStr
-                tmpARGs.Scoreconfiguration = Accd.eScore
-                tmpARGs.RealScore = Accd.Score
-                Accd.Close()
-                Call KillFile(Accd.aAcdbPath, Accd.sAcdbPath)
+                Try
+                    Accd.execScore()
+                    tmpARGs.outputStr = Accd.outputStr
+                    tmpARGs.Scoreconfiguration = Accd.eScore
+                    tmpARGs.RealScore = Accd.Score
+                Finally
+                    Accd.Close()
+                    Call KillFile(Accd.aAcdbPath, Accd.sAcdbPath)
+                End Try
         End Select
         If tmpARGs.ExamType = "Y" Then
             tmpARGs.ExamScore = GetExamScore(tmpARGs.Scoreconfiguration, tmpARGs.RealScore, tmpARGs.ScoreconfigurationForExam)
