@@ -56,7 +56,7 @@ Public Class BrirarixTests
                     doc.AddMainDocumentPart().Document = New W.Document(New W.Body(New W.Paragraph(New W.Run(
                         New W.RunProperties(New W.Bold(), New W.FontSize With {.Val = If(key, "28", "24")}), New W.Text("Annual report")))))
                 End Using
-            Case ".pptx"
+            Case ".pptx", ".potx"
                 Using doc = PresentationDocument.Create(file, PresentationDocumentType.Presentation)
                     Dim pres = doc.AddPresentationPart()
                     Dim slide = pres.AddNewPart(Of SlidePart)()
@@ -198,15 +198,54 @@ Public Class BrirarixTests
         Assert.DoesNotContain("Sheet1", File.ReadAllText(Path.Combine(enc, "EXA01.ans")))
     End Sub
 
+    ''' <summary>Runs a copy of BRIRARIX.exe in root with "N|ID|name|subject|class|101|key folder|student folder|101|class" (\ paths), split at its spaces: given whole, a field with spaces reaches Command() in quotes.</summary>
+    Private Shared Sub RunBrirarix(ByVal root As String, ByVal subject As String, ByVal keyFolder As String, ByVal stuFolder As String)
+        For Each f As String In {"BRIRARIX.exe", "BrameTo.dll", "rsa.dll", "progress.dll", "Jet.dll", "Microsoft.Office.Interop.dll",
+                                 "DocumentFormat.OpenXml.dll", "txt_err.xml", "txt_data.xml", "item_exel.xml", "TQCscore.mdb", "Temp/ans.mdb"}
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(root, f)))
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, f), Path.Combine(root, f))
+        Next
+        Dim cmd As String = String.Join("|", "N", "A123456789", "Tester", subject, "C01", "101", keyFolder.Replace("/", "\"), stuFolder.Replace("/", "\"), "101", "ClassA")
+        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(root, "BRIRARIX.exe") & """ '" & cmd.Replace(" ", "' '") & "'") With {.UseShellExecute = False}
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using p As Process = Process.Start(info)
+            If Not p.WaitForExit(120000) Then p.Kill()
+            Assert.True(p.HasExited AndAlso p.ExitCode = 0, "BRIRARIX.exe did not finish")
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("POWERPOINT", "PP", "potx", "", "本題原始配分:6，實得總分為4")>
+    <InlineData("EXCEL", "EX", "xlsx", "\ ", "本題原始配分:8，實得總分為3")>
+    Public Sub CommandLine_ScoresAKeyListingOnlyATemplate_AndAKeyFolderGivenWithSpaces(ByVal subject As String, ByVal prefix As String, ByVal ext As String,
+                                                                                      ByVal keyEnd As String, ByVal expected As String)
+        Dim root As String = NewDir()
+        Dim dirs As String() = Exam(root, prefix, ext)
+        RunBrirarix(root, subject, dirs(0) & keyEnd, dirs(1))
+        Assert.Contains(expected, File.ReadAllText(Path.Combine(dirs(1), "Score.txt"), Text.Encoding.Default))
+    End Sub
+
     <Fact>
-    Public Sub Form2_DecodesATemplateCopyTwiceIntoTheSameFolder_BackToTheTemplate()
+    Public Sub CommandLine_AMissingAnswerCopy_IsLogged_AndNothingIsScoredOrSaved()
+        Dim root As String = NewDir()
+        Dim dirs As String() = Exam(root, "EX", "xlsx")
+        File.Delete(Path.Combine(dirs(0), "EXA01.xls_"))
+        RunBrirarix(root, "EXCEL", dirs(0), dirs(1))
+        Assert.Contains("標準答案檔不存在", File.ReadAllText(Path.Combine(root, "tmpDebug.Log"), Text.Encoding.Default))
+        Assert.False(File.Exists(Path.Combine(dirs(1), "Score.txt")))
+    End Sub
+
+    <Theory>
+    <InlineData(GetType(LANNOVEX.Form2))>
+    <InlineData(GetType(BRIRARIX.Form2))>
+    Public Sub Form2_DecodesATemplateCopyTwiceIntoTheSameFolder_BackToTheTemplate(ByVal form2 As Type)
         Dim root As String = NewDir()
         Dim enc As String = Path.Combine(root, "enc"), dec As String = Path.Combine(root, "dec")
         Directory.CreateDirectory(enc)
         Directory.CreateDirectory(dec)
         File.WriteAllBytes(Path.Combine(root, "PPA01.potx"), Enumerable.Range(0, 300).Select(Function(i) CByte(i Mod 256)).ToArray())
 
-        Dim f As New LANNOVEX.Form2()
+        Dim f As Form = CType(Activator.CreateInstance(form2), Form)
         f.Show()
         Find(Of TabControl)(f, "tab").SelectedIndex = 1
         Find(Of RadioButton)(f, "ppt").Checked = True
