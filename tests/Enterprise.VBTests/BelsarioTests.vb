@@ -3,12 +3,13 @@ Imports Xunit
 
 ' BELSARIO.exe (020) scoring Office 2013 answers through VelteFen (002), on the same kind of job as LANNOVEX's.
 Partial Public Class LannovexTests
-    Private Shared Sub RunBelsario(ByVal job As Job, ByVal mode As String, ByVal subject As String, ByVal f5 As String, ByVal f8 As String, ByVal f9 As String, Optional ByVal f10 As String = "")
+    Private Shared Sub RunBelsario(ByVal job As Job, ByVal mode As String, ByVal subject As String, ByVal f5 As String, ByVal f8 As String, ByVal f9 As String, Optional ByVal f10 As String = "", Optional ByVal keyEnd As String = "")
         For Each f As String In {"BELSARIO.exe", "VelteFen.dll"}
             File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, f), Path.Combine(job.Dir, f), True)
         Next
-        Dim cmd As String = String.Join("|", mode, "A123456789", "Tester", subject, "C01", f5, job.AnsDir.Replace("/", "\"), job.StuDir.Replace("/", "\") & "\", f8, f9, f10)
-        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(job.Dir, "BELSARIO.exe") & """ """ & cmd & """") With {.UseShellExecute = False, .WorkingDirectory = job.Dir}
+        Dim cmd As String = String.Join("|", mode, "A123456789", "Tester", subject, "C01", f5, job.AnsDir.Replace("/", "\") & keyEnd, job.StuDir.Replace("/", "\") & "\", f8, f9, f10)
+        ' Split at its spaces (keyEnd): given whole, it reaches Command() in quotes.
+        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(job.Dir, "BELSARIO.exe") & """ '" & cmd.Replace(" ", "' '") & "'") With {.UseShellExecute = False, .WorkingDirectory = job.Dir}
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         Using p As Process = Process.Start(info)
             If Not p.WaitForExit(120000) Then
@@ -78,5 +79,21 @@ Partial Public Class LannovexTests
 
         Dim row As DataRow = job.Rows("TQCscore.mdb", "SELECT * FROM STD_Score").Rows(0)
         Assert.Equal({"ACCESS 2013", "5", "3"}, {row("AP"), row("SourceScore"), row("FinalScore")}.Select(Function(v) Convert.ToString(v)))
+    End Sub
+
+    <Theory>
+    <InlineData("PPA01.potx", "")>
+    <InlineData("PPA01.pptx", "\ ")>
+    Public Sub Belsario_PowerPoint_N_ScoresAKeyListingOnlyATemplate_AndAKeyFolderGivenWithSpaces(ByVal answerFile As String, ByVal keyEnd As String)
+        Dim job As New Job("PP101", "PP2013")
+        MakePptx(Path.Combine(job.AnsDir, answerFile), 45, "Sales")
+        job.Key("PPA01", answerFile,
+                "1|1|2|1|1|文字方塊|Sales|Rotation",
+                "1|2|3|1|1|文字方塊|Sales|Name")
+        MakePptx(Path.Combine(job.StuDir, answerFile), 30, "Sales")
+
+        RunBelsario(job, "N", "POWERPOINT2013", "", "101", "ClassA", "", keyEnd)
+
+        Assert.Contains("本題原始配分:5，實得總分為3", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
     End Sub
 End Class
