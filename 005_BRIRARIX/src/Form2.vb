@@ -322,7 +322,14 @@ Public Class Form2
                     EnCoderFiles("PPA", "thmx", sFileFolder, sFileName, TagFolder.Text, False)
                 End If
             Else
-                DeCoderFiles("PPA", "ppt_", "pptx", sFileFolder, sFileName, TagFolder.Text, False)
+                Dim suffix As String = sFileName.Substring(sFileName.LastIndexOf(".") + 1)
+                If suffix = "pot_" Then
+                    DeCoderFiles("PPA", "pot_", "potx", sFileFolder, sFileName, TagFolder.Text, False)
+                ElseIf suffix = "thm_" Then
+                    DeCoderFiles("PPA", "thm_", "thmx", sFileFolder, sFileName, TagFolder.Text, False)
+                Else
+                    DeCoderFiles("PPA", "ppt_", "pptx", sFileFolder, sFileName, TagFolder.Text, False)
+                End If
             End If
         End If
     End Sub
