@@ -100,9 +100,7 @@ Public Class Form2
                     txtScoreFile.Text = Result(4).ToString
                     objReader.Close()
                 Else
-                    encode.Checked = True
-                    excel.Checked = True
-                    anw.Checked = True
+                    ex2013.Checked = True
                 End If
             Catch Ex As Exception
             End Try
