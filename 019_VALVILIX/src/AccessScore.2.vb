@@ -85,10 +85,11 @@ Partial Public Class AccessScore
                         obj = row.openrecordset
                         row.close()
                         ' MoveLast then MoveFirst makes DAO's RecordCount cover every row and puts
-                        ' the cursor back on the first one. On an empty recordset MoveLast raises
-                        ' an error, which is logged and gives Nothing.
-                        obj.movelast()
-                        obj.movefirst()
+                        ' the cursor back on the first one. An empty recordset is returned as it is.
+                        If Not obj.EOF Then
+                            obj.movelast()
+                            obj.movefirst()
+                        End If
                     Case Else
                         obj = row
                 End Select
