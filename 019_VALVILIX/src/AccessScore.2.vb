@@ -174,9 +174,13 @@ Partial Public Class AccessScore
                     ' objSub names a column whose Value is itself a recordset, whose fields are
                     ' indexed by ordinal. If objName has no "select", the result is Nothing and
                     ' nothing is logged.
-                    row = rs(objSub).Value.Fields(Convert.ToInt32(objSubName))
+                    If rs.EOF Then
+                        rs.Close()
+                    Else
+                        row = rs(objSub).Value.Fields(Convert.ToInt32(objSubName))
 
-                    obj = row
+                        obj = row
+                    End If
                 End If
             ElseIf objType = 11 Then
                 obj = ac.CurrentProject.ImportExportSpecifications.Item(Convert.ToInt32(objName))
