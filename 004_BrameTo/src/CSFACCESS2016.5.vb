@@ -306,7 +306,7 @@ Partial Public Class CSFACCESS2016
                     Dim propertyChk As String = CStr(i) + "," + objSub + "," + propertyName + "," + strName(i)
                     Dim co1 = getControl(co, propertyChk)
                     If co1 Is Nothing Then
-                        _Log.WriteLine("error" & num & objName & "，因為找不到" & strName(4) & strName(1))
+                        _Log.WriteLine("error" & num & objName & "，因為找不到" & strName(i))
                         Return False
                     End If
                     ileft(i) = co1.left
@@ -329,7 +329,7 @@ Partial Public Class CSFACCESS2016
                     Dim propertyChk As String = CStr(i) + "," + objSub + "," + propertyName + "," + strName(i)
                     Dim co1 = getControl(co, propertyChk)
                     If co1 Is Nothing Then
-                        _Log.WriteLine("error" & num & objName & "，因為找不到" & strName(4) & strName(1))
+                        _Log.WriteLine("error" & num & objName & "，因為找不到" & strName(i))
                         Return False
                     End If
                     itop(i) = co1.top
