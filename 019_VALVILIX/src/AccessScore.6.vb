@@ -289,7 +289,7 @@ Partial Public Class AccessScore
                     Dim ctrl_X = getControl(sign, strsand)
                     If ctrl_X Is Nothing Then
                         pass = False
-                        Call _Log.WriteLine("error" & num & objName & "，因為找不到" & arrobjSubName(4) & arrobjSubName(1))
+                        Call _Log.WriteLine("error" & num & objName & "，因為找不到" & arrobjSubName(i))
                         Return False
                     End If
 
