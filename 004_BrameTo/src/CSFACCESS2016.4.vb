@@ -414,6 +414,12 @@ object1:
 
         Catch ex As Exception
             _Log.WriteLine(num & " error =>" & ex.Message)
+            Try
+                _ac2.DoCmd.Close(AcObjectType.acTable, objName, AcCloseSave.acSaveNo)
+            Catch exClose As Exception
+                _Log.WriteLine(num & " error =>" & exClose.Message)
+            End Try
+            _ac2.Visible = False
         End Try
 
     End Function
