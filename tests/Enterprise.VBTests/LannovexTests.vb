@@ -268,4 +268,31 @@ Public Class LannovexTests
         Assert.False(File.Exists(Path.Combine(job.StuDir, "Score.txt")))
         Assert.Equal(0, job.Rows("TQCscore.mdb", "SELECT * FROM STD_Score").Rows.Count)
     End Sub
+
+    <Fact>
+    Public Sub Access_N_Mode26_TheSettingMustHoldTheExpectedValue()
+        Dim job As New Job("AC102", "AC2016")
+        Sqlite(Path.Combine(job.AnsDir, "ACA02.accdb"), "CREATE TABLE Score (ID INTEGER PRIMARY KEY, Grade TEXT(20));")
+        job.Key("ACA02", "ACA02.accdb",
+                "1|1|3|26|1|Score|field|Grade|Size|20",
+                "1|2|2|26|1|Score|field|Grade|Size|10")
+        Sqlite(Path.Combine(job.StuDir, "ACA02.accdb"), "CREATE TABLE Score (ID INTEGER PRIMARY KEY, Grade TEXT(10));")
+
+        job.Run("N", "ACCESS2016", "", "102", "ClassA")
+
+        Assert.Contains("本題原始配分:5，實得總分為2", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
+    End Sub
+
+    <Fact>
+    Public Sub Access_N_TheRecordsetOfAnEmptyTableCounts0Records()
+        Dim job As New Job("AC103", "AC2016")
+        For Each db As String In {Path.Combine(job.AnsDir, "ACA03.accdb"), Path.Combine(job.StuDir, "ACA03.accdb")}
+            Sqlite(db, "CREATE TABLE Score (ID INTEGER PRIMARY KEY, Grade TEXT(10));")
+        Next
+        job.Key("ACA03", "ACA03.accdb", "1|1|3|1|2|Score|recordset||RecordCount")
+
+        job.Run("N", "ACCESS2016", "", "103", "ClassA")
+
+        Assert.Contains("本題原始配分:3，實得總分為3", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
+    End Sub
 End Class
