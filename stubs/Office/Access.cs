@@ -196,8 +196,9 @@ namespace Microsoft.Office.Interop.Access.Dao
 
         public Recordset OpenRecordset(string Name, object Type = null, object Options = null, object LockEdit = null)
         {
-            string sql = Name.TrimStart().StartsWith("select", StringComparison.OrdinalIgnoreCase) ? Name : "SELECT * FROM [" + Name + "]";
-            return new Recordset(Query(sql));
+            bool select = Name.TrimStart().StartsWith("select", StringComparison.OrdinalIgnoreCase);
+            // A table opens as a table-type recordset, a select as a dynaset.
+            return new Recordset(Query(select ? Name : "SELECT * FROM [" + Name + "]"), select);
         }
 
         public void Execute(string Query, object Options = null)
@@ -341,7 +342,7 @@ namespace Microsoft.Office.Interop.Access.Dao
             }
         }
         public DaoCollection<Field> Parameters { get { return new DaoCollection<Field>(); } }
-        public Recordset OpenRecordset(object Type = null, object Options = null) { return _db.OpenRecordset(Name); }
+        public Recordset OpenRecordset(object Type = null, object Options = null) { return _db.OpenRecordset("SELECT * FROM [" + Name + "]"); }
         public Properties Properties { get { return new Properties(this); } }
     }
 
@@ -354,26 +355,29 @@ namespace Microsoft.Office.Interop.Access.Dao
         public DaoCollection<Field> Fields { get; set; }
     }
 
-    /// <summary>The rows a query returned, with DAO's cursor (EOF, BOF, Move...).</summary>
+    /// <summary>The rows a query returned, with DAO's cursor (EOF, BOF, Move...). As in DAO, a dynaset's
+    /// RecordCount counts only the records visited so far (all of them after MoveLast).</summary>
     public class Recordset : OfficeObject, System.Collections.IEnumerable
     {
         readonly DataTable _t;
-        int _pos;
-        public Recordset(DataTable t) { _t = t; }
+        readonly bool _dynaset;
+        int _pos, _seen;
+        public Recordset(DataTable t, bool dynaset = false) { _t = t; _dynaset = dynaset; _seen = Math.Min(1, t.Rows.Count); }
 
         public bool EOF { get { return _pos >= _t.Rows.Count; } }
         public bool BOF { get { return _pos < 0 || _t.Rows.Count == 0; } }
-        public int RecordCount { get { return _t.Rows.Count; } }
+        public int RecordCount { get { return _dynaset ? _seen : _t.Rows.Count; } }
         public int AbsolutePosition { get { return _pos; } }
-        public void MoveFirst() { _pos = 0; }
-        public void MoveLast() { if (_t.Rows.Count == 0) throw new InvalidOperationException("No current record."); _pos = _t.Rows.Count - 1; }
-        public void MoveNext() { _pos++; }
-        public void MovePrevious() { _pos--; }
-        public void Move(int Rows) { _pos += Rows; }
+        void At(int pos) { _pos = pos; _seen = Math.Max(_seen, Math.Min(pos + 1, _t.Rows.Count)); }
+        public void MoveFirst() { At(0); }
+        public void MoveLast() { if (_t.Rows.Count == 0) throw new InvalidOperationException("No current record."); At(_t.Rows.Count - 1); }
+        public void MoveNext() { At(_pos + 1); }
+        public void MovePrevious() { At(_pos - 1); }
+        public void Move(int Rows) { At(_pos + Rows); }
         public void Close() { }
         public int State { get { return 1; } }
         public object CursorLocation { get; set; }
-        public Recordset OpenRecordset(object Type = null, object Options = null) { return new Recordset(_t); }
+        public Recordset OpenRecordset(object Type = null, object Options = null) { return new Recordset(_t, true); }
 
         public DaoCollection<Field> Fields
         {
