@@ -391,9 +391,9 @@ namespace Microsoft.Office.Interop.Access.Dao
             }
         }
 
-        /// <summary>rs("name") or rs(0) is the field's value in the current record.</summary>
+        /// <summary>rs("name") or rs(0) is the field of the current record, as DAO's default member Fields gives it.</summary>
         [IndexerName("Item")]
-        public object this[object index] { get { return ((Field)Fields[index]).Value; } }
+        public object this[object index] { get { return Fields[index]; } }
         public System.Collections.IEnumerator GetEnumerator() { return Fields.GetEnumerator(); }
     }
 }
