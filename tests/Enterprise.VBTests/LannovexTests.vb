@@ -295,4 +295,19 @@ Public Class LannovexTests
 
         Assert.Contains("本題原始配分:3，實得總分為3", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
     End Sub
+
+    <Fact>
+    Public Sub Access_N_Mode3_TheRowFoundMustBeTheOnlyOneOfItsKey()
+        Dim job As New Job("AC104", "AC2016")
+        Dim table As String = "CREATE TABLE Score (ID INTEGER PRIMARY KEY, Name TEXT(10), Grade TEXT(1)); INSERT INTO Score VALUES (1, 'Amy', 'A'), (2, 'Bob', 'B');"
+        Sqlite(Path.Combine(job.AnsDir, "ACA04.accdb"), table)
+        job.Key("ACA04", "ACA04.accdb",
+                "1|1|3|3|1|Score|Name|Amy|Grade",
+                "1|2|2|3|1|Score|Name|Bob|Grade")
+        Sqlite(Path.Combine(job.StuDir, "ACA04.accdb"), table & " INSERT INTO Score VALUES (3, 'Amy', 'A');")
+
+        job.Run("N", "ACCESS2016", "", "104", "ClassA")
+
+        Assert.Contains("本題原始配分:5，實得總分為2", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
+    End Sub
 End Class

@@ -184,4 +184,23 @@ Public Class ValvilixRunTests
         Assert.Contains("第2題:分數欄位型態錯誤", Text("T3Oascore.log"))
         Assert.Equal("EP01|E001|A123|1|8|Y" & vbLf, Rows("Temp/ans.mdb", "select * from OAANS"))
     End Sub
+
+    <Fact>
+    Public Sub Access_Y_Mode3_TheRowFoundMustBeTheOnlyOneOfItsKey()
+        For Each db In {Path.Combine(_dir, "ACA01.accdb"), Path.Combine(_dir, "cand", "ACA01.accdb")}
+            IO.File.WriteAllBytes(db, {})
+            Using cn As New Jet.JetConnection("Data Source=" & db)
+                cn.Open()
+                Dim cmd = cn.CreateCommand()
+                cmd.CommandText = "CREATE TABLE Students (ID INTEGER PRIMARY KEY, Name TEXT(50), Score INTEGER); INSERT INTO Students VALUES (1, 'Amy', 90), (2, 'Bob', 80)" & If(db.Contains("cand"), ", (3, 'Amy', 90)", "")
+                cmd.ExecuteNonQuery()
+            End Using
+        Next
+        MakeKey("ACA01.ans", Path.Combine(_dir, "ACA01.accdb"), "ACA01.accd_", "Amy重複|1|4|3|1|Students|Name|Amy|Score", "Bob分數錯誤|2|6|3|1|Students|Name|Bob|Score")
+
+        Run("Y|A123|Amy|Access|P1|1|" & _dir & "/keys/|" & _dir & "/cand/|20|EP01|E001")
+
+        Assert.Contains("第1題:Amy重複", Text("T3Oascore.log"))
+        Assert.Contains("第2題:設定正確，得6分", Text("T3Oascore.log"))
+    End Sub
 End Class
