@@ -20,9 +20,9 @@ Partial Public Class CSFACCESS2016
                 ' 109 and 100 are the Access codes for text box and label. No other type is ever
                 ' matched.
                 If ctrlType = 109 Then
-                    ' Text boxes match on their value, ignoring case and every space, so "Total
-                    ' Sum" matches "totalsum".
-                    If Replace(rpt.controls(j).value.tolower, " ", "") = Replace(arr(1).ToLower, " ", "") Then
+                    ' Text boxes match on their control source, ignoring case and every space, so
+                    ' "=[a] + [b]" matches "=[a]+[b]".
+                    If Replace(rpt.controls(j).controlsource.tolower, " ", "") = Replace(arr(1).ToLower, " ", "") Then
 
                         result = rpt.controls(j)
                         Exit For
