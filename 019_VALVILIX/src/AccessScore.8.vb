@@ -311,10 +311,9 @@ Partial Public Class AccessScore
             End If
 
             Dim t2 As String = _StrScore(9)
-            ' Only a comma-separated expected list is tested term by term. Without a comma, the
-            ' list is built from res itself.
+            ' Without a comma, the whole expected text is the one term tested.
             If t2.IndexOf(",") = -1 Then
-                t2 = res & ","
+                t2 = t2 & ","
             End If
             Dim StrScore() As String = t2.ToLower.Split(",")
             Dim arr() As String
