@@ -129,8 +129,14 @@ Partial Public Class AccessScore
         Try
             ' DAO databases are released before Access quits, and collection runs before the
             ' deletes so no handle keeps the files locked.
-            _db1.Close()
-            _db2.Close()
+            Try
+                _db1.Close()
+            Catch
+            End Try
+            Try
+                _db2.Close()
+            Catch
+            End Try
             System.Runtime.InteropServices.Marshal.ReleaseComObject(_db1)
             System.Runtime.InteropServices.Marshal.ReleaseComObject(_db2)
             _ac1.CloseCurrentDatabase()
