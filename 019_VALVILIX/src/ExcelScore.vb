@@ -560,20 +560,20 @@ NextLine:
     Public Function getCells(ByVal src As String) As Integer
         Dim v1 As Integer = Nothing
         Dim ii() As String = src.Split(":")
-        ' Only the first character is read as the column, so both ends must use a one-letter
-        ' column. Example: "B1:C3" gives 2 columns × 3 rows = 6, and "A1:A5" gives 5.
-        Dim t1 As String = ii(0).Substring(0, 1)
-        Dim t2 As String = ii(1).Substring(0, 1)
+        ' The letters before the row number are the column, one or more of them. Example:
+        ' "B1:C3" gives 2 columns × 3 rows = 6, "A1:A5" gives 5 and "Z1:AB2" gives 3 × 2 = 6.
+        Dim t1 As String = ii(0).TrimEnd("0123456789".ToCharArray)
+        Dim t2 As String = ii(1).TrimEnd("0123456789".ToCharArray)
 
         If t1 = t2 Then
-            v1 = Convert.ToInt32(ii(1).Substring(1)) - Convert.ToInt32(ii(0).Substring(1)) + 1
+            v1 = Convert.ToInt32(ii(1).Substring(t2.Length)) - Convert.ToInt32(ii(0).Substring(t1.Length)) + 1
         Else
             Dim span1, span2 As Integer
-            span1 = Asc(t2.ToLower) - Asc(t1.ToLower) + 1
+            span1 = colNum(t2) - colNum(t1) + 1
             If span1 < 0 Then
                 span1 = 0 - span1
             End If
-            span2 = Convert.ToInt32(ii(1).Substring(1)) - Convert.ToInt32(ii(0).Substring(1)) + 1
+            span2 = Convert.ToInt32(ii(1).Substring(t2.Length)) - Convert.ToInt32(ii(0).Substring(t1.Length)) + 1
             If span2 < 0 Then
                 span2 = 0 - span2
             End If
@@ -581,6 +581,13 @@ NextLine:
         End If
         If v1 < 0 Then v1 = 0 - v1
         Return v1
+    End Function
+    Private Function colNum(ByVal c As String) As Integer
+        Dim n As Integer = 0
+        For Each ch As Char In c.ToLower
+            n = n * 26 + (Asc(ch) - Asc("a"c) + 1)
+        Next
+        Return n
     End Function
     Public Sub closeWorkbook()
         Dim i As Integer = 0
