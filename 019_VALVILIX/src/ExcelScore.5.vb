@@ -129,24 +129,25 @@ Partial Public Class ExcelScore
             Dim chartObj1 = _ex.Workbooks(xlFileFrom).Sheets(sheetName).Shapes
             Dim chartObj2 = _ex.Workbooks(xlFileTos).Sheets(sheetName).Shapes
 
-            ' cellAddress is "row:…,column:…", and only the number before each ":" is read.
-            ' For example, "3:9,2:5" checks shapes from row 3 and column 2 onward.
+            ' cellAddress is "row:…,column:…", each part "from:to". For example, "3:9,2:5"
+            ' checks shapes whose top-left cell lies in rows 3 to 9 and columns 2 to 5.
             Dim b() As String = cellAddress.Split(",")
             Dim c As String = b(0)
             Dim cc As String = b(1)
             Dim aa() As String = b(0).Split(":")
             Dim ba() As String = b(1).Split(":")
             Dim xx As Integer = Convert.ToInt32(aa(0))
-            Dim bx As Integer = Convert.ToInt32(aa(0))
+            Dim bx As Integer = Convert.ToInt32(aa(1))
 
             Dim yy As Integer = Convert.ToInt32(ba(0))
-            Dim by As Integer = Convert.ToInt32(ba(0))
+            Dim by As Integer = Convert.ToInt32(ba(1))
 
-            ' Only shapes in the "xxxx" workbook at or beyond the start cell are checked. Each
+            ' Only shapes in the "xxxx" workbook inside that block are checked. Each
             ' needs a shape in _currentFile with an equal property value and the same top-left
             ' and bottom-right cells.
             For Each co As Object In chartObj2
-                If Convert.ToInt32(co.TopLeftCell.Row) >= xx And Convert.ToInt32(co.TopLeftCell.Column) >= yy Then
+                If Convert.ToInt32(co.TopLeftCell.Row) >= xx And Convert.ToInt32(co.TopLeftCell.Column) >= yy _
+                And Convert.ToInt32(co.TopLeftCell.Row) <= bx And Convert.ToInt32(co.TopLeftCell.Column) <= by Then
 
 
                     Dim value1 As String = (Microsoft.VisualBasic.CallByName(co, propertyName, CallType.Get)).ToString
