@@ -29,7 +29,7 @@ Partial Public Class CSFEXCEL2016
                     ' row.
                     For I = 1 To shtCmt.count
                         With shtCmt.cells(I)
-                            If .value = "" Then
+                            If Convert.ToString(.value) = "" Then
                                 bRes = False
                                 _Log.WriteLine("error" & num & _
                                                 objectStr & "." & propertyName & _
@@ -103,8 +103,8 @@ Partial Public Class CSFEXCEL2016
                             _Log.WriteLine("error" & num & _
                                             objectStr & "." & propertyName & _
                                             "=" & utility.get_obj_attribute_txt("item_exel", "has_image", 0) & " ; " & _
-                                             objectStr & "." & shtCmt3.Row & ":" & _
-                                             shtCmt3.Column & "=" & utility.get_obj_attribute_txt("item_exel", "has_image", 0))
+                                             objectStr & "." & shtCmt3.cells(I).Row & ":" & _
+                                             shtCmt3.cells(I).Column & "=" & utility.get_obj_attribute_txt("item_exel", "has_image", 0))
                             Return bRes
                         End If
                     Next
