@@ -244,7 +244,9 @@ namespace Microsoft.Office.Interop.Excel
             }
             foreach (TableDefinitionPart tp in part.TableDefinitionParts)
                 ListObjects.Add(new ListObject { Name = tp.Table.DisplayName, DisplayName = tp.Table.DisplayName, Parent = this,
-                    TableStyle = tp.Table.TableStyleInfo == null ? "" : (string)tp.Table.TableStyleInfo.Name, RangeAddress = tp.Table.Reference });
+                    TableStyle = tp.Table.TableStyleInfo == null ? "" : (string)tp.Table.TableStyleInfo.Name, RangeAddress = tp.Table.Reference,
+                    ShowTableStyleRowStripes = tp.Table.TableStyleInfo != null && tp.Table.TableStyleInfo.ShowRowStripes != null && tp.Table.TableStyleInfo.ShowRowStripes.Value,
+                    ShowTableStyleColumnStripes = tp.Table.TableStyleInfo != null && tp.Table.TableStyleInfo.ShowColumnStripes != null && tp.Table.TableStyleInfo.ShowColumnStripes.Value });
             if (part.DrawingsPart != null)
                 foreach (var anchor in part.DrawingsPart.WorksheetDrawing.Elements().Where(e => e is XDR.TwoCellAnchor || e is XDR.OneCellAnchor || e is XDR.AbsoluteAnchor))
                 {
@@ -637,6 +639,8 @@ namespace Microsoft.Office.Interop.Excel
         public string Name { get; set; }
         public string DisplayName { get; set; }
         public object TableStyle { get; set; }
+        public bool ShowTableStyleRowStripes { get; set; }
+        public bool ShowTableStyleColumnStripes { get; set; }
         internal string RangeAddress;
         public Range Range { get { return new Range((Worksheet)Parent, RangeAddress); } }
     }
