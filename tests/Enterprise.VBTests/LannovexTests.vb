@@ -310,4 +310,16 @@ Public Class LannovexTests
 
         Assert.Contains("本題原始配分:5，實得總分為2", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
     End Sub
+
+    <Fact>
+    Public Sub Excel_N_ARangeReachingTwoLetterColumnsIsComparedCellByCell()
+        Dim job As New Job("EX103", "EX2016")
+        MakeXlsx(Path.Combine(job.AnsDir, "EXA03.xlsx"), "Total", "SUM(1,2)")
+        job.Key("EXA03", "EXA03.xlsx", "1|1|3|1|1|Sheet1|A1:AB2|cell|Value", "1|2|2|1|1|Sheet1|Z1:AA2|cell|Value")
+        MakeXlsx(Path.Combine(job.StuDir, "EXA03.xlsx"), "Total", "1+2")
+
+        job.Run("N", "EXCEL2016", "", "103", "ClassA")
+
+        Assert.Contains("本題原始配分:5，實得總分為5", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
+    End Sub
 End Class

@@ -77,7 +77,8 @@ Public Class ValvilixRunTests
         Return IO.File.ReadAllText(Path.Combine(_dir, file))
     End Function
 
-    Private Shared Sub Workbook(ByVal file As String, ByVal a1 As String, ByVal a2 As Double)
+    ''' <summary>A1 and A2 of Sheet1; with table, A1:A2 is a table of that style.</summary>
+    Private Shared Sub Workbook(ByVal file As String, ByVal a1 As String, ByVal a2 As Double, Optional ByVal table As S.TableStyleInfo = Nothing)
         Using doc = SpreadsheetDocument.Create(file, SpreadsheetDocumentType.Workbook)
             Dim wb = doc.AddWorkbookPart()
             wb.Workbook = New S.Workbook()
@@ -85,6 +86,11 @@ Public Class ValvilixRunTests
             ws.Worksheet = New S.Worksheet(New S.SheetData(
                 New S.Row(New S.Cell With {.CellReference = "A1", .DataType = S.CellValues.InlineString, .InlineString = New S.InlineString(New S.Text(a1))}) With {.RowIndex = 1UI},
                 New S.Row(New S.Cell With {.CellReference = "A2", .CellValue = New S.CellValue(a2.ToString())}) With {.RowIndex = 2UI}))
+            If table IsNot Nothing Then
+                Dim tp = ws.AddNewPart(Of TableDefinitionPart)()
+                tp.Table = New S.Table(New S.TableColumns(New S.TableColumn With {.Id = 1UI, .Name = a1}) With {.Count = 1UI}, table) With {.Id = 1UI, .Name = "Table1", .DisplayName = "Table1", .Reference = "A1:A2"}
+                ws.Worksheet.Append(New S.TableParts(New S.TablePart With {.Id = ws.GetIdOfPart(tp)}) With {.Count = 1UI})
+            End If
             wb.Workbook.AppendChild(New S.Sheets(New S.Sheet With {.Id = wb.GetIdOfPart(ws), .SheetId = 1UI, .Name = "Sheet1"}))
         End Using
     End Sub
@@ -202,5 +208,23 @@ Public Class ValvilixRunTests
 
         Assert.Contains("第1題:Amy重複", Text("T3Oascore.log"))
         Assert.Contains("第2題:設定正確，得6分", Text("T3Oascore.log"))
+    End Sub
+
+    <Fact>
+    Public Sub Excel_Y_KeywordsDataInARangeTwoLetterColumnsAndTableBandsAreScored()
+        Dim bands = Function(rows As Boolean) New S.TableStyleInfo With {.Name = "TableStyleMedium2", .ShowRowStripes = rows, .ShowColumnStripes = True}
+        Workbook(Path.Combine(_dir, "EXA01.xlsx"), "Total", 5, bands(False))
+        MakeKey("EXA01.ans", Path.Combine(_dir, "EXA01.xlsx"), "EXA01.xls_",
+                "關鍵字錯誤|1|1|2|1|Sheet1|A1|儲存格|資料|EXA01.xlsx|Total", "無資料|2|2|3|1|Sheet1|A1:A2|儲存格|有資料",
+                "範圍錯誤|3|3|1|1|Sheet1|A1:AB2|儲存格|資料", "帶狀欄錯誤|4|4|1|1|Sheet1|1|table|帶狀欄")
+        Workbook(Path.Combine(_dir, "cand", "EXA01.xlsx"), "Total", 5, bands(True))
+
+        Run("Y|A123|Amy|Excel|P1|1|" & _dir & "/keys/|" & _dir & "/cand/|10|EP01|E001")
+
+        ' A single keyword, a number in a range, columns up to AB and banded columns (on in both; banded rows are not).
+        For i As Integer = 1 To 4
+            Assert.Contains("第" & i & "題:設定正確", Text("T3Oascore.log"))
+        Next
+        Assert.Equal("EP01|E001|A123|1|10|Y" & vbLf, Rows("Temp/ans.mdb", "select * from OAANS"))
     End Sub
 End Class
