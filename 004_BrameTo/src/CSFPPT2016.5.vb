@@ -150,12 +150,13 @@ Partial Public Class CSFPPT2016
                         Dim o As Object = _pt.Presentations.Item(nPPTIndex).SlideMaster.CustomLayouts
                         For i As Integer = 1 To o.Count
                             Dim s As String = o(i).Name
-                            ' This is a prefix match on the layout name, and there is no Exit For.
-                            ' When several layouts start with the given text, the one at the
-                            ' highest position wins. The other -2 branches use exact equality and
-                            ' stop at the first match.
+                            ' This is a prefix match on the layout name. A layout whose name
+                            ' equals the given text wins and stops the search; otherwise, when
+                            ' several layouts start with it, the one at the highest position wins.
+                            ' The other -2 branches use exact equality and stop at the first match.
                             If s.IndexOf(v1) = 0 Then
                                 obj = _pt.Presentations.Item(nPPTIndex).SlideMaster.CustomLayouts.Item(i)
+                                If s = v1 Then Exit For
                             End If
                         Next
                     End If
@@ -497,11 +498,9 @@ Partial Public Class CSFPPT2016
                             Case "互動順序1"
                                 Dim vv() As String = _StrScore(6).Split(",")
                                 Dim v5 As Object
-                                ' Exit For below leaves only the inner loop, so the outer loop
-                                ' keeps scanning later sequences and a match there overwrites v5.
-                                ' The result is the first matching effect of the last sequence
-                                ' that has one. Matching is by substring: the shape name only has
-                                ' to contain objData.
+                                ' The scan stops at the first matching effect of the first
+                                ' sequence that has one. Matching is by substring: the shape name
+                                ' only has to contain objData.
                                 For i As Integer = 1 To _pt.Presentations.Item(nPPTIndex).Slides(Convert.ToInt32(objIndex)).TimeLine.InteractiveSequences.Count
                                     For j As Integer = 1 To _pt.Presentations.Item(nPPTIndex).Slides(Convert.ToInt32(objIndex)).TimeLine.InteractiveSequences.Item(i).Count
                                         If _pt.Presentations.Item(nPPTIndex).Slides(Convert.ToInt32(objIndex)).TimeLine.InteractiveSequences.Item(i).Item(j).Shape.Name.IndexOf(objData) > -1 Then
@@ -509,10 +508,11 @@ Partial Public Class CSFPPT2016
                                             Exit For
                                         End If
                                     Next
+                                    If v5 IsNot Nothing Then Exit For
                                 Next
                                 Select Case v1(1)
                                     Case "物件"
-                                        obj = v5.Item(Convert.ToInt32(_StrScore(8)))
+                                        obj = v5
                                     Case "觸發來源"
                                         obj = v5.Timing.TriggerShape
                                     Case "觸發"
@@ -616,7 +616,7 @@ Partial Public Class CSFPPT2016
                                     Case "Art節點填滿前景"
                                         obj = o.SmartArt.Nodes(Convert.ToInt32(_StrScore(8))).Shapes.Fill.ForeColor
                                     Case "Art節點填滿背景"
-                                        obj = o.SmartArt.Nodes(Convert.ToInt32(_StrScore(8))).Shapes.Fill.ForeColor
+                                        obj = o.SmartArt.Nodes(Convert.ToInt32(_StrScore(8))).Shapes.Fill.BackColor
                                     Case Else
                                 End Select
                             Case "放映設定1"
