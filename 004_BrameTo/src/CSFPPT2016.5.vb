@@ -786,9 +786,9 @@ Partial Public Class CSFPPT2016
                             Dim s_objProName As String = _StrScore(iNo), sValue2 As String = "", sValue1 As String = ""
 
                             If s_objProName = "按下滑鼠" = False Then
-                                sValue2 = get_value(o2) : sValue1 = get_value(o1)
+                                propertyName = getPropertyName(s_objProName) : sValue2 = get_value(o2) : sValue1 = get_value(o1)
                             Else
-                                s_objProName = "動作" : sValue2 = get_value(o2) : sValue1 = get_value(o1)
+                                s_objProName = "動作" : propertyName = getPropertyName(s_objProName) : sValue2 = get_value(o2) : sValue1 = get_value(o1)
                             End If
 
                             ' Position and size allow 2 units either way, so an expected 100
@@ -896,6 +896,7 @@ Partial Public Class CSFPPT2016
 
     Public Function Compare4(ByVal sFile As String, ByVal jpg As String) As Boolean
         Compare4 = False
+        Dim sr As StreamReader = Nothing, JpgStr As StreamReader = Nothing
         Try
 
             ' The passed file name never takes effect; _sPptxFile is always read.
@@ -906,8 +907,8 @@ Partial Public Class CSFPPT2016
             ' Replace changes every ".pptx" in the name, not only the extension.
             sFile = sFile.Replace(".pptx", ".abcd")
 
-            Dim sr As New StreamReader(File.Open(_sPptxPath & sFile, FileMode.Open))
-            Dim JpgStr As New StreamReader(File.Open(_aPptxPath & jpg, FileMode.Open))
+            sr = New StreamReader(File.Open(_sPptxPath & sFile, FileMode.Open))
+            JpgStr = New StreamReader(File.Open(_aPptxPath & jpg, FileMode.Open))
             Dim NstrCotent As String = sr.ReadToEnd(), istr As String = JpgStr.ReadToEnd
             ' For either extension the first four characters are dropped. Text shorter than four
             ' characters makes Substring throw, which is logged as an error.
@@ -931,6 +932,8 @@ Partial Public Class CSFPPT2016
                 _Log.WriteLine(num & " error =>找不到" & jpg)
             End If
         Catch ex As Exception
+            If JpgStr IsNot Nothing Then JpgStr.Close()
+            If sr IsNot Nothing Then sr.Close()
             _Log.WriteLine(num & " error =>" & ex.Message)
             Return False
         End Try
