@@ -996,8 +996,10 @@ Partial Public Class CSFPPT2016
             found = False
             For j1 = 0 To files2.Length - 1
                 Dim s2 As String = files2(j1).Name
-                found = True
-                Exit For
+                If String.Equals(s1, s2, StringComparison.OrdinalIgnoreCase) Then
+                    found = True
+                    Exit For
+                End If
 
             Next j1
             If found <> True Then
