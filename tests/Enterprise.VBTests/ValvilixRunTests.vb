@@ -227,4 +227,40 @@ Public Class ValvilixRunTests
         Next
         Assert.Equal("EP01|E001|A123|1|10|Y" & vbLf, Rows("Temp/ans.mdb", "select * from OAANS"))
     End Sub
+
+    ''' <summary>One slide with a shape of the given name and alternative text "logo"; the slide master's title reads as PowerPoint's does.</summary>
+    Private Shared Sub LogoSlide(ByVal file As String, ByVal name As String)
+        Using doc = PresentationDocument.Create(file, PresentationDocumentType.Presentation)
+            Dim pp = doc.AddPresentationPart()
+            pp.Presentation = New P.Presentation()
+            pp.AddNewPart(Of SlideMasterPart)().SlideMaster = New P.SlideMaster(New P.CommonSlideData(New P.ShapeTree(
+                New P.Shape(New P.NonVisualShapeProperties(New P.NonVisualDrawingProperties With {.Id = 2UI, .Name = "Title 1"}, New P.NonVisualShapeDrawingProperties(), New P.ApplicationNonVisualDrawingProperties()),
+                            New P.ShapeProperties(), New P.TextBody(New A.BodyProperties(), New A.Paragraph(New A.Run(New A.Text("Click to edit Master title style"))))))))
+            Dim sp = pp.AddNewPart(Of SlidePart)()
+            sp.Slide = New P.Slide(New P.CommonSlideData(New P.ShapeTree(
+                New P.Shape(New P.NonVisualShapeProperties(New P.NonVisualDrawingProperties With {.Id = 2UI, .Name = name, .Description = "logo"}, New P.NonVisualShapeDrawingProperties(), New P.ApplicationNonVisualDrawingProperties()),
+                            New P.ShapeProperties(New A.Transform2D(New A.Offset With {.X = 0, .Y = 0}, New A.Extents With {.Cx = 1270000, .Cy = 1270000}))))))
+            pp.Presentation.Append(New P.SlideIdList(New P.SlideId With {.Id = 256UI, .RelationshipId = pp.GetIdOfPart(sp)}), New P.SlideSize With {.Cx = 9144000, .Cy = 6858000})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PowerPoint_Y_FindsMasterTextInAnyCaseAndChecksEachPictureEntryAndEveryFile()
+        LogoSlide(Path.Combine(_dir, "PPA01.pptx"), "Logo")
+        MakeKey("PPA01.ans", Path.Combine(_dir, "PPA01.pptx"), "PPA01.ppt_",
+                "母片標題錯誤|1|5|1|-1|文字方塊,區域|Master title|資料", "圖片名稱錯誤|2|5|3|1|替代圖片|logo|寬度|名稱", "投影片圖檔錯誤|3|5|7|1|PPA01||")
+        LogoSlide(Path.Combine(_dir, "cand", "PPA01.pptx"), "Picture 2")
+        For Each png As String In {"keys/PPA01/Slide1.PNG", "keys/PPA01/Slide2.PNG", "cand/PPA01/Slide1.PNG"}
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(_dir, png)))
+            IO.File.WriteAllBytes(Path.Combine(_dir, png), {1})
+        Next
+
+        Run("Y|A123|Amy|PowerPoint|P1|1|" & _dir & "/keys/|" & _dir & "/cand/|15|EP01|E001")
+
+        ' The master title is searched by "Master title"; the picture has the right size but not the name; Slide2.PNG is missing.
+        Assert.Contains("第1題:設定正確，得5分", Text("T3Oascore.log"))
+        Assert.Contains("第2題:圖片名稱錯誤", Text("T3Oascore.log"))
+        Assert.Contains("第3題:投影片圖檔錯誤", Text("T3Oascore.log"))
+        Assert.Equal("EP01|E001|A123|1|5|Y" & vbLf, Rows("Temp/ans.mdb", "select * from OAANS"))
+    End Sub
 End Class
