@@ -167,6 +167,7 @@ Public Class mainForm
                     xScore.WriteLine("評分日期:" & Date.Today.ToString("yyyy/MM/dd"))
 
                     Dim WordStack As WordScore = New WordScore
+                    Try
 
                     WordStack.ansFile = ansFile
                     WordStack.aDocxPath = txtAnsFile.Text
@@ -176,8 +177,10 @@ Public Class mainForm
                     WordStack.execScore()
                     xScore.WriteLine(WordStack.outputStr)
                     xScore.WriteLine("本題原始配分:" & WordStack.eScore & "，實得總分為" & WordStack.Score)
-                    xScore.Close()
-                    WordStack.Close()
+                    Finally
+                        xScore.Close()
+                        WordStack.Close()
+                    End Try
 
                     Dim result = Shell("notepad.exe " & currentPath & "score.txt", AppWinStyle.NormalFocus)
 
@@ -191,6 +194,7 @@ Public Class mainForm
                     xScore.WriteLine("本次評分題號：PowerPoint 2010 第 " & num2.Value.ToString("00") & num1.Value.ToString("00") & " 題")
                     xScore.WriteLine("評分日期:" & Date.Today.ToString("yyyy/MM/dd"))
                     Dim pptStack As PPTScore = New PPTScore
+                    Try
                     pptStack.aPptxPath = txtAnsFile.Text
                     pptStack.sPptxPath = txtScoreFile.Text
                     pptStack.sPptxFile = sourceFile
@@ -199,8 +203,10 @@ Public Class mainForm
                     pptStack.execScore()
                     xScore.WriteLine(pptStack.outputStr)
                     xScore.WriteLine("本題原始配分:" & pptStack.eScore & "，實得總分為" & pptStack.Score)
-                    xScore.Close()
-                    pptStack.Close()
+                    Finally
+                        xScore.Close()
+                        pptStack.Close()
+                    End Try
                     Dim result = Shell("notepad.exe " & currentPath & "score.txt", AppWinStyle.NormalFocus)
 
                 End If
@@ -217,6 +223,7 @@ Public Class mainForm
                     xScore.WriteLine("評分日期:" & Date.Today.ToString("yyyy/MM/dd"))
 
                     Dim accessStack As AccessScore = New AccessScore
+                    Try
 
                     accessStack.sAcdbPath = txtScoreFile.Text
                     accessStack.aAcdbPath = txtAnsFile.Text
@@ -226,8 +233,10 @@ Public Class mainForm
                     accessStack.execScore()
                     xScore.WriteLine(accessStack.outputStr)
                     xScore.WriteLine("本題原始配分:" & accessStack.eScore & "，實得總分為" & accessStack.Score)
-                    xScore.Close()
-                    accessStack.Close()
+                    Finally
+                        xScore.Close()
+                        accessStack.Close()
+                    End Try
                     Dim result = Shell("notepad.exe " & currentPath & "score.txt", AppWinStyle.NormalFocus)
 
                 End If
