@@ -263,4 +263,30 @@ Public Class ValvilixRunTests
         Assert.Contains("第3題:投影片圖檔錯誤", Text("T3Oascore.log"))
         Assert.Equal("EP01|E001|A123|1|5|Y" & vbLf, Rows("Temp/ans.mdb", "select * from OAANS"))
     End Sub
+
+    <Fact>
+    Public Sub Y_TheLogNamesATwoDigitItemAsGiven()
+        Workbook(Path.Combine(_dir, "EXA12.xlsx"), "Total", 5)
+        MakeKey("EXA12.ans", Path.Combine(_dir, "EXA12.xlsx"), "EXA12.xls_", "標題錯誤|1|4|1|1|Sheet1|A1|儲存格|資料")
+        Workbook(Path.Combine(_dir, "cand", "EXA12.xlsx"), "Total", 5)
+
+        Run("Y|A123|Amy|Excel|P1|12|" & _dir & "/keys/|" & _dir & "/cand/|20|EP01|E001")
+
+        Assert.Contains(" EXA12 ", Text("T3Oascore.log"))
+    End Sub
+
+    <Fact>
+    Public Sub Y_WhenScoringThrowsTheLogKeepsWhatWasWritten()
+        Workbook(Path.Combine(_dir, "EXA01.xlsx"), "Total", 5)
+        MakeKey("EXA01.ans", Path.Combine(_dir, "EXA01.xlsx"), "EXA01.xls_", "標題錯誤|1|4|1|1|Sheet1|A1|儲存格|資料")
+        ' The candidate's file is empty: opening it throws.
+        IO.File.WriteAllBytes(Path.Combine(_dir, "cand", "EXA01.xlsx"), {})
+
+        Run("Y|A123|Amy|Excel|P1|1|" & _dir & "/keys/|" & _dir & "/cand/|20|EP01|E001", True)
+
+        Assert.Contains(" EXA01 ", Text("T3Oascore.log"))
+        Assert.Equal("", Rows("Temp/ans.mdb", "select * from OAANS"))
+        ' The scorer was closed: it removed the copy it made of the candidate's file.
+        Assert.False(IO.File.Exists(Path.Combine(_dir, "cand", "EXA01.abcd")))
+    End Sub
 End Class
