@@ -422,6 +422,7 @@ Module Module2
             Select Case getFirstStr
                 Case "W"
                     Dim wScore As New WordScore
+                    Try
                     wScore.ansFile = ansFile
                     wScore.aDocxPath = s(6)
                     wScore.sDocxPath = s(7)
@@ -457,7 +458,9 @@ Module Module2
                     End If
 
                     objStream.Close()
-                    wScore.Close()
+                    Finally
+                        wScore.Close()
+                    End Try
                     ' TryKill is retried with a short pause until the delete succeeds or the
                     ' attempts run out, so a file that stays locked is left in place.
                     If Dir(s(7) & "\" & "*.abcd") <> "" Then
@@ -469,6 +472,7 @@ Module Module2
                     End If
                 Case "E"
                     Dim eScore As New ExcelScore
+                    Try
                     eScore.ansFile = ansFile
                     eScore.aXlsxPath = s(6)
                     eScore.sXlsxPath = s(7)
@@ -496,9 +500,12 @@ Module Module2
                     End If
 
                     objStream.Close()
-                    eScore.Close()
+                    Finally
+                        eScore.Close()
+                    End Try
                 Case "P"
                     Dim pScore As New PPTScore
+                    Try
                     pScore.aPptxPath = s(6)
                     pScore.sPptxPath = s(7)
                     pScore.sPptxFile = sDocxFile
@@ -524,9 +531,12 @@ Module Module2
                         objStream.WriteLine(checkNum & "原始配分:" & pScore.eScore & "，實得總分為" & pScore.Score & "，經配分調整後實得總分為" & GetScore(Val(pScore.Score), Val(s(8)), Val(pScore.eScore)))
                     End If
                     objStream.Close()
-                    pScore.Close()
+                    Finally
+                        pScore.Close()
+                    End Try
                 Case "A"
                     Dim eScore As New AccessScore
+                    Try
                     eScore.aAcdbPath = s(6)
                     eScore.sAcdbPath = s(7)
                     eScore.sAcdbFile = sDocxFile
@@ -553,7 +563,9 @@ Module Module2
                     End If
 
                     objStream.Close()
-                    eScore.Close()
+                    Finally
+                        eScore.Close()
+                    End Try
             End Select
             ' Same cleanup for *.xxxx files left in the temporary folder AnsFilePath.
             If Dir(AnsFilePath & "\" & "*.xxxx") <> "" Then
