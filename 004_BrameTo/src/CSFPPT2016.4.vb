@@ -208,9 +208,8 @@ Partial Public Class CSFPPT2016
                     ll_shapescount = shape_tmp.Shapes.Count
                     For iIndex = 1 To ll_shapescount
                         If shape_tmp.Shapes(iIndex).HasTextFrame Then
-                            ' sText is trimmed but not lower-cased here, so it must already be
-                            ' lower case to match.
-                            If shape_tmp.Shapes(iIndex).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText.Trim) > -1 Then
+                            ' sText is trimmed and lower-cased before matching.
+                            If shape_tmp.Shapes(iIndex).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText.Trim.ToLower) > -1 Then
                                 rtnObj = shape_tmp.Shapes(iIndex)
                                 Return rtnObj
                             End If
@@ -221,9 +220,8 @@ Partial Public Class CSFPPT2016
                 Dim iShapeCount As Integer = _pt.Presentations(Convert.ToInt32(fileName)).SlideMaster.Shapes.Count
                 For iIndex = 1 To iShapeCount
                     If _pt.Presentations(Convert.ToInt32(fileName)).SlideMaster.Shapes(iIndex).HasTextFrame Then
-                        ' The shape text is lower-cased but sText is neither trimmed nor
-                        ' lower-cased, so sText must be lower case to match.
-                        If _pt.Presentations(Convert.ToInt32(fileName)).SlideMaster.Shapes(iIndex).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText) > -1 Then
+                        ' sText is lower-cased like the shape text, but not trimmed.
+                        If _pt.Presentations(Convert.ToInt32(fileName)).SlideMaster.Shapes(iIndex).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText.ToLower) > -1 Then
                             rtnObj = _pt.Presentations(Convert.ToInt32(fileName)).SlideMaster.Shapes(iIndex)
                             Return rtnObj
                         End If
