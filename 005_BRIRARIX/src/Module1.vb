@@ -515,7 +515,7 @@ Module Module1
             Cursor.Current = Cursors.Default
         Catch ex As Exception
             MessageBox.Show(ex.Message)
-            WriteErrorLog(ex, "GetScore()")
+            Throw
         End Try
     End Sub
 
