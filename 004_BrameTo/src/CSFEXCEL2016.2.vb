@@ -64,7 +64,7 @@ Partial Public Class CSFEXCEL2016
 
     End Function
 
-    Private Function colNum(c As String) As Integer
+    Public Shared Function colNum(c As String) As Integer
         Dim n As Integer = 0
         For Each ch As Char In c.ToLower
             n = n * 26 + (Asc(ch) - Asc("a"c) + 1)

@@ -569,7 +569,7 @@ NextLine:
             v1 = Convert.ToInt32(ii(1).Substring(t2.Length)) - Convert.ToInt32(ii(0).Substring(t1.Length)) + 1
         Else
             Dim span1, span2 As Integer
-            span1 = colNum(t2) - colNum(t1) + 1
+            span1 = BrameTo.CSFEXCEL2016.colNum(t2) - BrameTo.CSFEXCEL2016.colNum(t1) + 1
             If span1 < 0 Then
                 span1 = 0 - span1
             End If
@@ -581,13 +581,6 @@ NextLine:
         End If
         If v1 < 0 Then v1 = 0 - v1
         Return v1
-    End Function
-    Private Function colNum(ByVal c As String) As Integer
-        Dim n As Integer = 0
-        For Each ch As Char In c.ToLower
-            n = n * 26 + (Asc(ch) - Asc("a"c) + 1)
-        Next
-        Return n
     End Function
     Public Sub closeWorkbook()
         Dim i As Integer = 0
