@@ -249,9 +249,9 @@ Partial Public Class CSFEXCEL2016
                                         Case "border_right"
                                             _returnObject = tmpObject.borders(10)
                                         Case "in_hor_border"
-                                            _returnObject = tmpObject.borders(11)
-                                        Case "in_ver_border"
                                             _returnObject = tmpObject.borders(12)
+                                        Case "in_ver_border"
+                                            _returnObject = tmpObject.borders(11)
                                         Case "format_cal_condition"
                                             ' The FormatConditions keys from here on all index the
                                             ' condition by its 1-based position in _StrScore(9).
