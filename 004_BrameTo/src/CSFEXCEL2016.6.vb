@@ -356,7 +356,7 @@ Partial Public Class CSFEXCEL2016
                                         Case "page_field_range"
                                             _returnObject = objPivot.PageFields(Convert.ToInt32(_StrScore(_StrScore.Length - 1))).DataRange
                                         Case "border_right"
-                                            _returnObject = objPivot.borders(7)
+                                            _returnObject = objPivot.borders(10)
                                         Case "tabstyle"
                                             _returnObject = objPivot.TableStyle2
                                         Case "format_condition"
