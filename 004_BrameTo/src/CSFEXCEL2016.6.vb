@@ -625,7 +625,7 @@ Partial Public Class CSFEXCEL2016
                                         Case "evenpage_header"
                                             _returnObject = objPageSetup.EvenPage.LeftHeader
                                         Case "evenpage_centerheader"
-                                            _returnObject = objPageSetup.EvenPage.CenterFooter
+                                            _returnObject = objPageSetup.EvenPage.CenterHeader
                                         Case "page_rightheader"
                                             ' cellAdd is the page number whose header is read.
                                             _returnObject = objPageSetup.Pages.Item(Convert.ToInt32(cellAdd)).RightHeader
