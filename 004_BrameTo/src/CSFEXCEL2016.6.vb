@@ -577,7 +577,7 @@ Partial Public Class CSFEXCEL2016
                                         Case "slicers_style"
                                             _returnObject = objSlicerCache.Slicers(Convert.ToInt32(_StrScore(9))).Style
                                         Case "bottom_right"
-                                            _returnObject = objSlicerCache.BottomRightCell
+                                            _returnObject = objSlicerCache.Slicers(Convert.ToInt32(_StrScore(9))).Shape.BottomRightCell
                                         ' An unrecognised part returns the slicer cache itself.
                                         Case Else
                                             _returnObject = objSlicerCache
