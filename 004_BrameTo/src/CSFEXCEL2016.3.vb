@@ -117,8 +117,8 @@ Partial Public Class CSFEXCEL2016
                 End If
 
                 For J = 1 To _ex.Workbooks(xlsx).Sheets(sheetName).shapes.count
-                    Dim bresult As Object = (_ex.Workbooks(xlsx).Sheets(sheetName).shapes(J).TopLeftCell = shtCmt3)
-                    If (bresult) And _ex.Workbooks(xlsx).Sheets(sheetName).shapes(J).BottomRightCell = shtCmt3 Then
+                    Dim bresult As Object = (_ex.Workbooks(xlsx).Sheets(sheetName).shapes(J).TopLeftCell.Address = shtCmt3.Address)
+                    If (bresult) And _ex.Workbooks(xlsx).Sheets(sheetName).shapes(J).BottomRightCell.Address = shtCmt3.Address Then
                         bRes = True
                         _Log.WriteLine(num & _
                                                    objectStr & "." & propertyName & _
