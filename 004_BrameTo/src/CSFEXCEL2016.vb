@@ -235,6 +235,7 @@ Partial Public Class CSFEXCEL2016
                 ' When a candidate file is missing, the answer key is still read so that _eScore
                 ' holds the full possible total while _Score stays at zero. The method then
                 ' returns, so files after the missing one are not checked.
+                s = 0
                 Try
 
                     '關閉答案檔

@@ -242,6 +242,7 @@ Partial Public Class CSFPPT2016
                 ' eScore holds the full possible points while Score stays 0.
                 _outputStr = sFile(i) & " is not found"
 
+                i = 0
                 Try
                     Do
                         s = sr.ReadLine
