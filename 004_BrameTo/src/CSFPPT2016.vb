@@ -329,7 +329,7 @@ Partial Public Class CSFPPT2016
                 objType = _StrScore(5).Trim '物件類別
                 objData = _StrScore(6).Trim '物件實際數值
 
-                propertyName = getPropertyName(_StrScore(7).Trim)
+                propertyName = getPropertyName(If(_StrScore.Length > 7, _StrScore(7), "").Trim)
 
                 ' With several student files, the last field of each record names the file the
                 ' check applies to.
