@@ -6,6 +6,7 @@ Imports A = DocumentFormat.OpenXml.Drawing
 Imports P = DocumentFormat.OpenXml.Presentation
 Imports W = DocumentFormat.OpenXml.Wordprocessing
 Imports X = DocumentFormat.OpenXml.Spreadsheet
+Imports XDR = DocumentFormat.OpenXml.Drawing.Spreadsheet
 Imports Xunit
 
 ''' <summary>LANNOVEX.exe (003) scoring Office 2016 answers through BrameTo (004) from its command line.</summary>
@@ -82,6 +83,20 @@ Public Class LannovexTests
                 New X.Row(New X.Cell With {.CellReference = "A1", .DataType = X.CellValues.InlineString, .InlineString = New X.InlineString(New X.Text(a1))}) With {.RowIndex = 1},
                 New X.Row(New X.Cell With {.CellReference = "B2", .CellFormula = New X.CellFormula(b2Formula), .CellValue = New X.CellValue(b2)}) With {.RowIndex = 2}))
             wb.Workbook.AppendChild(New X.Sheets(New X.Sheet With {.Name = "Sheet1", .SheetId = 1, .Id = wb.GetIdOfPart(ws)}))
+        End Using
+    End Sub
+
+    ''' <summary>Adds to the first sheet a picture whose corners both lie in the cell at 0-based column and row.</summary>
+    Private Shared Sub AddPicture(ByVal file As String, ByVal col As Integer, ByVal row As Integer)
+        Using doc = SpreadsheetDocument.Open(file, True)
+            Dim marker = Function(m As OpenXmlCompositeElement) As OpenXmlCompositeElement
+                             m.Append(New XDR.ColumnId(col.ToString()), New XDR.ColumnOffset("0"), New XDR.RowId(row.ToString()), New XDR.RowOffset("0"))
+                             Return m
+                         End Function
+            doc.WorkbookPart.WorksheetParts.First().AddNewPart(Of DrawingsPart)().WorksheetDrawing = New XDR.WorksheetDrawing(New XDR.TwoCellAnchor(
+                marker(New XDR.FromMarker()), marker(New XDR.ToMarker()),
+                New XDR.Picture(New XDR.NonVisualPictureProperties(New XDR.NonVisualDrawingProperties With {.Id = 2, .Name = "Picture 1"}, New XDR.NonVisualPictureDrawingProperties()),
+                                New XDR.BlipFill(), New XDR.ShapeProperties()), New XDR.ClientData()))
         End Using
     End Sub
 
@@ -321,5 +336,46 @@ Public Class LannovexTests
         job.Run("N", "EXCEL2016", "", "103", "ClassA")
 
         Assert.Contains("本題原始配分:5，實得總分為5", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
+    End Sub
+
+    <Theory>
+    <InlineData("EXCEL2016", "EXA01.xlsx", "EXB01.xlsx", "1|1|3|1|1|Sheet1|A1|cell|Value|EXA01.xlsx", "1|2|5|1|1|Sheet1|A1|cell|Value|EXB01.xlsx")>
+    <InlineData("POWERPOINT2016", "PPA01.pptx", "PPB01.pptx", "1|1|3|1|1|文字方塊|Sales|Rotation|PPA01.pptx", "1|2|5|1|1|文字方塊|Sales|Rotation|PPB01.pptx")>
+    Public Sub ATwoFileKeyWhoseSecondFileIsMissingStillTotalsEveryRecord(ByVal subject As String, ByVal first As String, ByVal second As String, ByVal record1 As String, ByVal record2 As String)
+        Dim job As New Job("MX101", "MX2016")
+        For Each f As String In {Path.Combine(job.AnsDir, first), Path.Combine(job.AnsDir, second), Path.Combine(job.StuDir, first)}
+            If subject = "EXCEL2016" Then MakeXlsx(f, "Total", "SUM(1,2)") Else MakePptx(f, 45, "Sales")
+        Next
+        job.Key("MXA01", first & "," & second, record1, record2)
+
+        job.Run("N", subject, "", "101", "ClassA")
+
+        Assert.Contains("本題原始配分:8，實得總分為0", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
+    End Sub
+
+    <Fact>
+    Public Sub PowerPoint_N_ARecordOfSevenFieldsIsScored()
+        Dim job As New Job("PP102", "PP2016")
+        MakePptx(Path.Combine(job.AnsDir, "PPA02.pptx"), 45, "Sales")
+        job.Key("PPA02", "PPA02.pptx", "1|1|2|10|1|文字方塊|Costs", "1|2|3|1|1|文字方塊|Sales|Rotation")
+        MakePptx(Path.Combine(job.StuDir, "PPA02.pptx"), 45, "Sales")
+
+        job.Run("N", "POWERPOINT2016", "", "102", "ClassA")
+
+        Assert.Contains("本題原始配分:5，實得總分為5", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
+    End Sub
+
+    <Fact>
+    Public Sub Excel_N_APictureCountsForTheCellItLiesIn()
+        Dim job As New Job("EX104", "EX2016")
+        MakeXlsx(Path.Combine(job.AnsDir, "EXA04.xlsx"), "Total", "SUM(1,2)")
+        job.Key("EXA04", "EXA04.xlsx", "1|1|2|3|1|Sheet1|B2|cell|has_image", "1|2|3|3|1|Sheet1|D4|cell|has_image")
+        MakeXlsx(Path.Combine(job.StuDir, "EXA04.xlsx"), "Total", "1+2")
+        AddPicture(Path.Combine(job.StuDir, "EXA04.xlsx"), 1, 1)
+
+        job.Run("N", "EXCEL2016", "", "104", "ClassA")
+
+        ' B2 and D4 are both empty, so a check by the cells' values would find the picture in D4 too.
+        Assert.Contains("本題原始配分:5，實得總分為2", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
     End Sub
 End Class
