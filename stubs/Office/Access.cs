@@ -46,6 +46,8 @@ namespace Microsoft.Office.Interop.Access
 
         public void OpenCurrentDatabase(string filepath, bool Exclusive = false, string bstrPassword = "")
         {
+            // As Access does, a second database is opened only after CloseCurrentDatabase.
+            if (_db != null) throw new COMException("You already have the database open.");
             _db = new Database(filepath);
         }
         public Database CurrentDb() { return _db; }
