@@ -348,7 +348,7 @@ object1:
         If objSub.ToLower = "x" Then
             strsql = "select * from " & objName
         Else
-            strsql = "select * from " & objName & " where "
+            strsql = "select * from " & objName & " where " & objSub
         End If
 
 
