@@ -378,4 +378,31 @@ Public Class LannovexTests
         ' B2 and D4 are both empty, so a check by the cells' values would find the picture in D4 too.
         Assert.Contains("本題原始配分:5，實得總分為2", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
     End Sub
+
+    <Fact>
+    Public Sub Access_N_ATwoFileKeyOpensEachDatabaseInTurn()
+        Dim job As New Job("AC105", "AC2016")
+        For Each db As String In {"ACA05-A.accdb", "ACA05-B.accdb"}
+            Sqlite(Path.Combine(job.AnsDir, db), "CREATE TABLE Score (ID INTEGER PRIMARY KEY, Grade TEXT(10));")
+            Sqlite(Path.Combine(job.StuDir, db), "CREATE TABLE Score (ID INTEGER PRIMARY KEY, Grade TEXT(10));")
+        Next
+        job.Key("ACA05", "ACA05-A.accdb,ACA05-B.accdb", "1|1|3|1|1|Score|field|Grade|Type")
+
+        job.Run("N", "ACCESS2016", "", "105", "ClassA")
+
+        Assert.Contains("本題原始配分:3，實得總分為3", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
+    End Sub
+
+    <Fact>
+    Public Sub Access_N_Mode21_TheRecordsOfTheConditionAreProbed()
+        Dim job As New Job("AC106", "AC2016")
+        Sqlite(Path.Combine(job.AnsDir, "ACA06.accdb"), "CREATE TABLE Score (ID INTEGER PRIMARY KEY, Grade TEXT(10)); INSERT INTO Score VALUES (1, 'A');")
+        job.Key("ACA06", "ACA06.accdb", "1|1|2|21|1|Score|ID=2|Grade|B")
+        Sqlite(Path.Combine(job.StuDir, "ACA06.accdb"), "CREATE TABLE Score (ID INTEGER PRIMARY KEY, Grade TEXT(10));")
+
+        job.Run("N", "ACCESS2016", "", "106", "ClassA")
+
+        ' No record has ID 2: the check fails and its points count in the total.
+        Assert.Contains("本題原始配分:2，實得總分為0", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
+    End Sub
 End Class

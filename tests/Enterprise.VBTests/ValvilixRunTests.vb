@@ -27,18 +27,20 @@ Public Class ValvilixRunTests
         Directory.CreateDirectory(Path.Combine(_dir, "cand"))
     End Sub
 
-    ''' <summary>The key: the answer file list, then its records, encoded by rsa/; the answer copy beside it.</summary>
+    ''' <summary>The key: the answer file list, then its records, encoded by rsa/; the answer copy beside it (comma lists for several files).</summary>
     Private Sub MakeKey(ByVal ans As String, ByVal answer As String, ByVal copy As String, ByVal ParamArray records As String())
         Dim anw As String = Path.Combine(_dir, "key.anw")
-        IO.File.WriteAllLines(anw, {Path.GetFileName(answer)}.Concat(records).ToArray())
+        IO.File.WriteAllLines(anw, {String.Join(",", answer.Split(","c).Select(AddressOf Path.GetFileName))}.Concat(records).ToArray())
         Assert.Equal(1, New BELVIFEN_rsa.anw(1, anw, Path.Combine(_dir, "keys", ans), "").exec_code)
-        Dim b As Byte() = IO.File.ReadAllBytes(answer)
-        Dim coded(b.Length) As Byte
-        coded(0) = b(0) Xor 90 : coded(1) = 90
-        For i As Integer = 1 To b.Length - 1
-            coded(i + 1) = b(i) Xor 90
+        For n As Integer = 0 To copy.Split(","c).Length - 1
+            Dim b As Byte() = IO.File.ReadAllBytes(answer.Split(","c)(n))
+            Dim coded(b.Length) As Byte
+            coded(0) = b(0) Xor 90 : coded(1) = 90
+            For i As Integer = 1 To b.Length - 1
+                coded(i + 1) = b(i) Xor 90
+            Next
+            IO.File.WriteAllBytes(Path.Combine(_dir, "keys", copy.Split(","c)(n)), coded)
         Next
-        IO.File.WriteAllBytes(Path.Combine(_dir, "keys", copy), coded)
     End Sub
 
     ''' <summary>Runs VALVILIX.exe; with answerBoxes, a message box it shows is answered with Enter (xdotool).</summary>
@@ -189,6 +191,24 @@ Public Class ValvilixRunTests
         Assert.Contains("第1題:設定正確，得4分", Text("T3Oascore.log"))
         Assert.Contains("第2題:分數欄位型態錯誤", Text("T3Oascore.log"))
         Assert.Equal("EP01|E001|A123|1|8|Y" & vbLf, Rows("Temp/ans.mdb", "select * from OAANS"))
+    End Sub
+
+    <Fact>
+    Public Sub Access_Y_ATwoFileKeyOpensEachDatabaseInTurn()
+        For Each db In {"ACA01.accdb", "ACA02.accdb", "cand/ACA01.accdb", "cand/ACA02.accdb"}
+            IO.File.WriteAllBytes(Path.Combine(_dir, db), {})
+            Using cn As New Jet.JetConnection("Data Source=" & Path.Combine(_dir, db))
+                cn.Open()
+                Dim cmd = cn.CreateCommand()
+                cmd.CommandText = "CREATE TABLE Students (ID INTEGER PRIMARY KEY, Name TEXT(50))"
+                cmd.ExecuteNonQuery()
+            End Using
+        Next
+        MakeKey("ACA01.ans", Path.Combine(_dir, "ACA01.accdb") & "," & Path.Combine(_dir, "ACA02.accdb"), "ACA01.accd_,ACA02.accd_", "欄位型態錯誤|1|4|1|1|Students|欄位|Name|Type")
+
+        Run("Y|A123|Amy|Access|P1|1|" & _dir & "/keys/|" & _dir & "/cand/|20|EP01|E001")
+
+        Assert.Equal("EP01|E001|A123|1|20|Y" & vbLf, Rows("Temp/ans.mdb", "select * from OAANS"))
     End Sub
 
     <Fact>
