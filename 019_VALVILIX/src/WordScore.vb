@@ -175,12 +175,12 @@ Partial Public Class WordScore
                 _wd.Documents.Open(_sDocxPath + "\" + sFile(n))
             Else
                 ' A missing student file ends scoring at once. The active document, which is the
-                ' last one opened, is closed and its file deleted. The reason is left in
-                ' outputStr.
+                ' last one opened, is closed. Its file is deleted only when it is the decoded answer
+                ' copy, before any student file was opened. The reason is left in outputStr.
                 Dim sFilepath As String = _wd.ActiveDocument.FullName
                 CType(_wd.ActiveDocument, Word._Document).Close()
                 Dim bs As Boolean = File.Exists(sFilepath)
-                If bs = True Then
+                If bs = True And n = 0 Then
                     System.IO.File.Delete(sFilepath)
                 End If
 
