@@ -162,6 +162,19 @@ Public Class ValvilixRunTests
     End Sub
 
     <Fact>
+    Public Sub Word_Y_AMissingSecondFileLeavesTheFirstInPlace()
+        For Each f In {"WPA01.docx", "WPA02.docx", "cand/WPA01.docx"}
+            Document(Path.Combine(_dir, f), True, 1440)
+        Next
+        MakeKey("WPA01.ans", Path.Combine(_dir, "WPA01.docx") & "," & Path.Combine(_dir, "WPA02.docx"), "WPA01.doc_,WPA02.doc_", "方向錯誤|1|3|1|WPA01.docx|版面設定||列印方向")
+
+        Run("Y|A123|Amy|Word|P1|1|" & _dir & "/keys/|" & _dir & "/cand/|20|EP01|E001")
+
+        Assert.Contains("找不到WPA02.docx檔案，無法評分", Text("T3Oascore.log"))
+        Assert.True(IO.File.Exists(Path.Combine(_dir, "cand", "WPA01.docx")))
+    End Sub
+
+    <Fact>
     Public Sub PowerPoint_Y_ScoresTheSlideCount()
         Presentation(Path.Combine(_dir, "PPA01.pptx"), 3)
         MakeKey("PPA01.ans", Path.Combine(_dir, "PPA01.pptx"), "PPA01.ppt_", "投影片數錯誤|1|5|1|1|投影片數||Count")
