@@ -267,10 +267,11 @@ Partial Public Class PPTScore
 
             Else
                 ' If any student file is missing, the active presentation is closed, its file
-                ' deleted, and scoring stops with no score added.
+                ' deleted when it is the decoded answer copy (no student file opened yet), and
+                ' scoring stops with no score added.
                 obj = _pt.ActivePresentation.FullName
                 _pt.ActivePresentation.Close()
-                If System.IO.File.Exists(obj) Then
+                If System.IO.File.Exists(obj) And idx = 0 Then
                     System.IO.File.Delete(obj)
                 End If
                 If IsSingleScore = "N" Then
