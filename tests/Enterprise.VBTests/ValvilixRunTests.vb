@@ -161,17 +161,19 @@ Public Class ValvilixRunTests
         Assert.StartsWith("Word 2010|F1|A123|Amy|8|0|T1|", Rows("TQCscore.mdb", "select * from STD_Score"))
     End Sub
 
-    <Fact>
-    Public Sub Word_Y_AMissingSecondFileLeavesTheFirstInPlace()
-        For Each f In {"WPA01.docx", "WPA02.docx", "cand/WPA01.docx"}
-            Document(Path.Combine(_dir, f), True, 1440)
+    <Theory>
+    <InlineData("Word", "WPA0{0}.docx", "WPA0{0}.doc_", "方向錯誤|1|3|1|WPA01.docx|版面設定||列印方向")>
+    <InlineData("PowerPoint", "PPA0{0}.pptx", "PPA0{0}.ppt_", "投影片數錯誤|1|5|1|1|投影片數||Count")>
+    Public Sub AMissingSecondFileLeavesTheFirstInPlace(ByVal subject As String, ByVal file As String, ByVal copy As String, ByVal record As String)
+        For Each f In {String.Format(file, 1), String.Format(file, 2), "cand/" & String.Format(file, 1)}
+            If subject = "Word" Then Document(Path.Combine(_dir, f), True, 1440) Else Presentation(Path.Combine(_dir, f), 3)
         Next
-        MakeKey("WPA01.ans", Path.Combine(_dir, "WPA01.docx") & "," & Path.Combine(_dir, "WPA02.docx"), "WPA01.doc_,WPA02.doc_", "方向錯誤|1|3|1|WPA01.docx|版面設定||列印方向")
+        MakeKey(Path.ChangeExtension(String.Format(file, 1), "ans"), Path.Combine(_dir, String.Format(file, 1)) & "," & Path.Combine(_dir, String.Format(file, 2)), String.Format(copy, 1) & "," & String.Format(copy, 2), record)
 
-        Run("Y|A123|Amy|Word|P1|1|" & _dir & "/keys/|" & _dir & "/cand/|20|EP01|E001")
+        Run("Y|A123|Amy|" & subject & "|P1|1|" & _dir & "/keys/|" & _dir & "/cand/|20|EP01|E001")
 
-        Assert.Contains("找不到WPA02.docx檔案，無法評分", Text("T3Oascore.log"))
-        Assert.True(IO.File.Exists(Path.Combine(_dir, "cand", "WPA01.docx")))
+        Assert.Contains("找不到" & String.Format(file, 2) & "檔案，無法評分", Text("T3Oascore.log"))
+        Assert.True(IO.File.Exists(Path.Combine(_dir, "cand", String.Format(file, 1))))
     End Sub
 
     <Fact>
