@@ -84,6 +84,7 @@ Partial Public Class AccessScore
             ' Choosing a new student file starts both totals from zero.
             _Score = 0
             _eScore = 0
+            _outputStr = ""
             If _ac1 IsNot Nothing Then
 
             End If

@@ -163,6 +163,7 @@ Partial Public Class ExcelScore
             ' last one.
             _Score = 0
             _eScore = 0
+            _outputStr = ""
 
             If _ex IsNot Nothing Then
                 closeWorkbook()

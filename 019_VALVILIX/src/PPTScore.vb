@@ -67,6 +67,7 @@ Partial Public Class PPTScore
             ' A new student file resets both totals and the history before scoring.
             _Score = 0
             _eScore = 0
+            _outputStr = ""
 
             If _ScoreHistory IsNot Nothing Then
                 _ScoreHistory = Nothing

@@ -39,6 +39,7 @@ Partial Public Class WordScore
         Set(ByVal value As String)
             ' Setting a new student file restarts both totals for a fresh scoring.
             _Score = 0 : _eScore = 0
+            _outputStr = ""
             If Not _wd Is Nothing Then
             End If
             If Not _ScoreHistory Is Nothing Then
