@@ -69,10 +69,10 @@ namespace CalreNia
             if (!File.Exists(sZipFile))
             {
                 string sFolder = sDataFolder + "\\EXAMCENTER.BELVIFEN\\ATTBMP\\";
-                if (Directory.GetFiles(sFolder).Length > 0) Common.DoCompress(sZipFile, sFolder, "", 3, true);
+                if (Directory.Exists(sFolder) && Directory.GetFiles(sFolder).Length > 0) Common.DoCompress(sZipFile, sFolder, "", 3, true);
 
                 sFolder = sDataFolder + "\\EXAMCENTER.BELVIFEN\\BMPLIB\\";
-                if (Directory.GetFiles(sFolder).Length > 0) Common.DoCompress(sZipFile, sFolder, "", 3, true);
+                if (Directory.Exists(sFolder) && Directory.GetFiles(sFolder).Length > 0) Common.DoCompress(sZipFile, sFolder, "", 3, true);
             }
         }
     }
