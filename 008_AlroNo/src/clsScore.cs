@@ -1067,7 +1067,7 @@ namespace AlroNo
                                 // ScoreItem是有可能為0個的
                                 foreach (Model.clsScoreItem _thisScoreItem in _thisCheckSet.listscoreitem)
                                 {
-                                    if (_thisScoreItem.listBlock.Where(x => x.bPass == false).FirstOrDefault() == null)
+                                    if (bThisRuleOK && _thisScoreItem.listBlock.Where(x => x.bPass == false).FirstOrDefault() == null)
                                     {
                                         bThisRuleOK = true;
                                     }
@@ -1083,7 +1083,7 @@ namespace AlroNo
                             // UI核分ScoreItem是有可能為0個的
                             foreach (Model.clsUIScoreItem _thisUIScoreItem in _thisCheckSet.listUIScoreItem)
                             {
-                                if (_thisUIScoreItem.listUIComponent.Where(x => x.bPass == false).FirstOrDefault() == null)
+                                if (bThisRuleOK && _thisUIScoreItem.listUIComponent.Where(x => x.bPass == false).FirstOrDefault() == null)
                                 {
                                     bThisRuleOK = true;
                                 }
