@@ -107,13 +107,18 @@ namespace Enterprise.Tests
             Func<string, string[]> set = evt => new[] { "[CheckSet" + evt + "]", "filename=Screen1.bky", "[scorekey]", "[block]",
                 "type=component_event", "[block/mutation]", "event_name=" + evt, "[CheckSetEnd]" };
 
+            // The title set's first UI item fails and its last passes: the set is not met.
+            string[] twoItems = { "[CheckSetTwoItems]", "filename=Screen1.scm", "[UIScoreItemA]", "Properties.Title=[checkcontains]bye",
+                "[UIScoreItemB]", "Properties.Title=[checkcontains]hello", "[CheckSetEnd]" };
+
             clsScoreSection section = Score(Aia(dir, "Hello", "Text", "Hello"), new[] { "[ScoreSection1]", "score=10" }
-                .Concat(set("LongClick")).Concat(set("Click")).Concat(set("GotFocus"))
-                .Concat(new[] { "[rule]", "rule=[checkor]CheckSetLongClick,CheckSetClick", "[ruleend]", "[rule]", "rule=[checkor]CheckSetGotFocus", "[ruleend]", "[ScoreSectionEnd]" })
+                .Concat(set("LongClick")).Concat(set("Click")).Concat(set("GotFocus")).Concat(twoItems)
+                .Concat(new[] { "[rule]", "rule=[checkor]CheckSetLongClick,CheckSetClick", "[ruleend]", "[rule]", "rule=[checkor]CheckSetGotFocus", "[ruleend]",
+                    "[rule]", "rule=[checkor]CheckSetTwoItems", "[ruleend]", "[ScoreSectionEnd]" })
                 .ToArray()).Single();
 
-            Assert.Equal(new[] { true, false }, section.listRule.Select(r => r.bPass));
-            Assert.Equal(new[] { true, true, false }, section.listCheckSet.Select(c => c.bPass));
+            Assert.Equal(new[] { true, false, false }, section.listRule.Select(r => r.bPass));
+            Assert.Equal(new[] { true, true, false, false }, section.listCheckSet.Select(c => c.bPass));
         }
 
         [Fact]

@@ -80,6 +80,13 @@ namespace Enterprise.Tests
             File.WriteAllText(Path.Combine(center, "TQC/P01/EXAM/Q2.docx"), "later");
             CheckFunctions.CheckDATAZip(data);
             Assert.DoesNotContain("Q2.docx", List7z(Path.Combine(center, "TQC/P01/EXAM/EXAM.7Z")));
+
+            // An exam with attached bitmaps and no bitmap library: the images are those it has.
+            data = NewFolder(); center = Path.Combine(data, "EXAMCENTER.BELVIFEN");
+            Directory.CreateDirectory(Path.Combine(center, "ATTBMP"));
+            File.WriteAllText(Path.Combine(center, "ATTBMP/a.bmp"), "a");
+            CheckFunctions.CheckDATAZip(data);
+            Assert.Contains("a.bmp", List7z(Path.Combine(center, "EXAMImage.7Z")));
         }
     }
 }
