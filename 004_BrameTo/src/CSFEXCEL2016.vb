@@ -236,6 +236,7 @@ Partial Public Class CSFEXCEL2016
                 ' holds the full possible total while _Score stays at zero. The method then
                 ' returns, so files after the missing one are not checked.
                 s = 0
+                If Not progress Is Nothing Then progress.Maximum = utility.GetTotalLines(_ansFile)
                 Try
 
                     '關閉答案檔
@@ -261,7 +262,7 @@ Partial Public Class CSFEXCEL2016
                         _StrScore = ans_value.Split("|")
                         s = s + rsa.lines
                         thisScore = _StrScore(2).Trim  '配分
-                        _eScore += Convert.ToInt32(thisScore)
+                        _eScore += Convert.ToDouble(thisScore)
                     Loop While Not line Is Nothing
                 Catch ex As Exception
 

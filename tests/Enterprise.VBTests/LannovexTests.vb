@@ -340,6 +340,7 @@ Public Class LannovexTests
 
     <Theory>
     <InlineData("EXCEL2016", "EXA01.xlsx", "EXB01.xlsx", "1|1|3|1|1|Sheet1|A1|cell|Value|EXA01.xlsx", "1|2|5|1|1|Sheet1|A1|cell|Value|EXB01.xlsx")>
+    <InlineData("EXCEL2016", "EXA01.xlsx", "EXB01.xlsx", "1|1|3.5|1|1|Sheet1|A1|cell|Value|EXA01.xlsx", "1|2|4.5|1|1|Sheet1|A1|cell|Value|EXB01.xlsx")>
     <InlineData("POWERPOINT2016", "PPA01.pptx", "PPB01.pptx", "1|1|3|1|1|文字方塊|Sales|Rotation|PPA01.pptx", "1|2|5|1|1|文字方塊|Sales|Rotation|PPB01.pptx")>
     Public Sub ATwoFileKeyWhoseSecondFileIsMissingStillTotalsEveryRecord(ByVal subject As String, ByVal first As String, ByVal second As String, ByVal record1 As String, ByVal record2 As String)
         Dim job As New Job("MX101", "MX2016")
