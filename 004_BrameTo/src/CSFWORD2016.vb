@@ -360,8 +360,8 @@ Partial Public Class CSFWORD2016
                 strO1 = strO1.Replace("/", "\")
                 strO2 = strO2.Replace("/", "\")
 
-                Dim LastO1 As String = strO1.Substring(strO1.LastIndexOf("\"))
-                Dim LastO2 As String = strO2.Substring(strO2.LastIndexOf("\"))
+                Dim LastO1 As String = strO1.Substring(Math.Max(strO1.LastIndexOf("\"), 0))
+                Dim LastO2 As String = strO2.Substring(Math.Max(strO2.LastIndexOf("\"), 0))
 
                 ' If the reference ends in a backslash, the candidate address only has to appear
                 ' in it; otherwise only the last path segment is compared.
