@@ -619,9 +619,8 @@ Partial Public Class CSFWORD2016
 
             ' Reads a ".abcd" file in place of the candidate's ".docx".
             sFile = sFile.Replace(".docx", ".abcd")
-            ' No separator is added here, so _sDocxPath and _aDocxPath must already end in a
-            ' backslash.
-            Dim fr As New IO.StreamReader(File.Open(_sDocxPath & sFile, FileMode.Open))
+            ' _aDocxPath already ends in a backslash (DecodeOpenFile adds it); _sDocxPath gets one here.
+            Dim fr As New IO.StreamReader(File.Open(_sDocxPath & "\" & sFile, FileMode.Open))
             Dim jpgr As New IO.StreamReader(File.Open(_aDocxPath & jpg, FileMode.Open))
 
             Dim strsDocx As String = fr.ReadToEnd

@@ -217,7 +217,7 @@ Partial Public Class PPTScore
             ' Replace changes every ".pptx" in the name, not only the extension.
             sFile = sFile.Replace(".pptx", ".abcd")
 
-            sr = New StreamReader(File.Open(_sPptxPath & sFile, FileMode.Open))
+            sr = New StreamReader(File.Open(_sPptxPath & "\" & sFile, FileMode.Open))
             JpgStr = New StreamReader(File.Open(_aPptxPath & jpg, FileMode.Open))
             Dim NstrCotent As String = sr.ReadToEnd(), istr As String = JpgStr.ReadToEnd
             ' For either extension the first four characters are dropped. Text shorter than four

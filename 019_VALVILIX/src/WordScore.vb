@@ -528,7 +528,7 @@ Next_row:
             ' The student side is the ".abcd" copy made in execScore. The reference side is the
             ' file named by objType in the reference folder.
             sFile = sFile.Replace(".docx", ".abcd")
-            fsStd = New System.IO.StreamReader(System.IO.File.Open(_sDocxPath + sFile, IO.FileMode.Open))
+            fsStd = New System.IO.StreamReader(System.IO.File.Open(_sDocxPath + "\" + sFile, IO.FileMode.Open))
             fsAns = New System.IO.StreamReader(System.IO.File.Open(_aDocxPath + jpg, IO.FileMode.Open))
 
             str1 = fsStd.ReadToEnd

@@ -355,6 +355,20 @@ Public Class LannovexTests
     End Sub
 
     <Fact>
+    Public Sub Word_N_Mode4_FindsTheKeyFilesTextInTheCandidatesFile()
+        Dim job As New Job("WP101", "WP2016")
+        MakeDocx(Path.Combine(job.AnsDir, "WPA01.docx"), True, "28")
+        job.Key("WPA01", "WPA01.docx", "1|1|4|4|WPA01.docx|part.txt|1|Name")
+        ' A .docx is a zip, whose part names stand in it as plain text.
+        File.WriteAllText(Path.Combine(job.AnsDir, "part.txt"), "word/document.xml")
+        MakeDocx(Path.Combine(job.StuDir, "WPA01.docx"), True, "28")
+
+        job.Run("N", "WORD2016", "", "101", "ClassA")
+
+        Assert.Contains("本題原始配分:4，實得總分為4", File.ReadAllText(Path.Combine(job.StuDir, "Score.txt"), System.Text.Encoding.Default))
+    End Sub
+
+    <Fact>
     Public Sub PowerPoint_N_ARecordOfSevenFieldsIsScored()
         Dim job As New Job("PP102", "PP2016")
         MakePptx(Path.Combine(job.AnsDir, "PPA02.pptx"), 45, "Sales")
