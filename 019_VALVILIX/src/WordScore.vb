@@ -806,7 +806,7 @@ Next_row:
             Case "水平相對"    '針對圖形大小
                 tar = "RelativeHorizontalSize"
             Case "垂直相對"    '針對圖形大小
-                tar = "RelativeVerticalPosition"
+                tar = "RelativeVerticalSize"
             Case "透明度"    '針對圖形大小
                 tar = "Transparency"
             Case "長寬比例"  'LockAspectRatio 長寬比例參數
