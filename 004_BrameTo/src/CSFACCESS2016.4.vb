@@ -232,6 +232,8 @@ object1:
                 ' action reopened it.
                 _ac2.DoCmd.Close(AcObjectType.acForm, objIndex, AcCloseSave.acSavePrompt)
                 CType(o2, Microsoft.Office.Interop.Access.CommandButton).SetFocus()
+                System.Windows.Forms.SendKeys.Send("{ENTER}")
+                System.Windows.Forms.SendKeys.Send("{ENTER}")
                 Threading.Thread.Sleep(2000)
 
                 For i = 0 To _ac2.Forms.Count - 1
@@ -258,6 +260,9 @@ object1:
                     .SetFocus()
                 End With
                 Threading.Thread.Sleep(2000)
+                System.Windows.Forms.SendKeys.Send("{ENTER}")
+                System.Windows.Forms.SendKeys.Send("{ENTER}")
+                System.Windows.Forms.SendKeys.Send("{ENTER}")
                 Threading.Thread.Sleep(2000)
 
                 ' Mode "2" expects the button to close forms. It passes when no form is left open
