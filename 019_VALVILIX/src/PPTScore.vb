@@ -251,6 +251,7 @@ Partial Public Class PPTScore
         Dim rs As New StreamReader(_ansFile)
         Dim _currentPath As String = System.Windows.Forms.Application.StartupPath
         _Log = New StreamWriter(_currentPath & "\" & log_DebugLog)
+        Try
 
         sFile = _sPptxFile.Split(","c)
         sFilecopy = _sPptxFile.Split(","c)
@@ -457,8 +458,10 @@ Partial Public Class PPTScore
             idx += 1
         Loop While (line IsNot Nothing)
         eProgress.pg.Value = eProgress.pg.Maximum
+        Finally
         _Log.Close()
         rs.Close()
+        End Try
     End Sub
 
 End Class

@@ -161,6 +161,7 @@ Partial Public Class WordScore
 
         ' The log sits next to the executable and is overwritten on every run.
         _Log = New System.IO.StreamWriter(charA + "\" + log_DebugLog)
+        Try
 
         '找檔名
         sFile = _sDocxFile.Split(",")
@@ -416,8 +417,10 @@ Next_row:
 
         eProgress.pg.Value = eProgress.pg.Maximum
 
+        Finally
         _Log.Close()
         objReader.Close()
+        End Try
 
     End Sub
 

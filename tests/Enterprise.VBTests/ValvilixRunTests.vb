@@ -176,6 +176,21 @@ Public Class ValvilixRunTests
         Assert.True(IO.File.Exists(Path.Combine(_dir, "cand", String.Format(file, 1))))
     End Sub
 
+    <Theory>
+    <InlineData("Word", "WPA01.docx", "WPA01.doc_", "方向錯誤|1|3|1|WPA01.docx|版面設定||列印方向", "上邊界錯誤|2|5|2|WPA01.docx|版面設定||TopMargin")>
+    <InlineData("PowerPoint", "PPA01.pptx", "PPA01.ppt_", "投影片數錯誤|1|5|1|1|投影片數||Count", "投影片數錯誤|2|5|2|1|投影片數||Count")>
+    Public Sub WhenARecordThrowsTheDebugLogKeepsTheRecordsBeforeIt(ByVal subject As String, ByVal file As String, ByVal copy As String, ByVal record1 As String, ByVal record2 As String)
+        For Each f In {file, "cand/" & file}
+            If subject = "Word" Then Document(Path.Combine(_dir, f), True, 1440) Else Presentation(Path.Combine(_dir, f), 3)
+        Next
+        ' Record 2 is a mode-2 check without its tolerance field.
+        MakeKey(Path.ChangeExtension(file, "ans"), Path.Combine(_dir, file), copy, record1, record2)
+
+        Run("Y|A123|Amy|" & subject & "|P1|1|" & _dir & "/keys/|" & _dir & "/cand/|20|EP01|E001", True)
+
+        Assert.Contains("第1題:", Text("wolog.log"))
+    End Sub
+
     <Fact>
     Public Sub PowerPoint_Y_ScoresTheSlideCount()
         Presentation(Path.Combine(_dir, "PPA01.pptx"), 3)
