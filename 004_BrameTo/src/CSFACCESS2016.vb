@@ -152,7 +152,7 @@ Partial Public Class CSFACCESS2016
         If _fileCount = 1 Then _currentFile = sFiles(0)
         For i = 0 To aFiles.Length - 1
             Call DecodeAnswer(_aAcdbPath & "\" & aFiles(i), AnsFilePath & "\" & dFiles(i))
-            If i > 0 Then _ac1.CloseCurrentDatabase()
+            If Not _ac1.CurrentDb Is Nothing Then _ac1.CloseCurrentDatabase()
             _ac1.OpenCurrentDatabase(AnsFilePath & "\" & dFiles(i))
             _db1 = _ac1.CurrentDb
         Next
@@ -190,7 +190,7 @@ Partial Public Class CSFACCESS2016
                 ' The returned Lno is passed back below so the later call refers to the same
                 ' entry.
                 Lno = set_data("開啟學生做答檔", "開啟中", 0, True, msg_dt)
-                If i > 0 Then _ac2.CloseCurrentDatabase()
+                If Not _ac2.CurrentDb Is Nothing Then _ac2.CloseCurrentDatabase()
                 _ac2.OpenCurrentDatabase(_sAcdbPath & "\" & sFile(i))
                 _db2 = _ac2.CurrentDb
                 set_data("開啟學生做答檔", "開啟成功", Lno, False, msg_dt)

@@ -192,7 +192,7 @@ Partial Public Class AccessScore
         Dim i As Integer
         For i = 0 To aAcdbFiles.Length - 1
             DecodeAnswer(_aAcdbPath + "\" + aAcdbFiles(i), AnsFilePath + "\" + dAcdbFiles(i))
-            If i > 0 Then _ac1.CloseCurrentDatabase()
+            If Not _ac1.CurrentDb Is Nothing Then _ac1.CloseCurrentDatabase()
             ' Each answer file is opened in the first Access instance, so after the loop _db1
             ' refers to the last one.
             _ac1.OpenCurrentDatabase(AnsFilePath + "\" + dAcdbFiles(i))
@@ -232,7 +232,7 @@ Partial Public Class AccessScore
                 tempStr = sFilecopy(i).Substring(sFilecopy(i).LastIndexOf("."))
                 sFilecopy(i) = sFilecopy(i).Replace(tempStr, ".abcd")
                 System.IO.File.Copy(_sAcdbPath + "\" + sFile(i), _sAcdbPath + "\" + sFilecopy(i), True)
-                If i > 0 Then _ac2.CloseCurrentDatabase()
+                If Not _ac2.CurrentDb Is Nothing Then _ac2.CloseCurrentDatabase()
                 _ac2.OpenCurrentDatabase(_sAcdbPath + "\" + sFile(i))
                 _db2 = _ac2.CurrentDb
             Else
