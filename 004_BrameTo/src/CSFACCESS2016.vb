@@ -76,6 +76,7 @@ Partial Public Class CSFACCESS2016
             ' Setting a new student file resets score and full marks before a run.
             _Score = 0
             _eScore = 0
+            _outputStr = ""
             If Not _ScoreHistory Is Nothing Then
                 _ScoreHistory = Nothing
             End If

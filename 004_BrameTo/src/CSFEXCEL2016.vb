@@ -127,6 +127,7 @@ Partial Public Class CSFEXCEL2016
         Set(ByVal value As String)
             _Score = 0
             _eScore = 0
+            _outputStr = ""
             If Not _ex Is Nothing Then closeWorkbook()
 
             If Not _ScoreHistory Is Nothing Then _ScoreHistory = Nothing

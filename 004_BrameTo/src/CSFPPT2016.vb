@@ -85,6 +85,7 @@ Partial Public Class CSFPPT2016
             ' execScore.
             _Score = 0
             _eScore = 0
+            _outputStr = ""
             With _pt
                 If Not _ScoreHistory Is Nothing Then
                     _ScoreHistory = Nothing

@@ -69,6 +69,7 @@ Partial Public Class CSFWORD2016
             ' Scores start again from zero for each new candidate file.
             _Score = 0
             _eScore = 0
+            _outputStr = ""
             '處理第二個以後的題目-----------------------------------
             If Not _ScoreHistory Is Nothing Then _ScoreHistory = Nothing
             '----------------------------------------------------
